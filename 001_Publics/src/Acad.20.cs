@@ -1,0 +1,218 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Data;
+using System.Text.RegularExpressions;
+using LookupStrings;
+using ToCAD;
+
+namespace Publics
+{
+	public partial class Acad : Methods
+	{
+		public DataTable GetCoordinateTable()
+		{
+			DataTable dataTable = new DataTable();
+			this.AddColumn(this.GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16038), typeof(string));
+			this.AddColumn(this.GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16052), typeof(string));
+			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16066), "");
+			int num = this.GetSelectionCount(selectionSet);
+			for (int num3 = 0; num3 < num; num3++)
+			{
+				Entity entity = (Entity)this.GetSelectionItem(selectionSet, num3);
+				// Only entities whose area is strictly between 500 and 3000 get a row; all others
+				// are skipped.
+				if (!(this.GetArea(entity) < 3000.0) || !(this.GetArea(entity) > 500.0))
+				{
+					continue;
+				}
+				DataRow dataRow = (DataRow)this.NewTableRow(dataTable);
+				this.SetRowValueAt(dataRow, 0, ((double[])this.GetCoordinate(entity, 0))[0]);
+				this.SetRowValueAt(dataRow, 1, ((double[])this.GetCoordinate(entity, 0))[1]);
+				this.AddRow(this.GetTableRows(dataTable), dataRow);
+			}
+			return dataTable;
+		}
+
+		public ArrayList GetHeightTexts()
+		{
+			ArrayList arrayList = new ArrayList();
+			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16230), "");
+			int num = this.GetSelectionCount(selectionSet);
+			// An empty selection returns an empty list without the prompt.
+			if (num <= 0)
+			{
+				return arrayList;
+			}
+			this.TryPlay(ResourceStrings.pADXAEF8bD(16242));
+			List<int> list = new List<int>();
+			List<string> list2 = new List<string>();
+			for (int num3 = 0; num3 < num; num3++)
+			{
+				this.currentEntity = (Entity)this.GetSelectionItem(selectionSet, num3);
+				double value2 = this.RoundValue(this.GetEntityHeight(this.currentEntity), 2);
+				string value = value2.ToString(ResourceStrings.pADXAEF8bD(16254));
+				// Only the last two characters of the formatted, rounded height are parsed.
+				list.Add(this.ParseInt2(this.GetRightText(value, 2)));
+				list2.Add((string)this.GetTextString(this.currentEntity));
+			}
+			// Item 0 holds the parsed numbers and item 1 the texts, in the same selection order.
+			this.AddToList(arrayList, list);
+			this.AddToList(arrayList, list2);
+			return arrayList;
+		}
+
+		public void MB_PickPillarData(ref string zhuhao, ref float Bcc, ref float Hcc, int color)
+		{
+			this.TryPlay(ResourceStrings.pADXAEF8bD(16266));
+			SelectionSet entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16284), "");
+			int num3 = this.GetSelectionCount(entity);
+			for (int num = 0; num < num3; num++)
+			{
+				string s = "";
+				this.currentEntity = (Entity)this.GetSelectionItem(entity, num);
+				s = (string)this.TrimString(this.GetTextString(this.currentEntity));
+				string pattern2 = ResourceStrings.pADXAEF8bD(16296);
+				if (this.RegexIsMatch(s, pattern2))
+				{
+					Match match = (Match)this.RegexMatch(s, pattern2);
+					// A later matching text overwrites an earlier one.
+					zhuhao = (string)this.GetCaptureValue(match);
+					this.SetEntityColor(this.currentEntity, color);
+				}
+				string pattern = ResourceStrings.pADXAEF8bD(16322);
+				if (this.RegexIsMatch(s, pattern))
+				{
+					Match match = (Match)this.RegexMatch(s, pattern);
+					Bcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16388))));
+					Hcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16394))));
+					this.SetEntityColor(this.currentEntity, color);
+				}
+			}
+			// Both sizes were found in the texts, so no extra picks are asked for.
+			if (Bcc != 0f && Hcc != 0f)
+			{
+				return;
+			}
+			this.TryPlay(ResourceStrings.pADXAEF8bD(16400));
+			entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16416), "");
+			for (int num = 0; num < this.GetSelectionCount(entity); num++)
+			{
+				// The sum starts from the current Bcc, so a width matched above is added to.
+				Bcc = Bcc + (int)this.RoundValue(this.ReadEntityValue((Entity)this.GetSelectionItem(entity, num)));
+			}
+			this.TryPlay(ResourceStrings.pADXAEF8bD(16460));
+			entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16476), "");
+			for (int num = 0; num < this.GetSelectionCount(entity); num++)
+			{
+				Hcc = Hcc + (int)this.RoundValue(this.ReadEntityValue((Entity)this.GetSelectionItem(entity, num)));
+			}
+		}
+
+		public double MB_DrawPolyLine_GetArea(double[] pt, float lineW)
+		{
+			double value;
+			this.polyLineEntity = (Entity)this.AddPolyline(pt);
+			this.SetConstantWidth(this.polyLineEntity, lineW);
+			// For example, an area of 2,500,000 gives 2.5.
+			value = this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0, 3);
+			return value;
+		}
+
+		public double[] MB_DrawPolyLine_GetAreaLength(double[] pt, float lineW)
+		{
+			double[] array = new double[2];
+			this.polyLineEntity = (Entity)this.AddPolyline(pt);
+			array[0] = this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0, 3);
+			array[1] = this.RoundValue(this.GetLength2(this.polyLineEntity) / 1000.0, 3);
+			this.SetConstantWidth(this.polyLineEntity, lineW);
+			return array;
+		}
+
+		public string[] MB_GetPolyLine_GetAreaLength(float bl, float lineW, int color, float bzzg)
+		{
+			string[] array = new string[2];
+			this.TryPlay(ResourceStrings.pADXAEF8bD(16520));
+			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16534), "");
+			if (this.GetSelectionCount(selectionSet) <= 0)
+			{
+				return array;
+			}
+			this.polyLineEntity = (Entity)this.GetSelectionItem(selectionSet, 0);
+			// Area scales with the square of bl. For example, 4,000,000 / 1,000,000 * 2 * 2 = 16.
+			array[0] = (string)this.ToStringValue2(this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0 * bl * bl, 3));
+			this.SetConstantWidth(this.polyLineEntity, lineW);
+			this.SetEntityColor(this.GetSelectionItem(selectionSet, 0), color);
+			List<double> list = this.CreateSegmentLengthTexts(this.polyLineEntity, bl, bzzg);
+			string text = "";
+			for (int num2 = 0; num2 < this.GetDoubleListCount(list); num2++)
+			{
+				text = (string)this.ConcatThree2(text, ResourceStrings.pADXAEF8bD(16558), list[num2]);
+			}
+			// Drops the separator that the first concatenation put in front of the first length.
+			array[1] = (string)this.SubstringFrom(text, 1);
+			return array;
+		}
+
+		private List<double> CreateSegmentLengthTexts(Entity entity, float bl, float fontHeight)
+		{
+			List<double> list = new List<double>();
+			double[] array = new double[3];
+			double[] array3 = null;
+			double[] array2;
+			// For a closed polyline the first x,y pair is appended, so the closing segment is
+			// measured and labelled too.
+			if (entity.Closed)
+			{
+				array2 = entity.Coordinates;
+				array3 = new double[array2.Length + 2];
+				array2.CopyTo(array3, 0);
+				array3[array2.Length] = array2[0];
+				array3[array2.Length + 1] = array2[1];
+			}
+			else
+			{
+				array3 = entity.Coordinates;
+			}
+			// Coordinates are read as flat x,y pairs, and each step needs the next pair, so the
+			// loop stops before the last one.
+			for (int num = 0; num < array3.Length - 3; num += 2)
+			{
+				double dx = Math.Abs(array3[num + 2] - array3[num]);
+				double dy = Math.Abs(array3[num + 3] - array3[num + 1]);
+				// For example, dx 3000, dy 4000 and bl 2 give 5000 / 1000 * 2 = 10.
+				double segmentLength = Math.Round(Math.Sqrt(dx * dx + dy * dy) / 1000.0 * bl, 3);
+				list.Add(segmentLength);
+				string text = segmentLength.ToString();
+				double[] array6 = new double[3];
+				array6[0] = array3[num];
+				array6[1] = array3[num + 1];
+				double[] array7 = new double[3];
+				array7[0] = array3[num + 2];
+				array7[1] = array3[num + 3];
+				double value = ToCAD.Utility.AngleFromXAxis(array6, array7);
+				int length = text.Length;
+				array[0] = (array6[0] + array7[0]) / 2.0;
+				array[1] = (array6[1] + array7[1]) / 2.0;
+				// Segments at an angle between 2.9 and 3.4 radians get their label offset to the
+				// other side of the line, at 1.2 font heights instead of 0.25.
+				if (value > 2.9 && value < 3.4)
+				{
+					array = this.OffsetPointByAngle(array, value, -fontHeight * 1.2, length * fontHeight * 0.3);
+				}
+				else
+				{
+					array = this.OffsetPointByAngle(array, value, fontHeight * 0.25, length * fontHeight * 0.3);
+				}
+				this.currentEntity = Document.AddText(text, array, (double)fontHeight);
+				if (value > 2.9 && value < 3.4)
+				{
+					// Turning these labels back by pi keeps them from being drawn upside down.
+					value -= 3.141592653589793;
+				}
+				this.currentEntity.Rotate(array, value);
+			}
+			return list;
+		}
+	}
+}

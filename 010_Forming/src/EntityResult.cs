@@ -1,0 +1,1 @@
+using System;namespace Forming{using System.Threading;public class EntityResult:Result{internal Figure hitFigure;internal Pointf hitPoint;internal EntityResult(AutoResetEvent e):base(e){}public Figure Value{get{return this.hitFigure;}}public Pointf Point{get{return this.hitPoint;}}}}

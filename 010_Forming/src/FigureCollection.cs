@@ -1,0 +1,1 @@
+using System;using System.Collections.Generic;namespace Forming{public interface FigureCollection{void Add(Figure e);void AddRange(IList<Figure> es);void Remove(Figure e);void Clear();void ForEach(Func<Figure,bool> f);int Count{get;}Figure this[int i]{get;}}}

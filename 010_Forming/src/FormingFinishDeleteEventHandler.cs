@@ -1,0 +1,1 @@
+using System;using System.Collections.Generic;namespace Forming{public delegate void FormingFinishDeleteEventHandler(IList<Figure> es);}

@@ -1,0 +1,1 @@
+using System;using System.Collections.Generic;namespace Forming{using System.Threading;public class PointResult:Result{internal Pointf pointValue;internal PointResult(AutoResetEvent e):base(e){}public Pointf Value{get{return this.pointValue;}}}}

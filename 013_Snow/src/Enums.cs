@@ -1,0 +1,6 @@
+using Grand;
+
+
+namespace Snow
+{
+}
