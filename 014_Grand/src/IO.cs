@@ -815,7 +815,7 @@ namespace Grand
                 sb.Append(' ');
                 sb.Append(a.Key);
                 sb.Append("='");
-                sb.Append(a.Value);
+                sb.Append(Text.Escape(a.Value));
                 sb.Append('\'');
             }
             // A node without children self-closes. Children go one per line, indented two spaces

@@ -419,7 +419,7 @@ namespace Grand
                     return h.Value;
                 }
             }
-            return new Vectorf(0, 0);
+            return new JB_2ZJ_2JJ();
         }
     }
 }

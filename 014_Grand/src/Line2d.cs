@@ -35,8 +35,8 @@ namespace Grand
         }
         public bool isIntersect(Line2d L)
         {
-            double w = this.Vector * L.Vector;
-            return w == 1 || w == -1 ? false : true;
+            // Parallel exactly when IntersectPoint finds no crossing.
+            return Vector % L.Vector != 0;
         }
         public Point2d IntersectPoint(Line2d L)
         {

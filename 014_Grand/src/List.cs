@@ -255,6 +255,22 @@ namespace Grand
 
 
 
+        /// <summary>
+        /// Writes the lengths (CD), couplers (JT) and the normalised drawn points (ZB) into the row.
+        /// The end types are passed on as they are.
+        /// </summary>
+        public void GetData(Hashtable hst, ref TypePoint sp, ref TypePoint ep)
+        {
+            if (ab == null) ab = ac;
+            if (Lengths.Count > 0) hst["CD"] = Lengths.Select(ab).ToArray();
+            if (Jtous.Count > 0) hst["JT"] = Jtous.Select((t, i) => t + Jlens[i]).ToArray();
+            if (Points.Count > 0)
+            {
+                ZPoint();
+                hst["ZB"] = Points.Select(p => p.X + "," + p.Y + "," + p.B).ToArray();
+            }
+        }
+
         private static string ac(SLength tt)
         {
             return tt.ToString();

@@ -105,7 +105,7 @@ namespace Grand
         }
         public bool Equals(Point3d pt)
         {
-            return false;
+            return this == pt;
         }
         public double Distance(Point3d pt)
         {

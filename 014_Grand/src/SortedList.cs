@@ -53,7 +53,7 @@ namespace Grand
                 mList.Add(item);
                 return;
             }
-            int index = mList.BinarySearch(item);
+            int index = mList.BinarySearch(item, comparer);
             if (index < 0)
             {
                 mList.Insert(~index, item);
@@ -84,6 +84,24 @@ namespace Grand
                 }
                 mList.Insert(end - 1, item);
             }
+        }
+
+        /// <summary>
+        /// Finds an equal-comparing run by binary search, then the item itself within it.
+        /// </summary>
+        public int IndexOf(T item)
+        {
+            int i = mList.BinarySearch(item, comparer);
+            if (i < 0)
+                return -1;
+            while (i > 0 && comparer.Compare(item, mList[i - 1]) == 0)
+                i--;
+            for (; i < mList.Count && comparer.Compare(item, mList[i]) == 0; i++)
+            {
+                if (System.Collections.Generic.EqualityComparer<T>.Default.Equals(item, mList[i]))
+                    return i;
+            }
+            return -1;
         }
 
         public void Clear()

@@ -698,14 +698,10 @@ namespace Grand
             // sqrt(4) calls Math.Sqrt and max(1, 2) calls Math.Max. Exp is searched only when Math
             // has no match, which is how three-argument max and min are reached. Invoke passes no
             // instance, and the result must be a double.
-            Type[] Params = null;
-            if (values.Count > 0)
+            Type[] Params = new Type[values.Count];
+            for (int i = 0; i < values.Count; i++)
             {
-                Params = new Type[values.Count];
-                for (int i = 0; i < values.Count; i++)
-                {
-                    Params[i] = typeof(double);
-                }
+                Params[i] = typeof(double);
             }
             //首先在.net类库的Math静态类中找指定参数名称的方法
             System.Reflection.MethodInfo method = typeof(System.Math).GetMethod(name,

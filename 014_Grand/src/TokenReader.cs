@@ -43,7 +43,7 @@ namespace Grand
             return true;
         }
         private bool IsNumber(char ch) { return ('0' <= ch && ch <= '9'); }
-        private bool IsLetter(char ch) { return ('a' <= ch && ch <= 'z' || 'A' <= ch && ch <= 'Z' || ch == '_'); }
+        private bool IsLetter(char ch) { return char.IsLetter(ch) || ch == '_'; }
         public void Adopt() { m_fast = new Token(CodeType.NO, null); }
         public Token ReadNextToken()
         {
@@ -118,7 +118,7 @@ namespace Grand
                 (this.IsNumber(ch)
                     ? CodeType.Number
                     : (this.IsLetter(ch)
-                        ? CodeType.Name
+                        ? CodeType.Letter
                         : CodeType.NO));
             if (type == CodeType.NO) 
                 return false;

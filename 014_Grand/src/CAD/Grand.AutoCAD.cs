@@ -239,6 +239,7 @@ namespace Grand.CAD
 			object[] para = new object[]{ent, point, gr};
 			bool[] coeval = new bool[]{true, true, false};
 			NewLateBinding.LateCall(cadObj, null, "GetEntity", para, null, null, coeval, true);
+			ent = para[0];
 			int rs = 0;
 			if (coeval[0])
 				rs = 1;

@@ -59,7 +59,7 @@ namespace Grand.控件
                     PropertyInfo p = ps[i];
                     if (p.CanRead && p.CanWrite)
                     {
-                        DisplayNameAttribute p_type = (DisplayNameAttribute)Attribute.GetCustomAttribute(typeof(PropertyInfo), typeof(DisplayNameAttribute));
+                        DisplayNameAttribute p_type = (DisplayNameAttribute)Attribute.GetCustomAttribute(p, typeof(DisplayNameAttribute));
                         if (p_type != null && p_type.DisplayName == "")
                         {
                             // TypeCode values below Boolean are Empty, Object and DBNull.
