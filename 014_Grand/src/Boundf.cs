@@ -332,7 +332,7 @@ namespace Grand
             // A non-positive radius returns null.
             if (Radius <= 0)
                 return null;
-            Vectorf dpt = (pt - Center) / 4;
+            Vectorf dpt = pt - Center;
             float L = dpt.Length();
             if (L < Radius)
                 return null;
@@ -340,7 +340,8 @@ namespace Grand
             {
                 return new Pointf[] { Center + dpt };
             }
-            Circlef c = new Circlef(Center + dpt, L);
+            // Thales: the tangent points lie on the circle over the segment from the centre to pt.
+            Circlef c = new Circlef(Center + dpt / 2, L / 2);
             return Intersections(c);
         }
         /// <summary>

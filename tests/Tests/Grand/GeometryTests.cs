@@ -98,6 +98,12 @@ namespace Tests.Grand
             Assert.Equal(3f, two[0].X, 4);
             Assert.Equal(8f, Math.Abs(two[0].Y - two[1].Y), 4);
 
+            var tg = new Circlef(new Pointf(0, 0), 3).Tangent(new Pointf(5, 0));
+            Assert.Equal(2, tg.Length);
+            Assert.Equal(1.8f, tg[0].X, 4);
+            Assert.Equal(2.4f, Math.Abs(tg[0].Y), 4);
+            Assert.Null(new Circlef(new Pointf(0, 0), 3).Tangent(new Pointf(1, 0)));
+
             var m = new MatrixF { M11 = 0, M12 = -1, M21 = 1, M22 = 0, M31 = 10, M32 = 0 };
             var p = m * new Pointf(1, 0);
             Assert.Equal(10f, p.X, 5);
