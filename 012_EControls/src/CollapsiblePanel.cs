@@ -10,7 +10,7 @@ namespace EControls
     /// inner panel's height is kept at the sum of the section heights plus 6 each, so AutoScroll
     /// shows a scrollbar once the sections exceed the client area.
     /// </summary>
-    public class CollapsiblePanel : System.Windows.Forms.Panel
+    public class CollapsiblePanel : System.Windows.Forms.Panel, System.ComponentModel.ISupportInitialize
     {
 
         private FlowLayoutPanel FPanel;
@@ -28,6 +28,53 @@ namespace EControls
             FPanel.SizeChanged += new EventHandler(FlowLayoutPanelSizeChanged);
             FPanel.AutoSizeMode = AutoSizeMode.GrowAndShrink;
             this.Controls.Add(FPanel);
+            Items = new TermCollection(this);
+        }
+
+        /// <summary>
+        /// The sections, as the form designer fills them.
+        /// </summary>
+        public TermCollection Items { get; private set; }
+
+        public class TermCollection
+        {
+            private CollapsiblePanel owner;
+
+            internal TermCollection(CollapsiblePanel owner)
+            {
+                this.owner = owner;
+            }
+
+            /// <summary>
+            /// Stacks sections made empty by the designer; their controls come later through AddControl.
+            /// </summary>
+            public void AddRange(PanelTerm[] terms)
+            {
+                foreach (PanelTerm term in terms)
+                {
+                    term.FPanel = owner;
+                    owner.FPanel.Controls.Add(term);
+                }
+                owner.FPanel.Width = owner.Width;
+                owner.PanelSizeChanged();
+            }
+
+            /// <summary>
+            /// A section for a plug-in's control, its image before the caption.
+            /// </summary>
+            public void AddItemControl(Control c, string n, bool fold, Image im)
+            {
+                owner.Add(c, im, ContentAlignment.MiddleLeft, TextImageRelation.ImageBeforeText, n, fold);
+            }
+        }
+
+        public void BeginInit()
+        {
+        }
+
+        public void EndInit()
+        {
+            PanelSizeChanged();
         }
 
 

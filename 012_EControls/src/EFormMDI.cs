@@ -508,15 +508,7 @@ namespace EControls
 
         protected override void Dispose(bool disposing)
         {
-            Brush_A.Dispose();
-            Brush_B.Dispose();
-            Brush_C.Dispose();
-            Font12.Dispose();
-            Font9.Dispose();
-            Pen_1.Dispose();
-            Pen_2.Dispose();
-            Pen_3.Dispose();
-            Pen_4.Dispose();
+            // The brushes, fonts and pens are static, shared by every tab host, so they stay.
             if (disposing && (this.components != null))
             {
                 this.components.Dispose();

@@ -10,7 +10,7 @@ namespace EControls
     /// </summary>
     public class PanelTerm : Panel
     {
-        private CollapsiblePanel FPanel;
+        internal CollapsiblePanel FPanel;
 
         private Button button;
 
@@ -74,6 +74,82 @@ namespace EControls
             {
                 this.Height = control.Height + button.Height + 1;
             }
+        }
+
+        /// <summary>
+        /// An empty section as the form designer creates it: its content is a holder that
+        /// AddControl fills, PanelHeight high, open.
+        /// </summary>
+        public PanelTerm()
+        {
+            button = new Button();
+            button.FlatStyle = FlatStyle.Popup;
+            button.Width = this.Width;
+            button.Height = 25;
+            button.MouseClick += new MouseEventHandler(button_Click);
+            control = new Panel();
+            control.Width = this.Width;
+            control.Height = 0;
+            control.Top = button.Bottom + 1;
+            this.Controls.Add(button);
+            this.Controls.Add(control);
+            this.Height = control.Height + button.Height + 1;
+        }
+
+        /// <summary>
+        /// The caption on the header button.
+        /// </summary>
+        public override string Text
+        {
+            get { return button == null ? base.Text : button.Text; }
+            set { if (button == null) base.Text = value; else button.Text = value; }
+        }
+
+        public Font CaptionFont
+        {
+            get { return button.Font; }
+            set { button.Font = value; }
+        }
+
+        public Image ImageA
+        {
+            get { return button.Image; }
+            set { button.Image = value; }
+        }
+
+        public ContentAlignment TextAlign
+        {
+            get { return button.TextAlign; }
+            set { button.TextAlign = value; }
+        }
+
+        /// <summary>
+        /// Height of the content while the section is open.
+        /// </summary>
+        public int PanelHeight
+        {
+            get { return control.Height; }
+            set
+            {
+                control.Height = value;
+                if (isOpen)
+                {
+                    this.Height = control.Height + button.Height + 1;
+                }
+                if (FPanel != null)
+                {
+                    FPanel.PanelSizeChanged();
+                }
+            }
+        }
+
+        /// <summary>
+        /// Puts c into the content, filling it.
+        /// </summary>
+        public void AddControl(Control c)
+        {
+            c.Dock = DockStyle.Fill;
+            control.Controls.Add(c);
         }
 
         protected override void OnSizeChanged(EventArgs e)
