@@ -418,7 +418,7 @@ namespace BasePlate
                     MessageBox.Show(es.Message, "提示");
                 }
             }
-            var sender1 = (XPanel.PushPanelItem)FileCatalog.Parent;
+            var sender1 = (EControls.PanelTerm)FileCatalog.Parent;
         }
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]private void AddPath(string p)
         {

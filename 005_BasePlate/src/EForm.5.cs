@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using XPanel;
 using EasyTools;
 using EControls;
 namespace BasePlate
@@ -19,9 +18,9 @@ namespace BasePlate
             this.components = new System.ComponentModel.Container();
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(EForm));
             this.splitContainer1 = new System.Windows.Forms.SplitContainer();
-            this.pushPanel1 = new XPanel.PushPanel();
-            this.PanelItem目录 = new XPanel.PushPanelItem();
-            this.PanelItem图形属性 = new XPanel.PushPanelItem();
+            this.pushPanel1 = new EControls.CollapsiblePanel();
+            this.PanelItem目录 = new EControls.PanelTerm();
+            this.PanelItem图形属性 = new EControls.PanelTerm();
             this.eFormMDI1 = new EControls.EFormMDI();
             this.statusStrip1 = new System.Windows.Forms.StatusStrip();
             this.toolStripLabel_fold = new System.Windows.Forms.ToolStripStatusLabel();
@@ -284,7 +283,7 @@ namespace BasePlate
             // pushPanel1
             // 
             this.pushPanel1.Dock = System.Windows.Forms.DockStyle.Fill;
-            this.pushPanel1.Items.AddRange(new XPanel.PushPanelItem[] {
+            this.pushPanel1.Items.AddRange(new EControls.PanelTerm[] {
             this.PanelItem目录,
             this.PanelItem图形属性});
             this.pushPanel1.Location = new System.Drawing.Point(0, 0);

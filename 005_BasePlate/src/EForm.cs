@@ -375,9 +375,9 @@ namespace BasePlate
         private RibbonButton Button_print;
         private RibbonTab ribbonTab_jsb;
         private SplitContainer splitContainer1;
-        private XPanel.PushPanel pushPanel1;
-        private XPanel.PushPanelItem PanelItem目录;
-        private XPanel.PushPanelItem PanelItem图形属性;
+        private EControls.CollapsiblePanel pushPanel1;
+        private EControls.PanelTerm PanelItem目录;
+        private EControls.PanelTerm PanelItem图形属性;
         private StatusStrip statusStrip1;
         private RibbonPanel ribbonPanel4;
         private RibbonButton Button_3d;

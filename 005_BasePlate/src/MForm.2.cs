@@ -6,7 +6,7 @@ using System.Runtime.CompilerServices;
 using System.Security.Cryptography;
 using System.Windows.Forms;
 using System;
-using XPanel;
+using EControls;
 using System.Collections.Generic;
 using System.Linq;
 
@@ -522,7 +522,7 @@ namespace BasePlate
                 project.AddDrawingEvent += AddDrawing;
                 System.Windows.Forms.MessageBox.Show(ex.Message, "打开文件异常");
             }
-            XPanel.PushPanelItem panel = (XPanel.PushPanelItem)FileCatalog.Parent;
+            EControls.PanelTerm panel = (EControls.PanelTerm)FileCatalog.Parent;
             System.Action<FileShowForm> close = new System.Action<FileShowForm>(FileShowForm.CloseForm);
 
 

@@ -24,9 +24,9 @@ namespace BasePlate
             this.components = new System.ComponentModel.Container();
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(MForm));
             this.splitContainer1 = new System.Windows.Forms.SplitContainer();
-            this.pushPanel1 = new XPanel.PushPanel();
-            this.PanelItem目录 = new XPanel.PushPanelItem();
-            this.PanelItem图形属性 = new XPanel.PushPanelItem();
+            this.pushPanel1 = new EControls.CollapsiblePanel();
+            this.PanelItem目录 = new EControls.PanelTerm();
+            this.PanelItem图形属性 = new EControls.PanelTerm();
             this.eFormMDI1 = new EControls.EFormMDI();
             this.statusStrip1 = new System.Windows.Forms.StatusStrip();
             this.toolStripLabel_fold = new System.Windows.Forms.ToolStripStatusLabel();
@@ -247,7 +247,7 @@ namespace BasePlate
             // pushPanel1
             // 
             this.pushPanel1.Dock = System.Windows.Forms.DockStyle.Fill;
-            this.pushPanel1.Items.AddRange(new XPanel.PushPanelItem[] {
+            this.pushPanel1.Items.AddRange(new EControls.PanelTerm[] {
             this.PanelItem目录,
             this.PanelItem图形属性});
             this.pushPanel1.Location = new System.Drawing.Point(0, 0);

@@ -15,7 +15,7 @@ using System.Threading;
 
 using System.Windows.Forms;
 
-using XPanel;
+using EControls;
 
 
 
@@ -151,11 +151,11 @@ namespace BasePlate
 
         private SplitContainer splitContainer1;
 
-        private XPanel.PushPanel pushPanel1;
+        private EControls.CollapsiblePanel pushPanel1;
 
-        private XPanel.PushPanelItem PanelItem目录;
+        private EControls.PanelTerm PanelItem目录;
 
-        private XPanel.PushPanelItem PanelItem图形属性;
+        private EControls.PanelTerm PanelItem图形属性;
 
         private StatusStrip statusStrip1;
 

@@ -77,8 +77,8 @@ namespace EControls
         }
 
         /// <summary>
-        /// An empty section as the form designer creates it: its content is a holder that
-        /// AddControl fills, PanelHeight high, open.
+        /// An empty section as the form designer creates it: its content is an empty holder,
+        /// PanelHeight high, that AddControl replaces; it starts open.
         /// </summary>
         public PanelTerm()
         {
@@ -144,12 +144,14 @@ namespace EControls
         }
 
         /// <summary>
-        /// Puts c into the content, filling it.
+        /// Makes c the content in the holder's place, so the section is its parent.
         /// </summary>
         public void AddControl(Control c)
         {
-            c.Dock = DockStyle.Fill;
-            control.Controls.Add(c);
+            c.Bounds = control.Bounds;
+            this.Controls.Remove(control);
+            control = c;
+            this.Controls.Add(c);
         }
 
         protected override void OnSizeChanged(EventArgs e)

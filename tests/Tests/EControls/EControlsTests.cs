@@ -131,7 +131,8 @@ namespace Tests.EControls
 
             var inner = panel.Controls[0];
             Assert.Equal(3, inner.Controls.Count);
-            Assert.Same(catalog, tree.Parent.Parent);
+            Assert.Same(catalog, tree.Parent);
+            Assert.Equal(180, tree.Height);
             Assert.Equal("目录", catalog.Text);
             Assert.Equal(206, catalog.Height);
             Assert.Equal(206 + 6 + 176 + 6 + 25 + 6, inner.Height);
