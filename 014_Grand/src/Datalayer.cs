@@ -81,11 +81,11 @@ namespace Grand
             }
         }
         /// <summary>
-        /// Only the first char counts, so the string must be non-empty.
+        /// Only the first char counts; empty text, like any char outside A-E, gives code 1.
         /// </summary>
         public static implicit operator JB(string v)
         {
-            return new JB(v[0]);
+            return new JB(v.Length > 0 ? v[0] : ' ');
         }
         public static implicit operator JB(char v)
         {
@@ -101,6 +101,14 @@ namespace Grand
         public static implicit operator JB(byte v)
         {
             return new JB(v);
+        }
+        public static explicit operator int(JB v)
+        {
+            return v.V;
+        }
+        public static explicit operator string(JB v)
+        {
+            return v.ToString();
         }
         public override string ToString()
         {
@@ -185,6 +193,19 @@ namespace Grand
         public void Read(IReadObject f)
         {
             this.V = (byte)f.ReadByte();
+        }
+        /// <summary>
+        /// The same byte through an object that implements IWriteObject or IReadObject.
+        /// </summary>
+        public void Write(object f)
+        {
+            Write((IWriteObject)f);
+        }
+        public static JB Read(object f)
+        {
+            JB j = new JB();
+            j.Read((IReadObject)f);
+            return j;
         }
         /// <summary>
         /// Matches one of the four grade letters in either case, the same set Replace converts.

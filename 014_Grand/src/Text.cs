@@ -46,6 +46,24 @@ namespace Grand
         }
 
         /// <summary>
+        /// 数值的Regex文字，如"12"或"12.5"
+        /// </summary>
+        public static readonly string Value = @"\d+(?:\.\d+)?";
+
+        /// <summary>
+        /// 可有可无的空白
+        /// </summary>
+        public static readonly string OptWhiteSpace = @"\s*";
+
+        /// <summary>
+        /// A leading piece of a pattern that may stand or be absent: "(?:" + p + ")?".
+        /// </summary>
+        public static string Boundary(string p)
+        {
+            return "(?:" + p + ")?";
+        }
+
+        /// <summary>
         /// Same rules as GetGroups, but returns the whole Match.
         /// </summary>
         public static Match GetMatch(ref string v, string num, bool del = false)

@@ -109,6 +109,22 @@ namespace Grand
         {
             return v.ToSingle();
         }
+
+        /// <summary>
+        /// string to ZJ, read as a number: "7.5" gives 7.5
+        /// </summary>
+        public static explicit operator ZJ(string v)
+        {
+            return new ZJ((float)Text.Val(v));
+        }
+
+        /// <summary>
+        /// ZJ to string
+        /// </summary>
+        public static explicit operator string(ZJ v)
+        {
+            return v.ToString();
+        }
         #endregion
 
         #region 比较
@@ -270,6 +286,22 @@ namespace Grand
         public void Read(IReadObject f)
         {
             V = (byte)f.ReadByte();
+        }
+        /// <summary>
+        /// Write to an object that implements IWriteObject
+        /// </summary>
+        public void Write(object f)
+        {
+            Write((IWriteObject)f);
+        }
+        /// <summary>
+        /// Read from an object that implements IReadObject
+        /// </summary>
+        public static ZJ Read(object f)
+        {
+            ZJ z = new ZJ();
+            z.Read((IReadObject)f);
+            return z;
         }
         #endregion
 

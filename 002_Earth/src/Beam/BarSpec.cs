@@ -1,6 +1,7 @@
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Earth.Steel;
+using Grand;
 
 namespace Earth.Beam
 {
@@ -8,10 +9,10 @@ namespace Earth.Beam
 	public struct BarSpec
 	{
 		byte			m_jb;	// 钢筋级别
-		Zone			m_zj;	// 钢筋直径
+		ZJ			m_zj;	// 钢筋直径
 		uint			m_jj;	// 钢筋根数
 
-		internal static string ExtractPattern = @"\s*((B?)\s*(\d+)\s*(C|:|-|_)\s*\d+(\.\d+)?)(/\d+)?";
+		internal static string ExtractPattern = @"\s*((B?)\s*(?<jj1>\d+)\s*(?<B>C|:|-|_)\s*(?<zj>\d+(\.\d+)?))(/(?<jj2>\d+))?(@(?<zi>\d+))?";
 
 		public BarSpec(int jb, float zj, int jj1, int jj2, int zi) {
 			zi -= 2;
@@ -24,12 +25,12 @@ namespace Earth.Beam
 			// Low nibble holds Kind, high nibble holds Cover minus 2, clamped so Cover spans
 			// 2..17; e.g. zi 5 stores 3, giving 0x30 in the high nibble.
 			m_jb = (byte)((jb & 0xF) | ((zi & 0xF) << 4));
-			m_zj = (Zone)zj;
+			m_zj = (ZJ)zj;
 			// Count1 takes the low 16 bits, Count2 the high 16 bits.
 			m_jj = (uint)((jj1 & 0xFFFF) | ((jj2 & 0xFFFF) << 16));
 		}
 
-		public BarSpec(Category jb, Zone zj, int jj1, int jj2, int zi) {
+		public BarSpec(JB jb, ZJ zj, int jj1, int jj2, int zi) {
 			zi -= 2;
 			if (zi > 15) {
 				zi = 15;
@@ -49,18 +50,18 @@ namespace Earth.Beam
 				return null;
 			}
 
-			return new BarSpec(	(Category)gs["B"].Value,
-								(Zone)(float)Text.Val(gs[3].Value),
-								(int)Text.Val(gs[5].Value),
-								(int)Text.Val(gs[6].Value),
-								(int)Text.Val(gs[4].Value)
+			return new BarSpec(	(JB)gs["B"].Value,
+								(ZJ)(float)Text.Val(gs["zj"].Value),
+								(int)Text.Val(gs["jj1"].Value),
+								(int)Text.Val(gs["jj2"].Value),
+								(int)Text.Val(gs["zi"].Value)
 								);
 		}
 
-		public Category Kind {
+		public JB Kind {
 			get {
 				int v = (m_jb & 0xF);
-				return (Category)v;
+				return (JB)v;
 			}
 			set {
 				m_jb = (byte)(m_jb & 0xF0);
@@ -69,7 +70,7 @@ namespace Earth.Beam
 			}
 		}
 
-		public Zone Spacing {
+		public ZJ Spacing {
 			get {
 				return m_zj;
 			}
@@ -161,7 +162,7 @@ namespace Earth.Beam
 		}
 
 		/// <summary>
-		/// Field order byte, Zone, uint must match Read.
+		/// Field order byte, ZJ, uint must match Read.
 		/// </summary>
 		public void Write(object f) {
 			// 写入jb
@@ -174,7 +175,7 @@ namespace Earth.Beam
 			BarSpec t = new BarSpec();
 			// The raw byte is taken as stored, without the clamping the constructors apply.
 			t.m_jb = (byte)(((dynamic)f).ReadByte());
-			t.m_zj = Zone.Read(f);
+			t.m_zj = ZJ.Read(f);
 			t.m_jj = (uint)(((dynamic)f).ReadUInt32());
 			return t;
 		}

@@ -1,4 +1,5 @@
 using System.Text.RegularExpressions;
+using Grand;
 
 namespace Earth.Beam
 {

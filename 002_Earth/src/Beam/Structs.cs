@@ -1,5 +1,6 @@
 using System;
 using Earth.Steel;
+using Grand;
 namespace Earth.Beam
 {
     //
@@ -7,11 +8,11 @@ namespace Earth.Beam
     //     多个曲筋
     public struct Marker
     {
-        public Category Kind;
+        public JB Kind;
         //
         // 摘要:
         //     直径
-        public Zone Area;
+        public ZJ Area;
         //
         // 摘要:
         //     弧度
@@ -21,7 +22,7 @@ namespace Earth.Beam
         {
             // The lookbehind lets a match start only at the beginning of the text or right after a
             // comma or semicolon, in half or full width.
-            Marker.ParsePattern = "(?<=[，；;,]|^)" + Text.Boundary(Text.Value + Text.OptWhiteSpace + "[UuＵｕ]") + Text.OptWhiteSpace + "(?i:([ABab][ⅡⅢⅣⅤ]))" + Text.OptWhiteSpace + Text.Value + "(?:[RrＲｒ]" + Text.Value + ")?";
+            Marker.ParsePattern = "(?<=[，；;,]|^)" + Text.Boundary(Text.Value + Text.OptWhiteSpace + "[UuＵｕ]") + Text.OptWhiteSpace + "(?i:(?<type>[ABab][ⅡⅢⅣⅤ]))" + Text.OptWhiteSpace + "(?<dia>" + Text.Value + ")(?:[RrＲｒ](?<arc>" + Text.Value + "))?";
         }
         public static Marker? Extract(ref string v, bool del=false)
         {
@@ -34,8 +35,8 @@ namespace Earth.Beam
             else
             {
                 laJin = default(Marker);
-                laJin.Kind = (Category)groups["type"].Value;
-                laJin.Area = (Zone)groups["dia"].Value;
+                laJin.Kind = (JB)groups["type"].Value;
+                laJin.Area = (ZJ)groups["dia"].Value;
                 laJin.m_jj = (ushort)Text.Val(groups["arc"].Value);
                 return laJin;
             }
@@ -52,13 +53,13 @@ namespace Earth.Beam
 
         public override string ToString()
         {
-            if (Area.isZero)
+            if (Area.IsZero)
                 return "";
             return "U" + (string)Kind + (string)Area + "R" + Count;
         }
         public string RepString()
         {
-            if (Area.isZero)
+            if (Area.IsZero)
                 return "";
             return "U" + Kind.RepString + (string)Area + "R" + Count;
         }
@@ -75,8 +76,8 @@ namespace Earth.Beam
         public static Marker Read(object f)
         {
             Marker laJin = default(Marker);
-            laJin.Kind = Category.Read(f);
-            laJin.Area = Zone.Read(f);
+            laJin.Kind = JB.Read(f);
+            laJin.Area = ZJ.Read(f);
             laJin.m_jj = ((dynamic)f).ReadUInt16();
             return laJin;
         }
@@ -99,9 +100,9 @@ namespace Earth.Beam
         /// <summary>
         /// Z级钢筋直径
         /// </summary>
-        private Zone m_zj;
+        private ZJ m_zj;
 
-        public SlotEntry(ushort sl, Category jb, Zone zj, bool b)
+        public SlotEntry(ushort sl, JB jb, ZJ zj, bool b)
         {
             m_sl = sl;
             // The crack-control flag lives in bit 7 of m_jb, and the kind takes the low 7 bits.
@@ -117,12 +118,12 @@ namespace Earth.Beam
         //
         // 摘要:
         //     钢筋类型
-        public Category Kind { get { return (Category)(m_jb & 0x7f); } set { m_jb = (byte)(m_jb & 0x80); m_jb = (byte)(m_jb | (byte)value); } }
+        public JB Kind { get { return (JB)(m_jb & 0x7f); } set { m_jb = (byte)(m_jb & 0x80); m_jb = (byte)(m_jb | (byte)value); } }
 
         //
         // 摘要:
         //     Z级钢筋直径
-        public Zone Area { get { return m_zj; } set { m_zj = value; } }
+        public ZJ Area { get { return m_zj; } set { m_zj = value; } }
 
         //
         // 摘要:
@@ -148,8 +149,8 @@ namespace Earth.Beam
         public static SlotEntry? Extract(ref string v, bool del=false)
         {
             ushort num = 0;
-            Category jb = (Category)0;
-            Zone zj = (Zone)0;
+            JB jb = (JB)0;
+            ZJ zj = (ZJ)0;
             if (string.IsNullOrEmpty(v))
             {
                 return null;
@@ -158,7 +159,7 @@ namespace Earth.Beam
             {
                 string text;
                 System.Text.RegularExpressions.GroupCollection groups;
-                text = "(?<number>\\d+)gs?{0}(?<type>\\**[rrＲｐppＰR])?{1}(?<dia>\\d+)";
+                text = string.Format("(?<number>\\d+)gs?{0}(?<isB>\\**)(?<type>[rrＲｐppＰR])?{1}(?<dia>\\d+)", Text.OptWhiteSpace, Text.OptWhiteSpace);
                 groups = Text.GetGroups(ref v, text, del);
                 if (groups == null)
                 {
@@ -167,8 +168,8 @@ namespace Earth.Beam
                 else
                 {
                     num = Convert.ToUInt16(groups["number"].Value);
-                    jb = (Category)groups["type"].Value;
-                    zj = (Zone)groups["dia"].Value;
+                    jb = (JB)groups["type"].Value;
+                    zj = (ZJ)groups["dia"].Value;
                     // The flag is set only when both the isB and type groups captured text. A bar
                     // with no type is never flagged.
                     return new SlotEntry(num, jb, zj, groups["isB"].Value != "" & groups["type"].Value != "");
@@ -205,7 +206,7 @@ namespace Earth.Beam
             var cl = new SlotEntry();
             cl.m_sl = ((dynamic)f).ReadUInt16();
             cl.m_jb = ((dynamic)f).ReadByte();
-            cl.m_zj = Zone.Read(f);
+            cl.m_zj = ZJ.Read(f);
             return cl;
         }
     }
@@ -215,17 +216,17 @@ namespace Earth.Beam
     //     预应力钢绞线
     public struct SlotCode
     {
-        public Category Kind;
+        public JB Kind;
         //
         // 摘要:
         //     钢绞线直径
-        public Zone Area;
+        public ZJ Area;
         private ushort m_jj;
         internal static string ParsePattern;
 
         static SlotCode()
         {
-            SlotCode.ParsePattern = "(?<=[，；;,]|^)" + Text.Boundary(Text.Value + Text.OptWhiteSpace + "[UuＵｕ]") + Text.OptWhiteSpace + "(?<isN>[NnＮｎ]?)(?i:(YJ|YL|L))" + Text.OptWhiteSpace + "(?:(?<isJJ>[ARar])" + Text.OptWhiteSpace + "(?<sl>\\d+){0}|(?<sl>\\d+){0}[ARar])" + Text.OptWhiteSpace + "(?i:([ABab][ⅡⅢⅣⅤ]))" + Text.OptWhiteSpace + Text.Value + "(?:[RrＲｒ]" + Text.Value + ")?";
+            SlotCode.ParsePattern = "(?<=[，；;,]|^)" + Text.Boundary(Text.Value + Text.OptWhiteSpace + "[UuＵｕ]") + Text.OptWhiteSpace + "(?<isN>[NnＮｎ]?)(?i:(YJ|YL|L))" + Text.OptWhiteSpace + "(?:(?<isJJ>[ARar])" + Text.OptWhiteSpace + "(?<sl>\\d+)|(?<sl>\\d+)[ARar])" + Text.OptWhiteSpace + "(?i:(?<type>[ABab][ⅡⅢⅣⅤ]))" + Text.OptWhiteSpace + "(?<dia>" + Text.Value + ")(?:[RrＲｒ]" + Text.Value + ")?";
         }
 
         public static SlotCode? Extract(ref string v, bool del=false)
@@ -250,8 +251,8 @@ namespace Earth.Beam
             // | 12 = 0x800C.
             num = (ushort)(num << 14 | num2);
             var yaoJin = new SlotCode();
-            yaoJin.Kind = (Category)groups["type"].Value;
-            yaoJin.Area = (Zone)groups["dia"].Value;
+            yaoJin.Kind = (JB)groups["type"].Value;
+            yaoJin.Area = (ZJ)groups["dia"].Value;
             yaoJin.m_jj = num;
             return yaoJin;
         }
@@ -293,7 +294,7 @@ namespace Earth.Beam
 
         public override string ToString()
         {
-            if (Area.isZero)
+            if (Area.IsZero)
                 return "";
             string text = "YL";
             // When bit 15 is clear, the prefix is "L"; when it is set, the prefix is "YL".
@@ -308,7 +309,7 @@ namespace Earth.Beam
         }
         public string RepString()
         {
-            if (Area.isZero)
+            if (Area.IsZero)
                 return "";
             string text = "YL";
             if (!IsNegative)
@@ -333,8 +334,8 @@ namespace Earth.Beam
         public static SlotCode Read(object f)
         {
             SlotCode yaoJin = default(SlotCode);
-            yaoJin.Kind = Category.Read(f);
-            yaoJin.Area = Zone.Read(f);
+            yaoJin.Kind = JB.Read(f);
+            yaoJin.Area = ZJ.Read(f);
             yaoJin.m_jj = ((dynamic)f).ReadUInt16();
             return yaoJin;
         }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Earth.Arith;
 using Earth.Steel;
+using Grand;
 namespace Earth.Book
 {
 	class TypePoint
@@ -42,17 +43,17 @@ namespace Earth.Book
 		#region	变量
 		struct Point
 		{
-			public Point2D Position;
+			public Point2d Position;
 			public double Weight;
 			public Point(double x, double y, double b) {
-				Position = new Point2D(x, y);
+				Position = new Point2d(x, y);
 				Weight = b;
 			}
-			public Point(Point2D pt, double b) {
+			public Point(Point2d pt, double b) {
 				Position = pt;
 				Weight = b;
 			}
-			public static Point operator -(Point p, Vector2D v) {
+			public static Point operator -(Point p, Vector2d v) {
 				return new Point(p.Position - v, p.Weight);
 			}
 			public Point Mirror() {
@@ -61,7 +62,7 @@ namespace Earth.Book
 		}
 
 		List<Point>			Points;
-		List<LENGTH>		Lengths;
+		List<SLength>		Lengths;
 
 		List<string>		Jtous;
 		List<int>			Jlens;
@@ -70,12 +71,12 @@ namespace Earth.Book
 		#region	函数
 		public MiddleExplain() {
 			Points = new List<Point>(8);
-			Lengths = new List<LENGTH>(8);
+			Lengths = new List<SLength>(8);
 			Jtous = new List<string>(8);
 			Jlens = new List<int>(8);
 		}
 
-		public void AddLength(LENGTH len) {
+		public void AddLength(SLength len) {
 			Lengths.Add(len);
 		}
 
@@ -100,13 +101,13 @@ namespace Earth.Book
 				return;
 			}
 			// 计算最小包容
-			Bound2D bo = new Bound2D(Points[0].Position);
+			Bound2d bo = new Bound2d(Points[0].Position);
 			for(int ci=1;ci<Points.Count;++ci){
 				bo.Add(Points[ci].Position);
 			}
 
 			// Moves the bound's (X1, Y1) corner to the origin.
-			Vector2D vp = new Vector2D(bo.X1, bo.Y1);
+			Vector2d vp = new Vector2d(bo.X1, bo.Y1);
 			for (int ci = 0; ci < Points.Count; ++ci) {
 				Points[ci] = Points[ci] - vp;
 			}
@@ -114,10 +115,10 @@ namespace Earth.Book
 			// 计算最大宽度方向
 			double mn=0,wd=0;
 			double mx=0,l=0;
-			Vector2D v2d=new Vector2D(0,0);
+			Vector2d v2d=new Vector2d(0,0);
 			for(int ci=0;ci<Points.Count-1;++ci){
-				Vector2D dv=(Points[ci+1].Position-Points[ci].Position);
-				vp=dv.GetNormalize();
+				Vector2d dv=(Points[ci+1].Position-Points[ci].Position);
+				vp=dv.Normal();
 
 				// 计算最长宽度
 				mx=0; mn=0;
@@ -136,25 +137,25 @@ namespace Earth.Book
 					v2d=vp;
 				}
 			}
-			v2d=v2d.Reading();
+			v2d=v2d*v2d.Reading();
 			
 			// 计算该方向与X轴正向夹角
-			double a2 = v2d.GetAngle();
+			double a2 = v2d.Angle();
 			if (a2 != 0) {
 				// Rotating by the negative angle lays the widest direction along +X, then the box
 				// is shifted back to the origin.
-				Matrix3D m3d = Matrix3D.Rotation(-a2);
+				Matrax3d m3d = Matrax3d.CreateRotateZ(-a2);
 
 				for (int ci = 0; ci < Points.Count; ++ci) {
-					Point2D p2d = m3d.Transform(Points[ci].Position);
+					Point2d p2d = Points[ci].Position.Transform(m3d);
 					if (ci == 0) {
-						bo = new Bound2D(p2d);
+						bo = new Bound2d(p2d);
 					} else {
 						bo.Add(p2d);
 					}
 					Points[ci] = new Point(p2d, Points[ci].Weight);
 				}
-				vp = new Vector2D(bo.X1, bo.Y1);
+				vp = new Vector2d(bo.X1, bo.Y1);
 				for (int ci = 0; ci < Points.Count; ++ci) {
 					Points[ci] = Points[ci] - vp;
 				}

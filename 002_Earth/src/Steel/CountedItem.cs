@@ -3,17 +3,18 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
+using Grand;
 
 namespace Earth.Steel
 {
     public struct CountedItem
     {
         private ushort m_sl;
-        private Category m_jb;
-        private Zone m_zj;
+        private JB m_jb;
+        private ZJ m_zj;
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        public CountedItem(ushort sl, Category jb, Zone zj)
+        public CountedItem(ushort sl, JB jb, ZJ zj)
         {
             m_sl = sl;
             m_jb = jb;
@@ -24,8 +25,8 @@ namespace Earth.Steel
         public static CountedItem? Extract(ref string v, bool del = false)
         {
             ushort num = 0;
-            Category category = default(Category);
-            Zone zone = default(Zone);
+            JB category = default(JB);
+            ZJ zone = default(ZJ);
             // Null or empty input gives null, and so does text whose start does not match the
             // pattern.
             if (string.IsNullOrEmpty(v))
@@ -44,8 +45,8 @@ namespace Earth.Steel
             // Digits beyond 65535 make Convert.ToUInt16 throw an OverflowException instead of
             // returning null.
             num = Convert.ToUInt16(groups["sl"].Value);
-            category = (Category)groups["jb"].Value;
-            zone = (Zone)groups["zj"].Value;
+            category = (JB)groups["jb"].Value;
+            zone = (ZJ)groups["zj"].Value;
             return new CountedItem(num, category, zone);
         }
 
@@ -72,7 +73,7 @@ namespace Earth.Steel
             }
         }
 
-        public Category FirstPart
+        public JB FirstPart
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
@@ -86,7 +87,7 @@ namespace Earth.Steel
             }
         }
 
-        public Zone SecondPart
+        public ZJ SecondPart
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
@@ -100,12 +101,12 @@ namespace Earth.Steel
             }
         }
 
-        public PartPair Pair
+        public JB_ZJ Pair
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                return new PartPair(m_jb, m_zj);
+                return new JB_ZJ(m_jb, m_zj);
             }
         }
 
@@ -205,8 +206,8 @@ namespace Earth.Steel
             // The fields are read in the order Write writes them: count, then category, then zone.
             // Changing either method means changing the other.
             ushort sl = Conversions.ToUShort(NewLateBinding.LateGet(f, null, "ReadUInt16", new object[0], null, null, null));
-            Category jb = Category.Read(f);
-            Zone zj = Zone.Read(f);
+            JB jb = JB.Read(f);
+            ZJ zj = ZJ.Read(f);
             return new CountedItem(sl, jb, zj);
         }
 
@@ -220,9 +221,9 @@ namespace Earth.Steel
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        public static PartPair[] Explode(string txt)
+        public static JB_ZJ[] Explode(string txt)
         {
-            List<PartPair> list = new List<PartPair>();
+            List<JB_ZJ> list = new List<JB_ZJ>();
             // The loop ends only when Extract returns null, so it relies on del being true to
             // consume each matched entry from txt. For "2HA1WB" the result is (H,A), (H,A), (W,B).
             while (true)
@@ -232,7 +233,7 @@ namespace Earth.Steel
                 {
                     break;
                 }
-                PartPair[] array = Explode(item.Value);
+                JB_ZJ[] array = Explode(item.Value);
                 if (array != null)
                 {
                     list.AddRange(array);
@@ -242,17 +243,17 @@ namespace Earth.Steel
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        public static PartPair[] Explode(IList<CountedItem> vs)
+        public static JB_ZJ[] Explode(IList<CountedItem> vs)
         {
             // Gives null for a null or empty list, and also when every item has a zero count.
             if (vs == null || vs.Count == 0)
             {
                 return null;
             }
-            List<PartPair> list = new List<PartPair>();
+            List<JB_ZJ> list = new List<JB_ZJ>();
             for (int i = 0; i < vs.Count; i++)
             {
-                PartPair[] array = Explode(vs[i]);
+                JB_ZJ[] array = Explode(vs[i]);
                 if (array != null)
                 {
                     list.AddRange(array);
@@ -262,7 +263,7 @@ namespace Earth.Steel
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        public static PartPair[] Explode(CountedItem vs)
+        public static JB_ZJ[] Explode(CountedItem vs)
         {
             // Gives null rather than an empty array when the count is zero, so the other Explode
             // overloads can skip such items. Otherwise there is one copy of the same pair per
@@ -271,7 +272,7 @@ namespace Earth.Steel
             {
                 return null;
             }
-            PartPair[] array = new PartPair[vs.Count];
+            JB_ZJ[] array = new JB_ZJ[vs.Count];
             for (int i = 0; i < vs.Count; i++)
             {
                 array[i] = vs.Pair;

@@ -1,6 +1,6 @@
 namespace Earth.COM.CAD
 {
-    using App.Native.Memory;
+    using Grand;
     using Earth.Arith;
     using Microsoft.VisualBasic;
     using Microsoft.VisualBasic.CompilerServices;
@@ -435,7 +435,7 @@ namespace Earth.COM.CAD
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public Point2D[] DimPoint()
+        public Point2d[] DimPoint()
         {
             // Builds one command string around this entity's handle. The pieces are concatenated
             // in order, so their order is what the CAD program receives.
@@ -465,12 +465,12 @@ namespace Earth.COM.CAD
             {
                 return null;
             }
-            Point2D[] points = new Point2D[3];
+            Point2d[] points = new Point2d[3];
             // Conversion.Val reads the leading number of each field and gives 0 for a field that
             // does not start with one.
-            points[0] = new Point2D(Conversion.Val(parts[0]), Conversion.Val(parts[1]));
-            points[1] = new Point2D(Conversion.Val(parts[2]), Conversion.Val(parts[3]));
-            points[2] = new Point2D(Conversion.Val(parts[4]), Conversion.Val(parts[5]));
+            points[0] = new Point2d(Conversion.Val(parts[0]), Conversion.Val(parts[1]));
+            points[1] = new Point2d(Conversion.Val(parts[2]), Conversion.Val(parts[3]));
+            points[2] = new Point2d(Conversion.Val(parts[4]), Conversion.Val(parts[5]));
             return points;
         }
 
@@ -549,7 +549,7 @@ namespace Earth.COM.CAD
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public Point2D GetWidth(int index)
+        public Point2d GetWidth(int index)
         {
             double num = 0.0;
             double num2 = 0.0;
@@ -568,8 +568,8 @@ namespace Earth.COM.CAD
             {
                 num2 = (double) RuntimeHelpers.GetObjectValue(pArgs[2]);
             }
-            // The returned Point2D carries the two widths at the index, not a position.
-            return new Point2D(num, num2);
+            // The returned Point2d carries the two widths at the index, not a position.
+            return new Point2d(num, num2);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

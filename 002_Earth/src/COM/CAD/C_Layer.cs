@@ -1,6 +1,5 @@
 namespace Earth.COM.CAD
 {
-    using App.Native.Memory;
     using Microsoft.VisualBasic.CompilerServices;
     using Lorvinia;
     using System.Runtime.CompilerServices;
