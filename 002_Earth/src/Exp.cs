@@ -175,7 +175,7 @@ namespace Earth
 					{
 						name = str.ToString();
 						var val = Find(name, variable, Ignore);
-						if (val == null || IsNumericType(ch))
+						if (val == null || IsNumericType(val))
 						{
 							err = "在表达式查找 '" + name + "' 时出错!";
 							return 0;
@@ -348,11 +348,13 @@ namespace Earth
 			while (k < txt.Length)
 			{
 				char ch = txt[k];
-				if (ch == '-' || ch == '+' || ch == '*' || ch == '/')
+				if (ch == '-' || ch == '+' || ch == '*' || ch == '/' || ch == '^')
 				{
 					if (braces1)
 					{
-						Eval_1(values, opers);
+						// '^' binds tighter than a pending * or /, and nests to the right.
+						if (ch != '^')
+							Eval_1(values, opers);
 						if (ch == '-')
 						{
 							// Subtraction is stored as adding -1 times the next operand, so the
@@ -518,9 +520,9 @@ namespace Earth
 
 		static void Eval_1(List<double> values, List<char> opers)
 		{
-			// Folds a pending * or / as soon as the next + - * / arrives, so these bind tighter
-			// than + and -: in "8/2/2", 8/2 becomes 4 before the last /.
-			if (opers[opers.Count - 1] == '*' || opers[opers.Count - 1] == '/')
+			// Folds the pending ^, * and / as soon as the next + - * / arrives, so these bind
+			// tighter than + and -: in "8/2/2", 8/2 becomes 4 before the last /.
+			while (opers[opers.Count - 1] == '*' || opers[opers.Count - 1] == '/' || opers[opers.Count - 1] == '^')
 			{
 				values[values.Count - 2] = Reckon(values[values.Count - 2], values[values.Count - 1], opers[opers.Count - 1]);
 				values.RemoveAt(values.Count - 1);

@@ -236,18 +236,18 @@ get { return (Compare(X1, X2) == 1 || Compare(Y1, Y2) == 1); }
 public static Bound2<T> operator +(Bound2<T> p, Vector2<T> v)
         {
             T x1 = (T)Operators.AddObject(p.X1, v.X);
-            T y1 = (T)Operators.AddObject(p.Y1, v.X);
+            T y1 = (T)Operators.AddObject(p.Y1, v.Y);
             T x2 = (T)Operators.AddObject(p.X2, v.X);
-            T y2 = (T)Operators.AddObject(p.Y2, v.X);
+            T y2 = (T)Operators.AddObject(p.Y2, v.Y);
             return new Bound2<T>(x1, y1, x2, y2);
         }
         [MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
  public static Bound2<T> operator -(Bound2<T> p, Vector2<T> v)
         {
             T x1 = (T)Operators.SubtractObject(p.X1, v.X);
-            T y1 = (T)Operators.SubtractObject(p.Y1, v.X);
+            T y1 = (T)Operators.SubtractObject(p.Y1, v.Y);
             T x2 = (T)Operators.SubtractObject(p.X2, v.X);
-            T y2 = (T)Operators.SubtractObject(p.Y2, v.X);
+            T y2 = (T)Operators.SubtractObject(p.Y2, v.Y);
             return new Bound2<T>(x1, y1, x2, y2);
         }
 

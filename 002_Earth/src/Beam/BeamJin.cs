@@ -12,7 +12,7 @@ namespace Earth.Beam
 
 	public class BeamJin
 	{
-		private static string Text_1 = @"(B|Z)?\s*\d+(\s*(C|:|-|_)\s*\d+(.\d+)?)";
+		private static string Text_1 = @"(B|Z)?\s*\d+(\s*(C|:|-|_)\s*\d+(\.\d+)?)";
 		private static string Text_2 = @"((" + Text_1 + @")+(/\d+)?)(\s*[,，]?\s*)";
 		private static string Text_3 = @"(" + Text_2 + @")+";
 		private static string Text_4 = @"((" + Text_3 + @")+(;|；)?)";

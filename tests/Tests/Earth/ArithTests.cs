@@ -1,0 +1,41 @@
+using System.IO;
+using Earth.Arith;
+using Xunit;
+
+namespace Tests.Earth
+{
+    public class ArithTests
+    {
+        static Point2<double> P(double x, double y) => new Point2<double>(x, y);
+
+        [Fact]
+        public void PolygonAreaAndPointInPolygon()
+        {
+            var square = new Polygon2<double>(new[] { P(0, 0), P(4, 0), P(4, 4), P(0, 4), P(0, 0) });
+            Assert.Equal(4, square.Count);
+            Assert.Equal(16, square.Area());
+            Assert.Equal(-16, new Polygon2<double>(new[] { P(0, 0), P(0, 4), P(4, 4), P(4, 0) }).Area());
+            Assert.Equal(1, square.PointInPolygon(P(2, 2)));
+            Assert.Equal(0, square.PointInPolygon(P(5, 2)));
+            Assert.Equal(-1, square.PointInPolygon(P(4, 2)));
+        }
+
+        [Fact]
+        public void BoundMovesByBothParts()
+        {
+            var b = new Bound2<double>(P(0, 0), P(2, 1)) + new Vector2<double>(10, 20);
+            Assert.Equal(new[] { 10.0, 20, 12, 21 }, new[] { b.Left, b.Bottom, b.Right, b.Top });
+            b = b - new Vector2<double>(10, 20);
+            Assert.Equal(new[] { 0.0, 0, 2, 1 }, new[] { b.Left, b.Bottom, b.Right, b.Top });
+        }
+
+        [Fact]
+        public void FileOccupyTellsWhetherAFileOpensForWriting()
+        {
+            var path = Path.GetTempFileName();
+            Assert.False(global::Earth.API.FileOccupy(path));
+            File.Delete(path);
+            Assert.True(global::Earth.API.FileOccupy(path));
+        }
+    }
+}
