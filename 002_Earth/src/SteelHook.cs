@@ -6,12 +6,10 @@ using System.Text;
 using System.Windows.Forms;
 using Snow;
 using System.Runtime.CompilerServices;
-using Snow.Graphis;
 using System.ComponentModel;
-using Snow.Framework;
-using Snow.AutoCAD;
 using Microsoft.VisualBasic;
 using Earth.Steel;
+using Grand;
 namespace Earth
 {
     /// <summary>
@@ -34,7 +32,7 @@ namespace Earth
         private Hpart[] mData = null;
         public int DataType { get { return mDataType; } }
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public LENGTH Length(int t)
+        public SLength Length(int t)
         {
             // A negative index counts from the end, so -1 is the last leg.
             if (t < 0)
@@ -59,7 +57,7 @@ namespace Earth
             int len = 0;
             for (int t = 0; t < Count; t++)
             {
-                zhekou += Zone.Koujian(mData[t].Angle);
+                zhekou += ZJ.Koujian(mData[t].Angle);
                 len += mData[t].Min;
             }
             len += (int)(zhekou*zj);
@@ -329,7 +327,7 @@ namespace Earth
                 {
                     a = -a;
                 }
-                Snow.Matrax3d m = Snow.Matrax3d.CreateRotate(plane, a);
+                Grand.Matrax3d m = Grand.Matrax3d.CreateRotate(plane, a);
                 d = m * d;
                 p = p + d * mData[i].Min;
                 v.Add(p);
@@ -438,11 +436,11 @@ namespace Earth
         [MethodImpl(MethodImplOptions.NoInlining)]
         public bool ReceiveInput(string txt,int t)
         {
-            LENGTH v = (LENGTH)txt;
+            SLength v = (SLength)txt;
 
             // A zero length removes the leg only when it is the last one. A zero on an inner leg
             // falls through to the minimum check and is refused.
-            if (v.isZero&&t==Count-1)
+            if (v.IsZero&&t==Count-1)
             {
                 RemoveAt(-1);
                 return true;
@@ -645,24 +643,24 @@ namespace Earth
     public struct Hpart
     {
         public short Angle;
-        public LENGTH Length;
+        public SLength Length;
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public Hpart(short a, ushort l)
         {
             Angle = a;
-            Length = new LENGTH(l, 0);
+            Length = new SLength(l, 0);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public Hpart(short a, ushort la, ushort lb)
         {
             Angle = a;
-            Length = new LENGTH(la, lb);
+            Length = new SLength(la, lb);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public Hpart(short a, LENGTH v)
+        public Hpart(short a, SLength v)
         {
             Angle = a;
             Length = v;
@@ -698,7 +696,7 @@ namespace Earth
         internal static Hpart Read(SnowFile f)
         {
             short a = f.ReadInt16();
-            LENGTH l = LENGTH.Read(f);
+            SLength l = SLength.Read(f);
             return new Hpart(a, l);
 
         }
