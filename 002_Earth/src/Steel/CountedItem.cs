@@ -225,7 +225,7 @@ namespace Earth.Steel
         {
             List<JB_ZJ> list = new List<JB_ZJ>();
             // The loop ends only when Extract returns null, so it relies on del being true to
-            // consume each matched entry from txt. For "2HA1WB" the result is (H,A), (H,A), (W,B).
+            // consume each matched entry from txt. "2HA1WB" gives three pairs, two for 2HA, one for 1WB.
             while (true)
             {
                 CountedItem? item = Extract(ref txt, true);
