@@ -21,23 +21,23 @@ namespace Publics
             int zs = 0; //合计
             string[] Wtbjc = { "", "", "", "", "" };
 
-            Method.Write(":选择已经构建完成的平面钢筋图边界：");
-            ssget = Js.CallSS("", "");
-            n = ssget.Length;
+            PromptMessage(":选择已经构建完成的平面钢筋图边界：");
+            ssget = (SelectionSet)LookupValue("", "");
+            n = ssget.Count;
             // At most five entities are read. Slots 3 and 4 set here are overwritten by the totals
             // below, so only slots 0 to 2 keep selection text.
             for (i = 0; i < Math.Min(n, Wtbjc.Length); i++)
             {
                 stemp = "";
-                if (ssget[i].EntityName != "")
+                if (ssget[i].ObjectName != "")
                 {
                     currentEntity = ssget[i];
-                    stemp = currentEntity.GetData().Trim();
+                    stemp = currentEntity.TextString.Trim();
                 }
                 else
                 {
                     ent1 = ssget[i];
-                    arrayTemp = ent1.GetData().Split(';');
+                    arrayTemp = ent1.TextString.Split(';');
                     // Entities without a name give the last ';' segment of their data, untrimmed.
                     stemp = arrayTemp[arrayTemp.Length - 1];
                 }
@@ -51,10 +51,10 @@ namespace Publics
                 Wtbjc[i] = stemp;
             }
 
-            Method.Write("");
-            ssget = Js.CallSS("", "");
+            PromptMessage("");
+            ssget = (SelectionSet)LookupValue("", "");
             zs = 0;
-            for (i = 0; i < ssget.Length; i++)
+            for (i = 0; i < ssget.Count; i++)
             {
                 // Each value is rounded before it is added, so the total can differ from rounding
                 // the sum. An empty selection gives "0".
@@ -62,10 +62,10 @@ namespace Publics
             }
             Wtbjc[3] = zs.ToString();
 
-            Method.Write("");
-            ssget = Js.CallSS("", "");
+            PromptMessage("");
+            ssget = (SelectionSet)LookupValue("", "");
             zs = 0;
-            for (i = 0; i < ssget.Length; i++)
+            for (i = 0; i < ssget.Count; i++)
             {
                 zs += (int)RoundValue(ReadEntityValue(ssget[i]));
             }
@@ -88,23 +88,23 @@ namespace Publics
             Entity ent1 = null;
             string[] arrayTemp = null;
 
-            Method.Write(":选择已经构建完成的桩承台边界：");
-            ssget = Js.CallSS("", "");
-            n = ssget.Length;
+            PromptMessage(":选择已经构建完成的桩承台边界：");
+            ssget = (SelectionSet)LookupValue("", "");
+            n = ssget.Count;
             // Slots 0 to 5 come from this selection, and the totals fill slots 6 to 8, so they
             // never overlap.
             for (i = 0; i < Math.Min(n, 6); i++)
             {
                 stemp = "";
-                if (ssget[i].EntityName != "")
+                if (ssget[i].ObjectName != "")
                 {
                     currentEntity = ssget[i];
-                    stemp = currentEntity.GetData().Trim();
+                    stemp = currentEntity.TextString.Trim();
                 }
                 else
                 {
                     ent1 = ssget[i];
-                    arrayTemp = ent1.GetData().Split(';');
+                    arrayTemp = ent1.TextString.Split(';');
                     stemp = arrayTemp[arrayTemp.Length - 1];
                 }
                 if (i > 0)
@@ -115,28 +115,28 @@ namespace Publics
                 Wtbjc[i] = stemp;
             }
 
-            Method.Write("");
-            ssget = Js.CallSS("", "");
+            PromptMessage("");
+            ssget = (SelectionSet)LookupValue("", "");
             zs = 0;
-            for (i = 0; i < ssget.Length; i++)
+            for (i = 0; i < ssget.Count; i++)
             {
                 zs += (int)RoundValue(ReadEntityValue(ssget[i]));
             }
             Wtbjc[6] = zs.ToString();
 
-            Method.Write("");
-            ssget = Js.CallSS("", "");
+            PromptMessage("");
+            ssget = (SelectionSet)LookupValue("", "");
             zs = 0;
-            for (i = 0; i < ssget.Length; i++)
+            for (i = 0; i < ssget.Count; i++)
             {
                 zs += (int)RoundValue(ReadEntityValue(ssget[i]));
             }
             Wtbjc[7] = zs.ToString();
 
-            Method.Write("");
-            ssget = Js.CallSS("", "");
+            PromptMessage("");
+            ssget = (SelectionSet)LookupValue("", "");
             zs = 0;
-            for (i = 0; i < ssget.Length; i++)
+            for (i = 0; i < ssget.Count; i++)
             {
                 zs += (int)RoundValue(ReadEntityValue(ssget[i]));
             }
@@ -192,14 +192,14 @@ namespace Publics
         public ArrayList PickReinforcingBarsData(int color)//获取钢筋信息(钢筋数量，钢筋布置方式)
         {
             ArrayList tData = new ArrayList();//钢筋数据
-            Method.Write("");
-            var p = Js.CallSS(">选择钢筋边界", ""); //选择钢筋外包边界
-            for (int n = 0; n < p.Length; n++)
+            PromptMessage("");
+            var p = (SelectionSet)LookupValue(">选择钢筋边界", ""); //选择钢筋外包边界
+            for (int n = 0; n < p.Count; n++)
             {
                 polyLineEntity = p[n];
                 // The data must hold at least six string entries, or the indexing or casts below
                 // throw.
-                List<object> oList = polyLineEntity.GetDataEx("XIAN_WZSZT");//原位配筋信息(钢筋数量，钢筋布置方式)
+                List<object> oList = polyLineEntity.GetXData("XIAN_WZSZT");//原位配筋信息(钢筋数量，钢筋布置方式)
                 string[] pplcs = new string[6];//[0]"钢筋类型";[1]"钢筋基本属性";[2]"钢筋基本属性";[3]"钢筋数量";[4]"钢筋布置描述";[5]"标准规范及特殊要求"
                 pplcs[0] = (string)oList[0];
                 pplcs[1] = (string)oList[1];

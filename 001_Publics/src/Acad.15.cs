@@ -1,4 +1,3 @@
-using Earth;
 using ToCAD;
 
 using System.Windows.Forms;

@@ -7,7 +7,6 @@ using System.Text.RegularExpressions;
 using ToCAD;
 using System.Net.Sockets;
 using System.Management;
-using Earth;
 using System.Web.Script.Serialization;
 using System.Xml.XPath;
 

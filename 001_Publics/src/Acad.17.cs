@@ -1,4 +1,3 @@
-using Earth;
 using System;
 using System.Linq;
 using System.Data;

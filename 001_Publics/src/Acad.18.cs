@@ -7,7 +7,6 @@ using System.Xml.Serialization;
 using ToCAD;
 using System.Management;
 using System.Speech.Synthesis;
-using System.Speech.Recognition;
 using System.Runtime.CompilerServices;
 
 namespace Publics

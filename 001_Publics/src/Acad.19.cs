@@ -41,7 +41,7 @@ namespace Publics
             int NN = SS.Count;
             for (int tr = 0; tr < NN; tr++)
             {
-                currentEntity = (Entity)SS.Item(tr);
+                currentEntity = (Entity)SS[tr];
                 razmer = currentEntity.TextString.Trim();
                 // The first marker is tested first, so a text holding both markers counts only as
                 // a value label.
@@ -165,17 +165,17 @@ namespace Publics
                 picking = 0;
                 for (j = 0; j < SS.Count; j++)
                 {
-                    if (AreStringsEqual(GetObjectName(SS.Item(j)), LookupStrings.ResourceStrings.pADXAEF8bD(15944)))
+                    if (AreStringsEqual(GetObjectName(SS[j]), LookupStrings.ResourceStrings.pADXAEF8bD(15944)))
                     {
-                        currentEntity = (Entity)SS.Item(j);
+                        currentEntity = (Entity)SS[j];
                         rat = currentEntity.TextString.Trim();
                         // The texts are joined with nothing between them before their numbers are
                         // summed.
                         rablati += ComposeFileName(rat, GlobalSetup.LevelOneMark, GlobalSetup.LevelTwoMark, GlobalSetup.LevelThreeMark, GlobalSetup.LevelFourMark);
                     }
-                    else if (AreStringsEqual(GetObjectName(SS.Item(j)), LookupStrings.ResourceStrings.pADXAEF8bD(15964)))
+                    else if (AreStringsEqual(GetObjectName(SS[j]), LookupStrings.ResourceStrings.pADXAEF8bD(15964)))
                     {
-                        shape = (Entity)SS.Item(j);
+                        shape = (Entity)SS[j];
                         // Only shapes with an area strictly between 500 and 3000 are counted.
                         // Shapes of exactly 500 or 3000 are left out.
                         if (GetArea(shape) < 3000d && GetArea(shape) > 500d)

@@ -18,7 +18,7 @@ namespace Publics
         public string[] GetLayerName(string entity, string original)
         {
             string[] filter = null;
-            SelectionSet ss = ssget(entity);
+            SelectionSet ss = (SelectionSet)LookupValue(entity, "");
             int ssLen;
             if (ss != null) ssLen = ss.Count;
             else return filter;
@@ -47,7 +47,7 @@ namespace Publics
         public string[] GetLayerName()
         {
             string[] filter = null;
-            SelectionSet ss = ssget();
+            SelectionSet ss = CreateSelectionSet();
             int ssLen = ss.Count;
             if (ssLen <= 0) return filter;
             HashSet<string> arr = new HashSet<string>();
@@ -69,7 +69,7 @@ namespace Publics
             string str;
             try
             {
-                currentEntity = VBA.EntSel(info);
+                currentEntity = (Entity)GetEntityByName(info);
                 // A negative colour, including the default -1, leaves the entity's colour
                 // unchanged.
                 bool flag = sqhwzys < 0;                
@@ -100,7 +100,7 @@ namespace Publics
         [MethodImpl(MethodImplOptions.NoInlining)]
         public string[] PickText(int color)
         {
-            SelectionSet ss = (SelectionSet)ssget(DLL.Exam.Properties.homeCustomization.QJXZYXZFXST, "");
+            SelectionSet ss = (SelectionSet)LookupValue(DLL.Exam.Properties.homeCustomization.QJXZYXZFXST, "");
             TryPlay(homeCustomization.TZJDDWSSB);
             int ssLen = ss.Count;
             string[] filter = new string[ssLen];
@@ -189,7 +189,7 @@ namespace Publics
         [MethodImpl(MethodImplOptions.NoInlining)]
         public double[] ClickSelectPoint(string info)
         {
-            double[] coordinate = (double[])getpoint(info, new double[] { -1, -1, 0 });
+            double[] coordinate = (double[])GetPointFromString(info);
             TryPlay(DLL.Exam.Properties.homeCustomization.JDQXDYDDJ);
             return coordinate;
         }
@@ -202,7 +202,7 @@ namespace Publics
         [MethodImpl(MethodImplOptions.NoInlining)]
         public double[] ClickSelectPoint(double[] pt,string info)
         {
-            double[] coordinate = (double[])getpoint(pt, info);
+            double[] coordinate = (double[])GetPointWithPrompt(pt, info);
             TryPlay(homeCustomization.QXDYDDJ);
             // The second message is played only when a point came back.
             if (coordinate != null)
@@ -225,20 +225,20 @@ namespace Publics
             double[] zbzb;
             double x;
             double y;
-            coordinate = (double[])getpoint(info, new double[] { -1, -1, 0 });
+            coordinate = (double[])GetPointFromString(info);
             TryPlay(homeCustomization.QXDYDDJ);
             // The second pick uses the first point as its base.
-            zbzb = (double[])getpoint(coordinate, "");
+            zbzb = (double[])GetPointWithPrompt(coordinate, "");
             TryPlay(homeCustomization.QXDYDDJ);
             // Only absolute X and Y spans are used; Z is ignored.
-            x = VBA.abs(coordinate[0] - zbzb[0]);
-            y = VBA.abs(coordinate[1] - zbzb[1]);
+            x = AbsoluteValue(coordinate[0] - zbzb[0]);
+            y = AbsoluteValue(coordinate[1] - zbzb[1]);
             if (fzjb)
             {
                 // The 0.05 is added under the root before the int cast truncates, so for spans 3
                 // and 4 this is (int)sqrt(25.05) = (int)5.005 = 5; it nudges the result far less
                 // than 0.05.
-                pzjzn = (int)VBA.sqrt(x * x + (y * y) + 0.05);
+                pzjzn = (int)SquareRoot(x * x + (y * y) + 0.05);
             }
             else
             {
@@ -264,16 +264,16 @@ namespace Publics
             double y;
             // Layout: [0] length, [1] angle, [2] and [3] the X and Y of the first picked point.
             cdkj = new double[4];
-            coordinate = (double[])getpoint(info, new double[] { -1, -1, 0 });
+            coordinate = (double[])GetPointFromString(info);
             TryPlay(homeCustomization.QXDYDDJ);
-            zbzb = (double[])getpoint(coordinate, "");
+            zbzb = (double[])GetPointWithPrompt(coordinate, "");
             TryPlay(homeCustomization.QXDYDDJ);
-            x = VBA.abs(coordinate[0] - zbzb[0]);
-            y = VBA.abs(coordinate[1] - zbzb[1]);
+            x = AbsoluteValue(coordinate[0] - zbzb[0]);
+            y = AbsoluteValue(coordinate[1] - zbzb[1]);
             if (fzjb)
             {  
-                cdkj[0] = VBA.sqrt(x * x + (y * y));
-                cdkj[1] = distangle(coordinate, zbzb);
+                cdkj[0] = SquareRoot(x * x + (y * y));
+                cdkj[1] = AngleBetweenVectors(coordinate, zbzb);
             }
             else
             {

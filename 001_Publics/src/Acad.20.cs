@@ -13,23 +13,23 @@ namespace Publics
 		public DataTable GetCoordinateTable()
 		{
 			DataTable dataTable = new DataTable();
-			this.AddColumn(this.GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16038), typeof(string));
-			this.AddColumn(this.GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16052), typeof(string));
-			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16066), "");
-			int num = this.GetSelectionCount(selectionSet);
+			AddColumn(GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16038), typeof(string));
+			AddColumn(GetTableColumns(dataTable), ResourceStrings.pADXAEF8bD(16052), typeof(string));
+			SelectionSet selectionSet = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16066), "");
+			int num = GetSelectionCount(selectionSet);
 			for (int num3 = 0; num3 < num; num3++)
 			{
-				Entity entity = (Entity)this.GetSelectionItem(selectionSet, num3);
+				Entity entity = (Entity)GetSelectionItem(selectionSet, num3);
 				// Only entities whose area is strictly between 500 and 3000 get a row; all others
 				// are skipped.
-				if (!(this.GetArea(entity) < 3000.0) || !(this.GetArea(entity) > 500.0))
+				if (!(GetArea(entity) < 3000.0) || !(GetArea(entity) > 500.0))
 				{
 					continue;
 				}
-				DataRow dataRow = (DataRow)this.NewTableRow(dataTable);
-				this.SetRowValueAt(dataRow, 0, ((double[])this.GetCoordinate(entity, 0))[0]);
-				this.SetRowValueAt(dataRow, 1, ((double[])this.GetCoordinate(entity, 0))[1]);
-				this.AddRow(this.GetTableRows(dataTable), dataRow);
+				DataRow dataRow = (DataRow)NewTableRow(dataTable);
+				SetRowValueAt(dataRow, 0, ((double[])GetCoordinate(entity, 0))[0]);
+				SetRowValueAt(dataRow, 1, ((double[])GetCoordinate(entity, 0))[1]);
+				AddRow(GetTableRows(dataTable), dataRow);
 			}
 			return dataTable;
 		}
@@ -37,56 +37,56 @@ namespace Publics
 		public ArrayList GetHeightTexts()
 		{
 			ArrayList arrayList = new ArrayList();
-			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16230), "");
-			int num = this.GetSelectionCount(selectionSet);
+			SelectionSet selectionSet = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16230), "");
+			int num = GetSelectionCount(selectionSet);
 			// An empty selection returns an empty list without the prompt.
 			if (num <= 0)
 			{
 				return arrayList;
 			}
-			this.TryPlay(ResourceStrings.pADXAEF8bD(16242));
+			TryPlay(ResourceStrings.pADXAEF8bD(16242));
 			List<int> list = new List<int>();
 			List<string> list2 = new List<string>();
 			for (int num3 = 0; num3 < num; num3++)
 			{
-				this.currentEntity = (Entity)this.GetSelectionItem(selectionSet, num3);
-				double value2 = this.RoundValue(this.GetEntityHeight(this.currentEntity), 2);
+				this.currentEntity = (Entity)GetSelectionItem(selectionSet, num3);
+				double value2 = RoundValue(GetEntityHeight(this.currentEntity), 2);
 				string value = value2.ToString(ResourceStrings.pADXAEF8bD(16254));
 				// Only the last two characters of the formatted, rounded height are parsed.
-				list.Add(this.ParseInt2(this.GetRightText(value, 2)));
-				list2.Add((string)this.GetTextString(this.currentEntity));
+				list.Add(ParseInt2(GetRightText(value, 2)));
+				list2.Add((string)GetTextString(this.currentEntity));
 			}
 			// Item 0 holds the parsed numbers and item 1 the texts, in the same selection order.
-			this.AddToList(arrayList, list);
-			this.AddToList(arrayList, list2);
+			AddToList(arrayList, list);
+			AddToList(arrayList, list2);
 			return arrayList;
 		}
 
 		public void MB_PickPillarData(ref string zhuhao, ref float Bcc, ref float Hcc, int color)
 		{
-			this.TryPlay(ResourceStrings.pADXAEF8bD(16266));
-			SelectionSet entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16284), "");
-			int num3 = this.GetSelectionCount(entity);
+			TryPlay(ResourceStrings.pADXAEF8bD(16266));
+			SelectionSet entity = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16284), "");
+			int num3 = GetSelectionCount(entity);
 			for (int num = 0; num < num3; num++)
 			{
 				string s = "";
-				this.currentEntity = (Entity)this.GetSelectionItem(entity, num);
-				s = (string)this.TrimString(this.GetTextString(this.currentEntity));
+				this.currentEntity = (Entity)GetSelectionItem(entity, num);
+				s = (string)TrimString(GetTextString(this.currentEntity));
 				string pattern2 = ResourceStrings.pADXAEF8bD(16296);
-				if (this.RegexIsMatch(s, pattern2))
+				if (RegexIsMatch(s, pattern2))
 				{
-					Match match = (Match)this.RegexMatch(s, pattern2);
+					Match match = (Match)RegexMatch(s, pattern2);
 					// A later matching text overwrites an earlier one.
-					zhuhao = (string)this.GetCaptureValue(match);
-					this.SetEntityColor(this.currentEntity, color);
+					zhuhao = (string)GetCaptureValue(match);
+					SetEntityColor(this.currentEntity, color);
 				}
 				string pattern = ResourceStrings.pADXAEF8bD(16322);
-				if (this.RegexIsMatch(s, pattern))
+				if (RegexIsMatch(s, pattern))
 				{
-					Match match = (Match)this.RegexMatch(s, pattern);
-					Bcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16388))));
-					Hcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16394))));
-					this.SetEntityColor(this.currentEntity, color);
+					Match match = (Match)RegexMatch(s, pattern);
+					Bcc = ParseInt2(GetCaptureValue(GetGroupByName(GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16388))));
+					Hcc = ParseInt2(GetCaptureValue(GetGroupByName(GetMatchGroups(match), ResourceStrings.pADXAEF8bD(16394))));
+					SetEntityColor(this.currentEntity, color);
 				}
 			}
 			// Both sizes were found in the texts, so no extra picks are asked for.
@@ -94,63 +94,63 @@ namespace Publics
 			{
 				return;
 			}
-			this.TryPlay(ResourceStrings.pADXAEF8bD(16400));
-			entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16416), "");
-			for (int num = 0; num < this.GetSelectionCount(entity); num++)
+			TryPlay(ResourceStrings.pADXAEF8bD(16400));
+			entity = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16416), "");
+			for (int num = 0; num < GetSelectionCount(entity); num++)
 			{
 				// The sum starts from the current Bcc, so a width matched above is added to.
-				Bcc = Bcc + (int)this.RoundValue(this.ReadEntityValue((Entity)this.GetSelectionItem(entity, num)));
+				Bcc = Bcc + (int)RoundValue(this.ReadEntityValue((Entity)GetSelectionItem(entity, num)));
 			}
-			this.TryPlay(ResourceStrings.pADXAEF8bD(16460));
-			entity = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16476), "");
-			for (int num = 0; num < this.GetSelectionCount(entity); num++)
+			TryPlay(ResourceStrings.pADXAEF8bD(16460));
+			entity = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16476), "");
+			for (int num = 0; num < GetSelectionCount(entity); num++)
 			{
-				Hcc = Hcc + (int)this.RoundValue(this.ReadEntityValue((Entity)this.GetSelectionItem(entity, num)));
+				Hcc = Hcc + (int)RoundValue(this.ReadEntityValue((Entity)GetSelectionItem(entity, num)));
 			}
 		}
 
 		public double MB_DrawPolyLine_GetArea(double[] pt, float lineW)
 		{
 			double value;
-			this.polyLineEntity = (Entity)this.AddPolyline(pt);
-			this.SetConstantWidth(this.polyLineEntity, lineW);
+			this.polyLineEntity = (Entity)AddPolyline(pt);
+			SetConstantWidth(this.polyLineEntity, lineW);
 			// For example, an area of 2,500,000 gives 2.5.
-			value = this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0, 3);
+			value = RoundValue(GetArea(this.polyLineEntity) / 1000000.0, 3);
 			return value;
 		}
 
 		public double[] MB_DrawPolyLine_GetAreaLength(double[] pt, float lineW)
 		{
 			double[] array = new double[2];
-			this.polyLineEntity = (Entity)this.AddPolyline(pt);
-			array[0] = this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0, 3);
-			array[1] = this.RoundValue(this.GetLength2(this.polyLineEntity) / 1000.0, 3);
-			this.SetConstantWidth(this.polyLineEntity, lineW);
+			this.polyLineEntity = (Entity)AddPolyline(pt);
+			array[0] = RoundValue(GetArea(this.polyLineEntity) / 1000000.0, 3);
+			array[1] = RoundValue(GetLength2(this.polyLineEntity) / 1000.0, 3);
+			SetConstantWidth(this.polyLineEntity, lineW);
 			return array;
 		}
 
 		public string[] MB_GetPolyLine_GetAreaLength(float bl, float lineW, int color, float bzzg)
 		{
 			string[] array = new string[2];
-			this.TryPlay(ResourceStrings.pADXAEF8bD(16520));
-			SelectionSet selectionSet = (SelectionSet)this.LookupValue(ResourceStrings.pADXAEF8bD(16534), "");
-			if (this.GetSelectionCount(selectionSet) <= 0)
+			TryPlay(ResourceStrings.pADXAEF8bD(16520));
+			SelectionSet selectionSet = (SelectionSet)LookupValue(ResourceStrings.pADXAEF8bD(16534), "");
+			if (GetSelectionCount(selectionSet) <= 0)
 			{
 				return array;
 			}
-			this.polyLineEntity = (Entity)this.GetSelectionItem(selectionSet, 0);
+			this.polyLineEntity = (Entity)GetSelectionItem(selectionSet, 0);
 			// Area scales with the square of bl. For example, 4,000,000 / 1,000,000 * 2 * 2 = 16.
-			array[0] = (string)this.ToStringValue2(this.RoundValue(this.GetArea(this.polyLineEntity) / 1000000.0 * bl * bl, 3));
-			this.SetConstantWidth(this.polyLineEntity, lineW);
-			this.SetEntityColor(this.GetSelectionItem(selectionSet, 0), color);
+			array[0] = (string)ToStringValue2(RoundValue(GetArea(this.polyLineEntity) / 1000000.0 * bl * bl, 3));
+			SetConstantWidth(this.polyLineEntity, lineW);
+			SetEntityColor(GetSelectionItem(selectionSet, 0), color);
 			List<double> list = this.CreateSegmentLengthTexts(this.polyLineEntity, bl, bzzg);
 			string text = "";
-			for (int num2 = 0; num2 < this.GetDoubleListCount(list); num2++)
+			for (int num2 = 0; num2 < GetDoubleListCount(list); num2++)
 			{
-				text = (string)this.ConcatThree2(text, ResourceStrings.pADXAEF8bD(16558), list[num2]);
+				text = (string)ConcatThree2(text, ResourceStrings.pADXAEF8bD(16558), list[num2]);
 			}
 			// Drops the separator that the first concatenation put in front of the first length.
-			array[1] = (string)this.SubstringFrom(text, 1);
+			array[1] = (string)SubstringFrom(text, 1);
 			return array;
 		}
 

@@ -13,70 +13,70 @@ namespace Publics
             {
                 return;
             }
-            this.TryPlay("");
-            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)this.LookupValue("请框选已标注的钢梁！", "");
-            int num = this.GetSelectionCount(selec);
+            TryPlay("");
+            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)LookupValue("请框选已标注的钢梁！", "");
+            int num = GetSelectionCount(selec);
             int i = 0;
             while (i < num)
             {
                 try
                 {
-                    this.currentEntity = (ToCAD.Entity)this.GetSelectionItem(selec, i);
-                    string text = (string)this.TrimString(this.GetTextString(this.currentEntity));
+                    this.currentEntity = (ToCAD.Entity)GetSelectionItem(selec, i);
+                    string text = (string)TrimString(GetTextString(this.currentEntity));
                     bool fg = false;
                     System.Text.RegularExpressions.Match match;
                     // Labels that match no pattern leave every ref argument with the value the
                     // caller passed in. When several labels match, later ones overwrite sl, ks,
                     // tiao, Bcc and Hcc, so the last matching label wins.
                     string pattern = "(?<gjmc>[A-Z]+)(?<sl>[0-9]+)(([/,(])(?<ks>[0-9]+)([/,)]))+(?<tiao>[0-9]+)";
-                    if (this.RegexIsMatch(text, pattern))
+                    if (RegexIsMatch(text, pattern))
                     {
-                        match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern);
+                        match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern);
                         // gjmc is never reset here, so it accumulates across all selected labels:
                         // this branch appends the capture and the next one prepends it.
-                        gjmc = (string)this.ConcatStrings2(gjmc, this.GetCaptureValue(match));
+                        gjmc = (string)ConcatStrings2(gjmc, GetCaptureValue(match));
                         fg = true;
                     }
                     string pattern2 = "(([A-Z]+)(?<sl>[0-9]+))((?<ks>[0-9]+)(.+))";
-                    if (this.RegexIsMatch(text, pattern2))
+                    if (RegexIsMatch(text, pattern2))
                     {
-                        match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern2);
-                        gjmc = (string)this.ConcatStrings2(this.GetCaptureValue(match), gjmc);
+                        match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern2);
+                        gjmc = (string)ConcatStrings2(GetCaptureValue(match), gjmc);
                         fg = true;
                     }
                     string pattern5 = "(([A-Z]+)(?<sl>[0-9]+))((\\(?)(?<ks>[0-9]+)(\\)?))([\\*]?)(?<tiaoc>\\d+)((\\*((?<Bcc>[.\\d]+))((?<bcc>\\d+ \\([.\\d]+\\))?)((x((?<Hcc>[.\\d]+))?)))?)";
                     // Labels containing "±" are never used for section sizes, even when the size
                     // pattern matches.
-                    if (!this.StringContains(text, "±") && this.RegexIsMatch(text, pattern5))
+                    if (!StringContains(text, "±") && RegexIsMatch(text, pattern5))
                     {
-                        match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern5);
-                        Bcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "Bcc")));
-                        Hcc = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "Hcc")));
+                        match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern5);
+                        Bcc = ParseInt2(GetCaptureValue(GetGroupByName(GetMatchGroups(match), "Bcc")));
+                        Hcc = ParseInt2(GetCaptureValue(GetGroupByName(GetMatchGroups(match), "Hcc")));
                         fg = true;
                     }
                     string pattern3 = "(([A-Z]+)(?<sl>[0-9]+))((\\(?)(?<ks>[0-9]+)(\\)?))";
-                    if (this.RegexIsMatch(text, pattern3))
+                    if (RegexIsMatch(text, pattern3))
                     {
-                        match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern3);
-                        sl = this.ParseInt2(this.GetCaptureValue(this.GetGroupByIndex(this.GetMatchGroups(match), 1)));
+                        match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern3);
+                        sl = ParseInt2(GetCaptureValue(GetGroupByIndex(GetMatchGroups(match), 1)));
                         fg = true;
                     }
                     string pattern7 = "(([A-Z]+)(?<sl>[0-9]+))((?<ks>[0-9]+)(.+))(?<tq>[0-9 a-z A-Z.]+)(\\*([\\d.]+\\*[\\d.]+\\*[\\d.]+))?";
                     // The ks and tiao values come only from labels containing "①~②" that also
                     // match pattern7. They are then read through pattern4.
-                    if (this.StringContains(text, "①~②") && this.RegexIsMatch(text, pattern7))
+                    if (StringContains(text, "①~②") && RegexIsMatch(text, pattern7))
                     {
                         string pattern4 = "(([A-Z]+)(?<sl>[0-9]+))((\\(?)(?<ks>[0-9]+)(\\)?))([\\*]?)((?<tiaoc>[0-9 a-z A-Z.,]+)((\\*([\\d.]+)((\\([\\d.]+\\))?)((x([\\d.]+))?)))?)";
-                        match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern4);
-                        ks = this.ParseInt2(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "ks")));
-                        tiao = (string)this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "tiaoc"));
+                        match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern4);
+                        ks = ParseInt2(GetCaptureValue(GetGroupByName(GetMatchGroups(match), "ks")));
+                        tiao = (string)GetCaptureValue(GetGroupByName(GetMatchGroups(match), "tiaoc"));
                         fg = true;
                     }
                     // Only labels that matched at least one pattern are recoloured, so the colour
                     // shows which labels were read.
                     if (fg)
                     {
-                        this.SetEntityColor(this.currentEntity, color);
+                        SetEntityColor(this.currentEntity, color);
                     }
                 }
                 catch
@@ -92,8 +92,8 @@ namespace Publics
             // Each entry is [prefix with digits, trailing digits, X, Y]. For example, "b200x500"
             // gives "b200" and "500".
             List<string[]> list = new List<string[]>();
-            this.BoFang("请稍后片刻！");
-            ToCAD.SelectionSet selec = this.SelectWithFilter("请选择要处理的梁板墙标注！", "");
+            BoFang("请稍后片刻！");
+            ToCAD.SelectionSet selec = SelectWithFilter("请选择要处理的梁板墙标注！", "");
             int num = 0;
             while (num < selec.Count)
             {
@@ -132,24 +132,24 @@ namespace Publics
             // Stays {0, 0} when no label matches. Otherwise it holds only the last matching label,
             // for example "300x600" gives {300, 600}.
             double[] array = new double[2];
-            this.TryPlay("");
-            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)this.LookupValue("", "");
+            TryPlay("");
+            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)LookupValue("", "");
             int num = 0;
-            while (num < this.GetSelectionCount(selec))
+            while (num < GetSelectionCount(selec))
             {
                 try
                 {
-                    this.currentEntity = (ToCAD.Entity)this.GetSelectionItem(selec, num);
-                    string text = (string)this.TrimString(this.GetTextString(this.currentEntity));
+                    this.currentEntity = (ToCAD.Entity)GetSelectionItem(selec, num);
+                    string text = (string)TrimString(GetTextString(this.currentEntity));
                     string pattern = "(?<bcc>\\d+)[\u00d7xhhx_][\\s]?(?<Hcc>\\d+)";
                     // Texts containing "土" are skipped regardless of the pattern.
-                    bool flag = this.StringContains(text, "土") || !this.RegexIsMatch(text, pattern);
+                    bool flag = StringContains(text, "土") || !RegexIsMatch(text, pattern);
                     if (!flag)
                     {
-                        System.Text.RegularExpressions.Match match = (System.Text.RegularExpressions.Match)this.RegexMatch(text, pattern);
-                        array[0] = this.ParseDouble(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "bcc")));
-                        array[1] = this.ParseDouble(this.GetCaptureValue(this.GetGroupByName(this.GetMatchGroups(match), "Hcc")));
-                        this.SetEntityColor(this.currentEntity, color);
+                        System.Text.RegularExpressions.Match match = (System.Text.RegularExpressions.Match)RegexMatch(text, pattern);
+                        array[0] = ParseDouble(GetCaptureValue(GetGroupByName(GetMatchGroups(match), "bcc")));
+                        array[1] = ParseDouble(GetCaptureValue(GetGroupByName(GetMatchGroups(match), "Hcc")));
+                        SetEntityColor(this.currentEntity, color);
                     }
                 }
                 catch
@@ -167,30 +167,30 @@ namespace Publics
             {
                 return;
             }
-            this.TryPlay("请选择要修改字体大小的标注。");
-            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)this.LookupValue("请选择要修改的标注！", "");
+            TryPlay("请选择要修改字体大小的标注。");
+            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)LookupValue("请选择要修改的标注！", "");
             int i = 0;
-            while (i < this.GetSelectionCount(selec))
+            while (i < GetSelectionCount(selec))
             {
                 try
                 {
                     // Dimension lines get a new text placed at their midpoint. Dimension texts are
                     // resized in place through BuildProfile.
-                    bool flag = this.AreStringsEqual(this.GetObjectName(this.GetSelectionItem(selec, i)), "标注线");
+                    bool flag = AreStringsEqual(GetObjectName(GetSelectionItem(selec, i)), "标注线");
                     if (flag)
                     {
-                        this.PolylineEntity = (ToCAD.Entity)this.GetSelectionItem(selec, i);
+                        this.PolylineEntity = (ToCAD.Entity)GetSelectionItem(selec, i);
                         // The third coordinate is left at 0, so the text is placed at z = 0.
                         double[] array = new double[3];
-                        array[0] = (((double[])this.GetStartPoint(this.PolylineEntity))[0] + ((double[])this.GetEndPoint(this.PolylineEntity))[0]) / 2.0;
-                        array[1] = (((double[])this.GetStartPoint(this.PolylineEntity))[1] + ((double[])this.GetEndPoint(this.PolylineEntity))[1]) / 2.0;
+                        array[0] = (((double[])GetStartPoint(this.PolylineEntity))[0] + ((double[])GetEndPoint(this.PolylineEntity))[0]) / 2.0;
+                        array[1] = (((double[])GetStartPoint(this.PolylineEntity))[1] + ((double[])GetEndPoint(this.PolylineEntity))[1]) / 2.0;
                         // The new text shows the line length rounded to a multiple of 5, at height
                         // bzzg. The polyline itself is left unchanged.
-                        this.currentEntity = (ToCAD.Entity)this.AddText(this.ToStringValue2(this.RoundToMultiple(this.GetLength2(this.PolylineEntity), 5)), array, bzzg);
+                        this.currentEntity = (ToCAD.Entity)AddText(ToStringValue2(this.RoundToMultiple(GetLength2(this.PolylineEntity), 5)), array, bzzg);
                     }
-                    else if (this.AreStringsEqual(this.GetObjectName(this.GetSelectionItem(selec, i)), "标注文本"))
+                    else if (AreStringsEqual(GetObjectName(GetSelectionItem(selec, i)), "标注文本"))
                     {
-                        this.polyLineEntity = (ToCAD.Entity)this.GetSelectionItem(selec, i);
+                        this.polyLineEntity = (ToCAD.Entity)GetSelectionItem(selec, i);
                         this.BuildProfile(this.polyLineEntity, bzzg);
                     }
                 }
@@ -198,7 +198,7 @@ namespace Publics
                 {
                     // A failure is reported for each entity and does not stop the remaining
                     // selection from being processed.
-                    this.ShowMessage2(this.GetExceptionMessage(ex), "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                    ShowMessage2(GetExceptionMessage(ex), "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 }
                 i++;
             }

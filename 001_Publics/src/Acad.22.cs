@@ -1,5 +1,4 @@
 using System.Windows.Forms;
-using System.Speech.Recognition;
 using System.Speech.Synthesis;
 
 using ToCAD;

@@ -1,8 +1,5 @@
 using ToCAD;
-using Earth;
-using Common;
 using System;
-using mConf = Common.Util.Methods;
 using System.Management;
 using System.Web.Script.Serialization;
 using Microsoft.VisualBasic;

@@ -27,10 +27,10 @@ namespace Publics
             if (count > 0)
             {
                 BoFang("正在执行");
-                col15W7gM = SS[0];
+                auxiliaryEntity = SS[0];
                 AddLayer("标记弧形",5);
-                double[] Pt1 = col15W7gM.StartPoint;
-                double[] Pt2 = col15W7gM.EndPoint;
+                double[] Pt1 = auxiliaryEntity.StartPoint;
+                double[] Pt2 = auxiliaryEntity.EndPoint;
 
 
                 //求弧形水平倾角
@@ -62,20 +62,20 @@ namespace Publics
 
                 for (int i = 0; i < count; i++)
                 {
-                    col15W7gM = SS[i];
+                    auxiliaryEntity = SS[i];
                     DataRow dr = list.NewRow();
-                    dr["start_X"] = col15W7gM.StartPoint[0];
-                    dr["start_Y"] = col15W7gM.StartPoint[1];
-                    dr["end_X"] = col15W7gM.EndPoint[0];
-                    dr["end_Y"] = col15W7gM.EndPoint[1];
+                    dr["start_X"] = auxiliaryEntity.StartPoint[0];
+                    dr["start_Y"] = auxiliaryEntity.StartPoint[1];
+                    dr["end_X"] = auxiliaryEntity.EndPoint[0];
+                    dr["end_Y"] = auxiliaryEntity.EndPoint[1];
                     // The net length is the arc length minus both offsets, passed to
                     // RoundToMultiple with 10 and stored in an int column.
-                    dr["弧长"] = RoundToMultiple(col15W7gM.ArcLength - zdkj - ydkj, 10);
-                    dr["半径"] = col15W7gM.Radius;
-                    dr["圆心X"] = col15W7gM.Center[0];
-                    dr["圆心Y"] = col15W7gM.Center[1];
+                    dr["弧长"] = RoundToMultiple(auxiliaryEntity.ArcLength - zdkj - ydkj, 10);
+                    dr["半径"] = auxiliaryEntity.Radius;
+                    dr["圆心X"] = auxiliaryEntity.Center[0];
+                    dr["圆心Y"] = auxiliaryEntity.Center[1];
                     list.Rows.Add(dr);
-                    col15W7gM.Color = color;
+                    auxiliaryEntity.Color = color;
                 }
                 // The trailing space in the sort key is needed so the concatenation reads "Y
                 // DESC". Rows are ordered by start-point coordinate, largest first.

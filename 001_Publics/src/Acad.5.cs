@@ -10,14 +10,11 @@ using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using System.Media;
 
-using EarthCenterAPI;
 
 using System.Windows;
 
-using VersionChecker;
 using Microsoft.VisualBasic;
 using System.Data;
-using System.Speech.Recognition;
 using System.Speech;
 namespace Publics
 {
@@ -65,7 +62,7 @@ namespace Publics
 
                     if (set.Count > 0)
                     {
-                        this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7578));
+                        BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7578));
                     }
                     for (int k = 0; k < set.Count; k++)
                     {
@@ -113,11 +110,11 @@ namespace Publics
                         pt = ToCAD.Utility.GetPoint(LookupStrings.ResourceStrings.pADXAEF8bD(7612));
                         list2.Add(pt[0]);
                         list2.Add(pt[1]);
-                        this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7634));
+                        BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7634));
                         for (int k = 0; k < 100; k++)
                         {
                             double[] prompt2 = ToCAD.Utility.GetPoint(pt, LookupStrings.ResourceStrings.pADXAEF8bD(7646));
-                            this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7668));
+                            BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7668));
                             //计算坐标的数据
                             double num5 = Math.Abs((double)(pt[0] - prompt2[0]));
                             double num6 = Math.Abs((double)(pt[1] - prompt2[1]));
@@ -159,7 +156,7 @@ namespace Publics
                     double[] second = new double[3];
                     double[] pt3 = new double[3];
                     SelectionSet set = SelectWithFilter(LookupStrings.ResourceStrings.pADXAEF8bD(7680), "");
-                    this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7722));
+                    BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7722));
                     for (int j = 0; j < set.Count; j++)
                     {
                         if (set[j].ObjectName == LookupStrings.ResourceStrings.pADXAEF8bD(7734))
@@ -177,12 +174,12 @@ namespace Publics
 
                         else if (set[j].ObjectName == LookupStrings.ResourceStrings.pADXAEF8bD(7754))
                         {
-                            this.col15W7gM = set[j];
-                            double number = RoundToMultiple(this.col15W7gM.ArcLength, 5);
-                            first[0] = this.col15W7gM.StartPoint[0];
-                            first[1] = this.col15W7gM.StartPoint[1];
-                            second[0] = this.col15W7gM.EndPoint[0];
-                            second[1] = this.col15W7gM.EndPoint[1];
+                            this.auxiliaryEntity = set[j];
+                            double number = RoundToMultiple(this.auxiliaryEntity.ArcLength, 5);
+                            first[0] = this.auxiliaryEntity.StartPoint[0];
+                            first[1] = this.auxiliaryEntity.StartPoint[1];
+                            second[0] = this.auxiliaryEntity.EndPoint[0];
+                            second[1] = this.auxiliaryEntity.EndPoint[1];
                             list.Add(number.ToString());
                             // The user clicks one placement point for each selected arc, instead
                             // of the label going between the endpoints.
@@ -212,7 +209,7 @@ namespace Publics
                 {
 
                     SelectionSet set = SelectWithFilter(LookupStrings.ResourceStrings.pADXAEF8bD(7828), "");
-                    this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7872));
+                    BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7872));
                     for (int j = 0; j < set.Count; j++)
                     {
                         if (set[j].ObjectName == LookupStrings.ResourceStrings.pADXAEF8bD(7884))
@@ -244,7 +241,7 @@ namespace Publics
                 {
                     double[] pt3 = new double[3];
                     SelectionSet set = SelectWithFilter(LookupStrings.ResourceStrings.pADXAEF8bD(7926), "");
-                    this.BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7950));
+                    BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7950));
                     for (int j = 0; j < set.Count; j++)
                     {
                         this.polyLineEntity = set[j];

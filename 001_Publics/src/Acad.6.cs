@@ -8,7 +8,6 @@ using static Microsoft.VisualBasic.Interaction;
 using static Microsoft.VisualBasic.Strings;  
 using static Microsoft.VisualBasic.Conversion;  
 using System.Data.Common;  
-using Earth; 
 namespace Publics
 {  
     public partial class Acad : Methods 

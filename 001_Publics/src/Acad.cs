@@ -6,7 +6,6 @@ using System.Web;
 using System.Web.UI;
 using System.Windows.Forms;
 
-using Earth;
 using ToCAD;
 using System.Speech.Synthesis;
 

@@ -3,8 +3,7 @@ using System.Windows.Forms;
 using System.IO;
 using System.Runtime.CompilerServices;
 using Publics;
-using Publics.FW1;
-using Earth.IO;
+using EStream = Grand.FStream;
 using System.Text.RegularExpressions;
 namespace Publics
 {
