@@ -151,7 +151,7 @@ namespace Publics
         {
             string wzslx = "";
             string Text = PickText(info, GlobalSetup.SegmentCount);
-            // Group 3 is the digits after D and group 4 the digits after @. The greedy (.*) makes
+            // Group 1 is the leading count, group 3 the digits after D and group 4 the digits after @. The greedy (.*) makes
             // the last D..@.. in the text the one matched.
             Regex oReg = new Regex(@"(\d+)?(.*)D(\d+)@(\d+)");//钢筋原位标注数量、间距提取正则
             bool flag;
@@ -162,7 +162,7 @@ namespace Publics
                 if (flag)//获取钢筋规格，间距
                 {
                     Match oMatch = oReg.Match(Text);
-                    string mJ = oMatch.Groups[5].ToString();
+                    string mJ = oMatch.Groups[1].ToString();
                     wzslx = oMatch.Groups[3].ToString() + oMatch.Groups[4] + ":" + mJ;
                 }
             }

@@ -209,7 +209,7 @@ namespace Publics
 						}
 						DeleteEntity(GetSelectionItem(selectionSet, i));
 					}
-					else if (array.Length > 0 && array.Length < 6)
+					else if (array[0].Length > 0 && array[0].Length < 6)
 					{
 						try
 						{

@@ -52,7 +52,7 @@ namespace Publics
                     }
                     else
                     {
-                        tz = (Entity)GetSelectionItem(s, i);
+                        tz = currentEntity = (Entity)GetSelectionItem(s, i);
                         asplx = (string[])SplitString(GetTextString(tz), new char[] { ';' });
                         // Only the text after the last ';' is parsed. Text with no ';' is used
                         // whole.

@@ -14,7 +14,7 @@ namespace Publics
                 return;
             }
             TryPlay("");
-            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)LookupValue("请框选已标注的钢梁！", "");
+            ToCAD.SelectionSet selec = (ToCAD.SelectionSet)LookupValue("TEXT", "");
             int num = GetSelectionCount(selec);
             int i = 0;
             while (i < num)
@@ -93,7 +93,7 @@ namespace Publics
             // gives "b200" and "500".
             List<string[]> list = new List<string[]>();
             BoFang("请稍后片刻！");
-            ToCAD.SelectionSet selec = SelectWithFilter("请选择要处理的梁板墙标注！", "");
+            ToCAD.SelectionSet selec = SelectWithFilter("TEXT", "");
             int num = 0;
             while (num < selec.Count)
             {

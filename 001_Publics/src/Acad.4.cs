@@ -87,7 +87,7 @@ namespace Publics
                }
                while (flag);
                TryPlay(LookupStrings.ResourceStrings.pADXAEF8bD(7130));
-               SelectionSet selectionSet = (SelectionSet)LookupValue("选择要拆分的对象", text);
+               SelectionSet selectionSet = (SelectionSet)LookupValue("TEXT", text);
                if (selectionSet == null)
                {
                    return;

@@ -85,6 +85,7 @@ namespace Publics
                 {
                     StreamWriter sw=new StreamWriter(fs);
                     sw.WriteLine(DateTime.Now.ToString("yyyy-MM-dd hh:mm:ss"));
+                    sw.Flush();
                 }
             }
             string xmltext = code + "\r\n" + ReadFile(xmlpath);

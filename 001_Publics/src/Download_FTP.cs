@@ -47,7 +47,7 @@ namespace Publics
                 {
                     this.retryCount++;
                     Thread.Sleep(2000);
-                    this.Download();
+                    return this.GetFtpResponse(strDir);
                 }
                 else
                 {

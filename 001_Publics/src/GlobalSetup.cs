@@ -115,7 +115,7 @@ namespace Publics
         }
 
         /// <summary>
-        /// Parses RawLength, a JSON array of string arrays shaped like the output of
+        /// Parses yccd, a JSON array of string arrays shaped like the output of
         /// yuancaichangdu, into has_yccd and has_flcd, both keyed by column 0.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -127,7 +127,7 @@ namespace Publics
                 serializer.MaxJsonLength = int.MaxValue;
                 // A row ["k","v1","v2"] gives has_yccd["k"] = "v1" and has_flcd["k"] = "v2".
                 // Elements after the third are ignored.
-                List<string[]> rows = serializer.Deserialize<List<string[]>>(RawLength);
+                List<string[]> rows = serializer.Deserialize<List<string[]>>(yccd);
                 // Both tables are replaced before the loop. If a later row fails, they keep the
                 // rows added up to that point.
                 has_yccd = new Hashtable();

@@ -139,9 +139,10 @@ namespace Publics
             {
                 ofrm.Input1.Text = DefaultResponse;
             }
-            ofrm.ShowDialog();
+            ofrm.StartPosition = FormStartPosition.Manual;
             ofrm.Left = Left;
             ofrm.Top = Top;
+            ofrm.ShowDialog();
             functionReturnValue = Conversions.ToString(ofrm.Input1.Text);
             return functionReturnValue;
 		}

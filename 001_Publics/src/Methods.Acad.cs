@@ -55,7 +55,7 @@ public partial class Acad : Methods
     public void DimensionReinforcingBarsLength1(float bzzg)
     {
         TryPlay(LookupStrings.ResourceStrings.GetString(5914));
-        SelectionSet SelLine = (SelectionSet)LookupValue("钢筋线端点标注", "");
+        SelectionSet SelLine = (SelectionSet)LookupValue("LWPOLYLINE", "");
         for (int t = 0; t < GetSelectionCount(SelLine); t++)
         {
             polyLineEntity = (Entity)GetSelectionItem(SelLine, t);
@@ -157,7 +157,7 @@ public partial class Acad : Methods
     {
         List<double> glDyXT = new List<double>();
         BoFang("起点进行选择线段");
-        SelectionSet SelLine = SelectWithFilter("投射限制线", lbx);
+        SelectionSet SelLine = SelectWithFilter("LINE", lbx);
         int SelLineCount = SelLine.Count;
         if (SelLineCount > 0)
         {
@@ -177,7 +177,7 @@ public partial class Acad : Methods
             int SortJ = 0;
             // In the sorted values, drop any value closer than gldyxt to the last kept one. With
             // gldyxt 100, the list 0,50,300 becomes 0,300.
-            for (int j = 0; j < glDyXT.Count - 2; j++)
+            for (int j = 0; SortJ < glDyXT.Count - 1; j++)
             {
                 if (glDyXT[SortJ + 1] < glDyXT[SortJ] + gldyxt) glDyXT.RemoveAt(SortJ + 1);
                 else SortJ++;
@@ -194,7 +194,7 @@ public partial class Acad : Methods
     {
         List<int> DyLens = new List<int>();
         BoFang("起点进行选择线段");
-        SelectionSet SelLine = SelectWithFilter("钢筋线段", "");
+        SelectionSet SelLine = SelectWithFilter("LINE", "");
         int SelLineCount = SelLine.Count;
         if (SelLineCount > 0)
         {
