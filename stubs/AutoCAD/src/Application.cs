@@ -44,7 +44,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         /// <summary>Runs a command the loaded plug-ins define; anything else is only logged.</summary>
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
         {
-            string name = command.Trim().TrimStart('^', 'C', '_').Split(' ')[0];
+            string name = System.Text.RegularExpressions.Regex.Replace(command.Trim(), @"^(\^C)*[_.']*", "").Split(' ')[0];
             if (!global::AutoCAD.Host.Run(name)) Editor.WriteMessage("command: " + command);
         }
         public IDisposable LockDocument() => new Runtime.DisposableWrapper();
