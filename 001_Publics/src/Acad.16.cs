@@ -7,7 +7,6 @@ using System.Text.RegularExpressions;
 using ToCAD;
 using System.Net.Sockets;
 using System.Management;
-using Earth;
 using System.Web.Script.Serialization;
 using System.Xml.XPath;
 
@@ -53,7 +52,7 @@ namespace Publics
                     }
                     else
                     {
-                        tz = (Entity)GetSelectionItem(s, i);
+                        tz = currentEntity = (Entity)GetSelectionItem(s, i);
                         asplx = (string[])SplitString(GetTextString(tz), new char[] { ';' });
                         // Only the text after the last ';' is parsed. Text with no ';' is used
                         // whole.

@@ -3,8 +3,7 @@ using System.Windows.Forms;
 using System.IO;
 using System.Runtime.CompilerServices;
 using Publics;
-using Publics.FW1;
-using Earth.IO;
+using EStream = Grand.FStream;
 using System.Text.RegularExpressions;
 namespace Publics
 {
@@ -173,9 +172,9 @@ namespace Publics
                     DataPath = Application.StartupPath + @"\Doc\StandardSheet\砌体结构";
                     return;
                 }
-                if (Directory.Exists(szPath + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计"))
+                if (Directory.Exists(szPath + @"\" + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计"))
                 {
-                    DataPath = szPath + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计";
+                    DataPath = szPath + @"\" + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计";
                 }
                 else
                 {
