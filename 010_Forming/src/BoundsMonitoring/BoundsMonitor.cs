@@ -128,9 +128,9 @@ namespace BoundsMonitoring
         /// <summary>绘制覆盖</summary>
         public override void Around(IList<Forming.VertexF> pts, int swg, int ewg, float r, float w)
         {
-            // Only Around uses the width w; the polyline overloads measure the bare geometry.
+            // The outline lies at offset r, where GraphicsRenderer draws it.
             Forming.Around a = new Forming.Around(pts, swg, ewg);
-            bounds.Update(a.GetBound(w));
+            bounds.Update(a.GetBound(r));
         }
     }
 }

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
-using WNwtJljXC8lyortlIva;
+using Cad.TextRendering.Lines;
 
 namespace Crossings
 {

@@ -21,17 +21,17 @@ namespace DragTools
             else if (a.Button == MouseButtons.Left)
             {
                 // A snapped preview location takes priority over the raw cursor.
-                Pointf l = host.Preview != null ? host.Preview.Location : host.View.ToWorld(a.Location);
+                Pointf l = host.Preview != null ? host.Preview.Location : host.View.DeviceToWorld(a.Location);
                 Vectorf v = l - host.HotGrip.Point;
                 // Moves of 2 world units or less on both axes count as a click and leave the
                 // figure unchanged. For example, a move of (1.5, -2) commits nothing.
                 if (Math.Abs(v.X) > 2 || Math.Abs(v.Y) > 2)
                 {
-                    host.HotGrip.SelfMove(host, true, l);
+                    host.HotGrip.DragTo(host, true, l);
                 }
                 host.HotGrip = null;
                 host.RebuildGrips(true);
-                host.Overlay.Clear();
+                host.Overlay.Stop();
                 host.Preview = null;
                 // Returns control to the default tool.
                 host.InputTool = new MouseTool(host);
@@ -45,9 +45,9 @@ namespace DragTools
             {
                 return false;
             }
-            host.Overlay.Track(a.Location);
+            host.Overlay.Restart(a.Location);
             // The false argument previews the move; only the commit in OnMouseDown passes true.
-            host.HotGrip.SelfMove(host, false, host.View.ToWorld(a.Location));
+            host.HotGrip.DragTo(host, false, host.View.DeviceToWorld(a.Location));
             return true;
         }
 

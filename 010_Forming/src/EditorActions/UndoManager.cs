@@ -31,7 +31,7 @@ namespace EditorActions {
 		public void RecordFigures(MatrixF matrix,params Figure[] fs){
 			ActionBatch e = new ActionBatch(matrix,fs.Length);
 			for(int i=0;i<fs.Length;i++){
-				e.setFigureCopy(i,new SnapshotAction(fs[i]));
+				e[i] = new SnapshotAction(fs[i]);
 			}
 			undo.Push(e);
 		}

@@ -39,12 +39,12 @@ namespace EntityPrompts
             {
                 // Uses the same ±10 pixel pick box as the default tool, converted to world units.
                 Point p = new Point(a.X - 10, a.Y - 10);
-                Pointf bs = host.View.ToWorld(p);
+                Pointf bs = host.View.DeviceToWorld(p);
                 p = new Point(a.X + 10, a.Y + 10);
-                Pointf be = host.View.ToWorld(p);
+                Pointf be = host.View.DeviceToWorld(p);
                 var box = new Boundf(bs, be);
                 // The click point is recorded even when no figure is hit.
-                result.hitPoint = host.View.ToWorld(a.Location);
+                result.hitPoint = host.View.DeviceToWorld(a.Location);
                 List<Figure> ffs = host.PickFigures(false, true,
                    box, false);
                 result.hitFigure = null;

@@ -73,8 +73,8 @@ namespace FigureDragging
                 if (v.X != 0 || v.Y != 0)
                 {
                     var m = MatrixF.Translation(v.X, v.Y);
-                    Editor.History.o1n8UsY4xX(matrix, new Figure[] { Target });
-                    // Any result other than true counts as refused, and RvY8vC11b8 then follows
+                    Editor.History.RecordFigures(matrix, new Figure[] { Target });
+                    // Any result other than true counts as refused, and DiscardUndo then follows
                     // the entry just added.
                     if (Target.InvokeDrag(m, new Editor(Editor)) == true)
                     {
@@ -85,7 +85,7 @@ namespace FigureDragging
                     }
                     else
                     {
-                        Editor.History.RvY8vC11b8();
+                        Editor.History.DiscardUndo();
                     }
                 }
             }

@@ -135,7 +135,7 @@ namespace Forming {
 				float d1 = n * (sl.End - sl.Start);
 				float d2 = n * (n0 - sl.Start);
 				if (a0 == Radius) {
-					if (d2 < 0 || d2 > d1) return null;
+					if (d2 < 0 || d2 > d1 || !Contains(n0)) return null;
 					return new Pointf[] { n0 };
 				}
 
@@ -143,8 +143,8 @@ namespace Forming {
 				d0 = (float)Math.Sqrt((double)Radius * (double)Radius - (double)a0 * (double)a0);
 				float d01 = d2 - d0;
 				float d02 = d2 + d0;
-				bool b1 = (d01 >= 0 && d01 <= d1);
-				bool b2 = (d02 >= 0 && d02 <= d1);
+				bool b1 = (d01 >= 0 && d01 <= d1) && Contains(sl.Start + n * d01);
+				bool b2 = (d02 >= 0 && d02 <= d1) && Contains(sl.Start + n * d02);
 				if (b1 && b2) {
 					return new Pointf[] { sl.Start + n * d01, sl.Start + n * d02 };
 				} else if (b1) {

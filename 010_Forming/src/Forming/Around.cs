@@ -379,8 +379,8 @@ namespace Forming {
             this.createArc = delegate (Arcf arc, int f) {
                 float d = arc.Radius * 2;
                 path.AddArc(new RectangleF((float)arc.Center.X - arc.Radius, (float)arc.Center.Y - arc.Radius, d, d),
-                    Forming.MathUtil.TODU(f < 0 ? arc.EAngle : arc.SAngle),
-                    Forming.MathUtil.TODU(f < 0 ? -arc.TotalAngle : arc.TotalAngle));
+                    MathUtil.TODU(f < 0 ? arc.EAngle : arc.SAngle),
+                    MathUtil.TODU(f < 0 ? -arc.TotalAngle : arc.TotalAngle));
             };
             this.createEdge = delegate (Pointf sp, Pointf ep) {
                 path.AddLine(sp, ep);
@@ -408,8 +408,8 @@ namespace Forming {
             this.createArc = delegate (Arcf arc, int f) {
                 float d = arc.Radius * 2;
                 path.AddArc(new RectangleF((float)arc.Center.X - arc.Radius, (float)arc.Center.Y - arc.Radius, d, d),
-                    Forming.MathUtil.TODU(f < 0 ? arc.EAngle : arc.SAngle),
-                    Forming.MathUtil.TODU(f < 0 ? -arc.TotalAngle : arc.TotalAngle));
+                    MathUtil.TODU(f < 0 ? arc.EAngle : arc.SAngle),
+                    MathUtil.TODU(f < 0 ? -arc.TotalAngle : arc.TotalAngle));
             };
             this.createEdge = delegate (Pointf sp, Pointf ep) {
                 path.AddLine(sp, ep);

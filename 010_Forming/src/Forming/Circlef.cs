@@ -51,14 +51,15 @@ namespace Forming {
             if(Radius <= 0) {
                 return null;
             }
-            var vec = (pt - Center) / 4;
+            var vec = pt - Center;
             var nl = vec.Length();
             if (nl < Radius) {
                 return null;
             } else if (nl == Radius) {
                 return new Pointf[] { Center + vec };
             }
-            var c1 = new Circlef(Center + vec, nl);
+            // Thales: the tangent points lie on the circle over the segment from the centre to pt.
+            var c1 = new Circlef(Center + vec / 2, nl / 2);
             return this.Intersections(c1);
         }
 

@@ -27,7 +27,7 @@ namespace Forming
             // is in the box or no snap is found.
             return (Pointf)host.Invoke(new Func<Forming, Pointf, Boundf, Func<Figure, bool>, Pointf>((dc, point, bound, filter) =>
             {
-                Point p = host.View.ToScreen(pt);
+                Point p = host.View.WorldToDevice(pt);
                 List<Figure> ff = host.FindFiguresInBound(false, false, box, true, exclude);
                 if (ff.Count == 0)
                 {

@@ -334,11 +334,11 @@ namespace Forming
                 {
                     if (HotGrip != null)
                     {
-                        grap.State = (HotGrip.Equals(Grips[j]) ? 2 : 0);
+                        grap.Highlight = (HotGrip.Equals(Grips[j]) ? 2 : 0);
                     }
                     else
                     {
-                        grap.State = 0;
+                        grap.Highlight = 0;
                     }
                     // Each grip is drawn in device pixels around its own screen point, so its size
                     // does not change with zoom.
@@ -610,11 +610,11 @@ namespace Forming
             while (num < list.Count)
             {
                 list[num].InvokeDraw(visitor);
-                if (visitor.TakeResult() || visitor.hitText != null)
+                if (visitor.TakeResult() || visitor.originalText != null)
                 {
-                    if (visitor.hitText != null)
+                    if (visitor.originalText != null)
                     {
-                        ActiveEdit = new EditableText(list[num], visitor.hitText, visitor.editText);
+                        ActiveEdit = new EditableText(list[num], visitor.originalText, visitor.editText);
                         // Entering text edit clears the selection (bit 2) and then its grips.
                         CancelOperations(2u);
                         RebuildGrips(restore: false);
@@ -931,7 +931,7 @@ namespace Forming
 		[MethodImpl(MethodImplOptions.NoInlining)]
         internal static List<Figure> FindFigures(Forming forming, Boundf bound, bool isWindow, Func<Figure, bool> filter)
         {
-            return forming.FindFiguresInBound(false, false, bound, true, filter);
+            return forming.FindFiguresInBound(isWindow, false, bound, true, filter);
         }
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

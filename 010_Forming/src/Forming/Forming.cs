@@ -241,7 +241,7 @@ namespace Forming
                 {
                     // Called before the move, so History sees the owner unchanged. A zero offset
                     // adds no entry.
-                    form.History.o1n8UsY4xX(SavedMatrix, new Figure[] { Owner });
+                    form.History.RecordFigures(SavedMatrix, new Figure[] { Owner });
                     Owner.InvokeMoveGrip(this, offset);
                 }
                 // Toggles back bit 0 of the owner's flags, which the preview branch sets with |=.

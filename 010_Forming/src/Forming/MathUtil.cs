@@ -30,7 +30,7 @@ namespace Forming
 
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public static float TODU(float angle)
+        public static float TODU(this float angle)
         {
             // 57.29578 is 180/PI, so PI90 (1.5707964) gives 90.
             return angle * 57.29578f;

@@ -75,12 +75,11 @@ namespace Forming
         [MethodImpl(MethodImplOptions.NoInlining)]
         protected override bool Drag(MatrixF m, Editor e)
         {
-            // Both endpoints go through the matrix, but only their Y values are kept, so X never
-            // changes and the line only moves vertically.
+            // Both endpoints go through the matrix, as the drag preview shows.
             Pointf sp2 = m * this.sp;
             Pointf ep2 = m * this.ep;
-            this.sp.Y = sp2.Y;
-            this.ep.Y = ep2.Y;
+            this.sp = sp2;
+            this.ep = ep2;
             return true;
         }
 

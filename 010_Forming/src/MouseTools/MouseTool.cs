@@ -40,13 +40,13 @@ namespace MouseTools
                     host.HotGrip = null;
                     for (int i = host.Grips.Count - 1; i >= 0; i--)
                     {
-                        Point p = host.View.ToScreen(host.Grips[i].Point);
+                        Point p = host.View.WorldToDevice(host.Grips[i].Point);
                         // Hit test is ±5 screen pixels on each axis, an 11×11 pixel square,
                         // whatever the zoom.
                         if (Math.Abs(p.X - a.X) <= 5 && Math.Abs(p.Y - a.Y) <= 5)
                         {
                             host.HotGrip = host.Grips[i];
-                            host.HotGrip.ViewState = host.View.GetViewState();
+                            host.HotGrip.SavedMatrix = host.View.Transform;
                             // Puts the cursor exactly on the grip so the drag starts from its
                             // point.
                             host.SetCursorPosition(p);
@@ -62,21 +62,21 @@ namespace MouseTools
                     // The ±10 pixel box is converted to world units, so pick tolerance follows the
                     // zoom.
                     Point p = new Point(a.X - 10, a.Y - 10);
-                    Pointf bs = host.View.ToWorld(p);
+                    Pointf bs = host.View.DeviceToWorld(p);
                     p = new Point(a.X + 10, a.Y + 10);
-                    Pointf be = host.View.ToWorld(p);
+                    Pointf be = host.View.DeviceToWorld(p);
                     var box = new Boundf(bs, be);
                     List<Figure> ffs = host.PickFigures(false, true, box, false);
                     if (ffs.Count > 0)
                     {
-                        host.SelectionState.Begin(ffs[0], host.View.ToWorld(a.Location), host.View.GetViewState());
+                        host.SelectionState.Begin(ffs[0], host.View.DeviceToWorld(a.Location), host.View.Transform);
                         // ffs[0] is taken out of the list before the others are deselected, so it
                         // raises a change event only if its own state really changes.
                         if (host.SelectOne)
                         {
                             bool select = ffs[0].IsSelect;
                             host.SelectedFigures.Remove(ffs[0]);
-                            Forming.Forming.SetSelectState(host.SelectedFigures, false);
+                            Forming.Forming.SetSelected(host.SelectedFigures, false);
                             host.SelectedFigures.Clear();
                             ffs[0].flags |= 4;
                             if (select != ffs[0].IsSelect)
@@ -87,7 +87,7 @@ namespace MouseTools
                         }
                         else
                         {
-                            Forming.Forming.SetSelectState(ffs, true);
+                            Forming.Forming.SetSelected(ffs, true);
                             host.SelectedFigures.AddRange(ffs);
                         }
                         host.RebuildGrips(true);
@@ -111,7 +111,7 @@ namespace MouseTools
         internal virtual bool OnMouseMove(MouseEventArgs a)
         {
             //鼠标左键按下为选择集
-            Pointf p = host.View.ToWorld(a.Location);
+            Pointf p = host.View.DeviceToWorld(a.Location);
             if (a.Button == MouseButtons.Left)
             {
                 if (host.SelectionState.Target != null)

@@ -57,7 +57,7 @@ namespace PointPrompts
                 }
                 else
                 {
-                    result.pointValue = host.View.ToWorld(a.Location);
+                    result.pointValue = host.View.DeviceToWorld(a.Location);
                 }
                 // The picked point is also kept on the host.
                 host.PendingPoint = result.pointValue;
@@ -73,7 +73,7 @@ namespace PointPrompts
 
         internal override bool OnMouseMove(MouseEventArgs a)
         {
-            host.Overlay.Track(a.Location);
+            host.Overlay.Restart(a.Location);
             return true;
         }
 

@@ -34,7 +34,18 @@ namespace SnapMonitoring
             // An endpoint hit found during drawing takes precedence. Otherwise candidates are
             // tried in the order they were drawn, and the first non-null result wins.
             if (snapResult != null || m_mingseg.Count == 0) return;
-            Pointf p11 = form.View.LTKFm8csg2(sptm);
+            // Two queued pieces that cross inside the box snap to their crossing.
+            for (var i = 0; i < m_mingseg.Count; i++)
+                for (var j = i + 1; j < m_mingseg.Count; j++)
+                {
+                    Pointf[] cross = m_mingseg[i].Line.Intersect(m_mingseg[j].Line);
+                    if (cross != null && m_Bnd.Contains(cross[0]))
+                    {
+                        snapResult = new IntersectionMarkers.IntersectionMarker(cross[0]);
+                        return;
+                    }
+                }
+            Pointf p11 = form.View.DeviceToWorld(sptm);
             for (var k = 0; k < m_mingseg.Count; k++)
             {
                 snapResult = m_mingseg[k].TrySnap(p11, form);
@@ -52,7 +63,7 @@ namespace SnapMonitoring
         /// <returns>在内 TRUE，不在 FALSE</returns>
         bool PointInMinap(Pointf p1)
         {
-            Point p0 = form.View.PThFKyLkkr(p1);
+            Point p0 = form.View.WorldToDevice(p1);
             // The window is a square. The difference must be under 5 on each axis, so an offset of
             // (4,4) hits and (5,0) misses.
             if (Math.Abs(p0.X - sptm.X) < 5 && Math.Abs(p0.Y - sptm.Y) < 5)
@@ -68,7 +79,7 @@ namespace SnapMonitoring
         /// <returns>在内 TRUE，不在 FALSE</returns>
         bool PointInMinap1(Pointf p1)
         {
-            Point p0 = form.View.PThFKyLkkr(p1);
+            Point p0 = form.View.WorldToDevice(p1);
             if (Math.Abs(p0.X - sptm.X) < 5 && Math.Abs(p0.Y - sptm.Y) < 5)
             {
                 snapResult = new PointMarkers.SnapMarker(p1);
@@ -241,6 +252,17 @@ namespace SnapMonitoring
                 m_pt = arc;
             }
 
+            /// <summary>The piece as a Linear, for crossings.</summary>
+            internal Linear Line
+            {
+                get
+                {
+                    if (m_pt is Segment) return new SLine(((Segment)m_pt).Start, ((Segment)m_pt).End);
+                    Arcf arc = (Arcf)m_pt;
+                    return new ArcLine(arc.Center, arc.Radius, arc.SAngle, arc.EAngle);
+                }
+            }
+
             /// <summary>开始匹配</summary>
             /// <param name="p">光标点</param>
             /// <returns>有匹配则返回匹配点，没有则 null</returns>
@@ -270,8 +292,8 @@ namespace SnapMonitoring
                                 if (d1 > 0 && d1 < d0)
                                 {
                                     Pointf md = seg.Start + m_dir * d1;
-                                    Point mdc = form.View.PThFKyLkkr(mpt);
-                                    Point mdi = form.View.PThFKyLkkr(md);
+                                    Point mdc = form.View.WorldToDevice(mpt);
+                                    Point mdi = form.View.WorldToDevice(md);
                                     // The foot replaces the nearest point only when both map
                                     // within GripSize of each other on each axis.
                                     if (Math.Abs(mdc.X - mdi.X) < form.GripSize && Math.Abs(mdc.Y - mdi.Y) < form.GripSize)

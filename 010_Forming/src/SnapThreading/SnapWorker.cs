@@ -46,9 +46,9 @@ namespace SnapThreading
             SnapCallback del = ApplySnap;
             // The search window is the cursor ±GripSize on each axis. Example: cursor (200,150)
             // and GripSize 5 give corners (195,145) and (205,155).
-            Forming.Pointf p1 = form.View.LTKFm8csg2(new Point(cursor.X - form.GripSize, cursor.Y - form.GripSize));
-            Forming.Pointf p2 = form.View.LTKFm8csg2(new Point(cursor.X + form.GripSize, cursor.Y + form.GripSize));
-            System.Collections.Generic.List<Forming.Figure> camtr = form.Hikg2H36pA(false, false, new Forming.Boundf(p1, p2), true);
+            Forming.Pointf p1 = form.View.DeviceToWorld(new Point(cursor.X - form.GripSize, cursor.Y - form.GripSize));
+            Forming.Pointf p2 = form.View.DeviceToWorld(new Point(cursor.X + form.GripSize, cursor.Y + form.GripSize));
+            System.Collections.Generic.List<Forming.Figure> camtr = form.PickFigures(false, false, new Forming.Boundf(p1, p2), true);
             // 得到当前箭头指向的控件内包含的对象
             if (camtr.Count == 0)
             {

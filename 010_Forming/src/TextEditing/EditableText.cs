@@ -6,7 +6,7 @@ using Forming;
 using Cad.TextRendering;
 using Rendering;
 using Rendering.Editing;
-using TextLayout;
+using Cad.TextRendering.Lines;
 
 namespace TextEditing {
 	class EditableText {
@@ -230,7 +230,7 @@ namespace TextEditing {
 				// Snapshot before modifying so undo restores the old text; dropped again if
 				// nothing changed.
 				f.History.RecordFigures(f.View.Transform, Figure);
-				bool ret = Figure.ModifyFigure(OriginalContent, Content);
+				bool ret = Figure.InvokeReceiveInput(OriginalContent, Content);
 				if(!ret)
 					f.History.DiscardUndo();
 				return ret;
@@ -256,14 +256,14 @@ namespace TextEditing {
 						left = 0;
 					for(int j = 0; j < Lines[i].RunCount(); j++) {
 						// A point in a run's left half puts the caret before that run.
-						if(P.X < left + Lines[i].GetRun(j).GetWidth()/2f) {
-							return Lines[i].GetRun(j).InsertionIndex;
+						if(P.X < left + Lines[i].GetGlyph(j).GetAdvance()/2f) {
+							return Lines[i].GetGlyph(j).Index;
 						} else {
-							left += Lines[i].GetRun(j).GetWidth();
+							left += Lines[i].GetGlyph(j).GetAdvance();
 						}
 					}
 					// Past the last run, the caret goes at the last run's index.
-					return Lines[i].GetRun(Lines[i].RunCount() - 1).InsertionIndex;
+					return Lines[i].GetGlyph(Lines[i].RunCount() - 1).Index;
 				}
 				top = top - h;
 			}
