@@ -1,8 +1,6 @@
 using System;
 using System.Windows.Forms;
 
-using WW.Cad.Model;
-using WW.Cad.Model.Entities;
 using Grand;
 
 

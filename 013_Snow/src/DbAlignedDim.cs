@@ -1,10 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Collections.Generic;
-using gui = ElementsManager;
 using Grand;
-using ACTR = Grand.AutoCADTemplateReader;
-using assdx;
 
 
 namespace Snow

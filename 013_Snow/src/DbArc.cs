@@ -3,18 +3,10 @@ using System.ComponentModel;
 using System.Collections.Generic;
 using System.Windows.Forms;
 
-using WW.Cad.Drawing;
-using WW.Cad.Model;
-using WW.Cad.Model.Entities;
-using WW.Math;
-using WW.Math.Geometry;
 
 
 
-using gui = ElementsManager;
 using Grand;
-using ACTR = Grand.AutoCADTemplateReader;
-using assdx;
 
 namespace Snow
 {    

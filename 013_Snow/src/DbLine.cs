@@ -1,8 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Collections.Generic;
-using gui = ElementsManager;
-using assdx;
 using Grand;
 
 namespace Snow

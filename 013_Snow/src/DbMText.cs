@@ -1,9 +1,6 @@
 using System;
 using System.Collections.Generic;
-using gui = ElementsManager;
 using Grand;
-using ACTR = Grand.AutoCADTemplateReader;
-using assdx;
 
 
 namespace Snow

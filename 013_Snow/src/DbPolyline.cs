@@ -334,7 +334,7 @@ namespace Snow
                     var arc = Grand.Arc2d.CreatorArc(p0.Point(), p1.Point(), p0.C);
                     if (arc != null)
                     {
-                        near = arc.DistLatelyPoint(pt);
+                        near = arc.Value.DistLatelyPoint(pt);
                     }
                     else
                     {

@@ -141,7 +141,7 @@ namespace Snow
             SetTool(new Result_SelectEntitysInEvent(Event, t, ent, filter));
             Event.WaitOne();
         }
-        public PromptEntitySResult SelectEntityS(string message, Func<Entity, bool> f)
+        public PromptEntitySResult SelectEntityS(string message, Func<Entity, bool> f = null)
         {
             ClearSeleEntityS();
             PromptEntitySResult r = new PromptEntitySResult(Event);

@@ -242,6 +242,8 @@ namespace Snow
 		public static uint GL_SRC_ALPHA      = 0x0302;
 		public static uint GL_ONE_MINUS_SRC_ALPHA = 0x0303;
 		public static uint GL_LINE_STIPPLE   = 0x0B24;
+		public static uint GL_BLEND          = 0x0BE2;
+		public static uint GL_COMPILE        = 0x1300;
 		public static uint GL_POLYGON_STIPPLE = 0x0B42;
 		#endregion "gl(uint mode)" mode constants
 		

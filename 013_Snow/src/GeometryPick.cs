@@ -818,6 +818,8 @@ namespace Snow
         private void _Begin(UInt32 mode)
         {
             _Mode = mode;
+            // Each primitive starts its own run of vertices.
+            _Points = null;
         }
 
         /// <summary>

@@ -83,7 +83,7 @@ namespace Snow
 
     internal class RevokeList: System.Collections.Generic.List<Revoke>
     {
-        public Matrax3d modelMatrax = null;
+        public Matrax3d modelMatrax;
         public double ZoomNum;
 
         public RevokeList(Matrax3d m, double z)

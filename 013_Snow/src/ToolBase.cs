@@ -11,7 +11,6 @@ namespace Snow
     {
         internal SnowDraw doc;
         internal DrawJig Jig;
-        public Rectang Box;
 
         /// <summary>
         /// Receives an integer command and does nothing here. Result_InputString stores it as the

@@ -8,9 +8,6 @@ using WW.Cad.IO;
 using WW.Cad.Model;
 using WW.Cad.Model.Entities;
 using WW.Cad.Model.Tables;
-using WW.Collections;
-using WW.Collections.Generic;
-using WW.Drawing;
 using WW.Math;
 
 namespace Snow.DWG

@@ -1,5 +1,4 @@
 using Grand;
-using WW.Cad.Drawing;
 
 namespace Rain
 {
