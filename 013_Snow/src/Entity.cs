@@ -120,10 +120,12 @@ namespace Snow
         {
             if (this.doc != null)
             {
-                Type[] types = new Type[] { typeof(Entity), typeof(Point3d), typeof(Point3d) };
+                Type[] types = new Type[] { typeof(Entity), typeof(Point3d).MakeByRefType(), typeof(Point3d).MakeByRefType() };
                 MethodInfo method = this.doc.GetType().GetMethod("GetBoundingBox", types);
                 object[] parameters = new object[] { this, minPoint, maxPoint };
                 method.Invoke(this.doc, parameters);
+                minPoint = (Point3d)parameters[1];
+                maxPoint = (Point3d)parameters[2];
             }
         }
 

@@ -1542,7 +1542,7 @@ namespace Snow
             // draws four side faces and no end caps.
             if (g.is3D && g.GetType() == typeof(Geometry))
             {
-                GL.glColor4ub(c.R, c.G, c.B, (byte)(((uint)(c.A / 255.0)) & 255));
+                GL.glColor4ub(c.R, c.G, c.B, c.A);
                 // For partly transparent alpha (1 to 254), depth testing is off and blending on
                 // while the faces are drawn. Both settings are restored afterwards.
                 if (c.A < 255 && c.A > 0)
@@ -1586,7 +1586,7 @@ namespace Snow
         {
             if (g.is3D && g.GetType() == typeof(Geometry))
             {
-                GL.glColor4ub(c.R, c.G, c.B, (byte)(((uint)(c.A / 255.0)) & 255));
+                GL.glColor4ub(c.R, c.G, c.B, c.A);
                 if (c.A < 255 && c.A > 0)
                 {
                     GL.glDisable(GL.GL_DEPTH_TEST);
@@ -1620,7 +1620,7 @@ namespace Snow
         {
             if (g.GetType() == typeof (Geometry))
             {
-                GL.glColor4ub(c.R, c.G, c.B, (byte) (((uint) (c.A/255.0))&255));
+                GL.glColor4ub(c.R, c.G, c.B, c.A);
                 GL.glDisable(GL.GL_DEPTH_TEST);
             }
         }

@@ -1285,9 +1285,9 @@ namespace Snow
                 SeleEntityS.Remove(ent);       // 请查看RemoveAll的程序设计+
                 ent.isSelected = false;
                 for (int i = 0; i < Grips.Count; i++)
-                    if (Grips[i].entity.Equals(ent)) { n = i; i--; Grips.RemoveAt(n); }
+                    if (Grips[i].entity.Equals(ent)) { Grips.RemoveAt(i); i--; }
                 for (int i = 0; i < GripPanels.Count; i++)
-                    if (GripPanels[i].mEntity.Equals(ent)) { n = i; i--; GripPanels.RemoveAt(n); }
+                    if (GripPanels[i].mEntity.Equals(ent)) { GripPanels.RemoveAt(i); i--; }
                 AddRecord(new RevokeRemove(ent, n));
             }
             Draw();
@@ -1313,9 +1313,9 @@ namespace Snow
                 SeleEntityS.Remove(e);//请查看RemoveAll的程序设计
                 e.isSelected = false;
                 for (int i = 0; i < Grips.Count; i++)
-                    if (Grips[i].entity.Equals(e)) { n = i; i--; Grips.RemoveAt(n); }
+                    if (Grips[i].entity.Equals(e)) { Grips.RemoveAt(i); i--; }
                 for (int i = 0; i < GripPanels.Count; i++)
-                    if (GripPanels[i].mEntity.Equals(e)) { n = i; i--; GripPanels.RemoveAt(n); }
+                    if (GripPanels[i].mEntity.Equals(e)) { GripPanels.RemoveAt(i); i--; }
                 AddRecord(new RevokeRemove(e, n));
                 SeleEntitySFast = SeleEntityS.Count > 0 ? SeleEntityS.ToArray() : null;
                 Draw();

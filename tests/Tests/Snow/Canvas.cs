@@ -63,6 +63,43 @@ namespace Tests.Snow
             Pump();
         }
 
+        public void RightClick()
+        {
+            Prompt();
+            OnMouseDown(new MouseEventArgs(MouseButtons.Right, 1, 400, 300, 0));
+            Pump();
+        }
+
+        /// <summary>A click with the default tool (no prompt waiting).</summary>
+        public void Pick(double x, double y)
+        {
+            var p = Screen(x, y);
+            OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
+            OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
+            OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0));
+            Pump();
+        }
+
+        public void DoubleClick(double x, double y)
+        {
+            var p = Screen(x, y);
+            OnMouseDoubleClick(new MouseEventArgs(MouseButtons.Left, 2, p.X, p.Y, 0));
+            Pump();
+        }
+
+        public void Wheel(double x, double y, int delta) => OnMouseWheel(new MouseEventArgs(MouseButtons.None, 0, Screen(x, y).X, Screen(x, y).Y, delta));
+
+        /// <summary>Characters as the window receives them (WM_CHAR), as into the text box.</summary>
+        public void Chars(string text)
+        {
+            foreach (char ch in text)
+            {
+                var m = Message.Create(Handle, 0x0102, (IntPtr)ch, IntPtr.Zero);
+                WndProc(ref m);
+            }
+            Pump();
+        }
+
         public void Key(Keys k) => OnKeyDown(new KeyEventArgs(k));
 
         /// <summary>Types the text key by key, then Enter.</summary>
