@@ -100,6 +100,14 @@ namespace Tests.Snow
             Pump();
         }
 
+        /// <summary>A middle-button drag from a to b.</summary>
+        public void Middle(Point a, Point b)
+        {
+            OnMouseDown(new MouseEventArgs(MouseButtons.Middle, 1, a.X, a.Y, 0));
+            OnMouseMove(new MouseEventArgs(MouseButtons.Middle, 0, b.X, b.Y, 0));
+            OnMouseUp(new MouseEventArgs(MouseButtons.Middle, 1, b.X, b.Y, 0));
+        }
+
         public void Key(Keys k) => OnKeyDown(new KeyEventArgs(k));
 
         /// <summary>Types the text key by key, then Enter.</summary>
