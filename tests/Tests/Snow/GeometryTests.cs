@@ -1,0 +1,123 @@
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
+using Grand;
+using Snow;
+using Xunit;
+
+namespace Tests.Snow
+{
+    /// <summary>Entity copies through SnowFile, GDI+ printing, polygon Booleans and offsets,
+    /// polyline chaining and the shape-font text.</summary>
+    public class GeometryTests
+    {
+        [Fact]
+        public void CopyRoundTripsThroughSnowFile()
+        {
+            var pl = new AcPolyline2D(new[] { new PolyPoint(0, 0, 0.5), new PolyPoint(100, 0, 0), new PolyPoint(100, 50, 0) }, 3, true);
+            pl.Color = Color.Red;
+            pl.Layer = "rebar";
+            var copy = (AcPolyline2D)pl.Copy();
+            Assert.NotSame(pl, copy);
+            Assert.Equal(3, copy.Count);
+            Assert.Equal(0.5, copy.GetBulge(0));
+            Assert.True(copy.Colsed);
+            Assert.Equal(Color.Red.ToArgb(), copy.Color.ToArgb());
+            Assert.Equal("rebar", copy.Layer);
+            var text = (AcText)new AcText("2Φ25", new Point3d(5, 6, 0), 250).Copy();
+            Assert.Equal("2Φ25", text.Text);
+            Assert.Equal(250, text.Height);
+        }
+
+        static Color Printed(int colorMode)
+        {
+            using (var c = new Canvas())
+            using (var bmp = new Bitmap(100, 100))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                var line = new AcLine2D(new Point2d(0, 50), new Point2d(100, 50)) { Color = Color.Red };
+                c.PrintingEntity(g, new List<Entity> { line }, new Point2d(0, 0), new Point2d(100, 100), new Rectangle(0, 0, 100, 100), true, colorMode, 3, 1);
+                for (int y = 0; y < 100; y++)
+                    if (bmp.GetPixel(50, y).ToArgb() != Color.White.ToArgb())
+                        return bmp.GetPixel(50, y);
+                return Color.White;
+            }
+        }
+
+        [Fact]
+        public void PrintsInColourGreyOrBlack()
+        {
+            Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), Printed(0).ToArgb());
+            var grey = Printed(1);
+            Assert.True(grey.R == grey.G && grey.G == grey.B && grey.R > 0 && grey.R < 128);
+            Assert.Equal(Color.Black.ToArgb(), Printed(2).ToArgb());
+        }
+
+        static Polygon Square(double x, double y, double s)
+            => new Polygon(new[] { new Point2d(x, y), new Point2d(x + s, y), new Point2d(x + s, y + s), new Point2d(x, y + s) });
+
+        [Fact]
+        public void PolygonBooleansAndOffset()
+        {
+            var a = Square(0, 0, 100);
+            var b = Square(50, 50, 100);
+            Assert.Equal(10000, System.Math.Abs(a.Area()), 6);
+            Assert.Equal(2500, System.Math.Abs((a & b).Area()), 6);
+            Assert.Equal(17500, System.Math.Abs((a + b).Area()), 6);
+            Assert.Equal(7500, System.Math.Abs((a - b).Area()), 6);
+            Assert.Equal(1, a.PointInPolygon(new Point2d(10, 10)));
+            Assert.Equal(0, a.PointInPolygon(new Point2d(200, 10)));
+            Assert.Null(a & Square(500, 500, 10));
+            // The outline is offset as an open path: a band 20 wide along its three first sides.
+            var band = a.Offset(10);
+            double area = System.Math.Abs(band.Area());
+            Assert.True(area > 5500 && area < 7000, "band area " + area);
+            Assert.Equal(1, band[0].PointInPolygon(new Point2d(50, 5)));
+        }
+
+        [Fact]
+        public void FindPolylineChainsLinesAndArcs()
+        {
+            var first = new DbLine(new Point3d(0, 0, 0), new Point3d(100, 0, 0));
+            var rest = new List<Entity>
+            {
+                new DbLine(new Point3d(100, 100, 0), new Point3d(100, 0, 0)),
+                new DbLine(new Point3d(500, 500, 0), new Point3d(600, 500, 0)),
+                new DbLine(new Point3d(0, 100, 0), new Point3d(100, 100, 0)),
+            };
+            var pl = new FindPolyline(first, rest).GetPolyline();
+            Assert.Equal(4, pl.Count);
+        }
+
+        [Fact]
+        public void ShippedFontDrawsLabelsAndBlanksTheRest()
+        {
+            var style = Rain.TextStyle.Style_1;
+            double w = Geometry.GetStringWidth("2Φ25@200", 100, 1);
+            Assert.True(w > 400 && w < 1200, "width " + w);
+            // A character the font lacks is a blank one height wide; a line end has no width.
+            Assert.Equal(100, Geometry.GetStringWidth("钢", 100, 1), 6);
+            Assert.Equal('\n', style.GetShape('\n').CharIndex);
+            Assert.Equal(0, Geometry.GetStringWidth("\n", 100, 1));
+            // Printing draws the strokes: digits leave ink, a blank leaves none.
+            Assert.True(Ink("25") > 0);
+            Assert.Equal(0, Ink("钢"));
+        }
+
+        static int Ink(string text)
+        {
+            using (var bmp = new Bitmap(200, 100))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                Geometry.GDIDrawText(g, Color.Black, text, new PointF(10, 10), 50, 1, 0);
+                int n = 0;
+                for (int x = 0; x < 200; x++)
+                    for (int y = 0; y < 100; y++)
+                        if (bmp.GetPixel(x, y).R < 128) n++;
+                return n;
+            }
+        }
+    }
+}

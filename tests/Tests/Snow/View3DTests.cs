@@ -1,0 +1,38 @@
+using System.Drawing;
+using System.Windows.Forms;
+using Grand;
+using Snow;
+using Xunit;
+
+namespace Tests.Snow
+{
+    public class View3DTests
+    {
+        class View : SnowDraw3D
+        {
+            public void Drag(int dx, int dy)
+            {
+                OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0));
+                OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, 100 + dx, 100 + dy, 0));
+            }
+        }
+
+        [Fact]
+        public void DrawsAndRotatesWithTheMouse()
+        {
+            using (var form = new Form { ClientSize = new Size(400, 300) })
+            using (var v = new View { Dock = DockStyle.Fill })
+            {
+                form.Controls.Add(v);
+                form.Show();
+                v.AddEntity(new DbLine(new Point3d(0, 0, 0), new Point3d(100, 100, 100)));
+                v.View(1);
+                v.Draw();
+                var before = v.mContext.modelMatrax * new Point3d(100, 0, 0);
+                v.Drag(30, 0);
+                var after = v.mContext.modelMatrax * new Point3d(100, 0, 0);
+                Assert.True((after - before).Length() > 10, "a 30 px drag turns the view");
+            }
+        }
+    }
+}
