@@ -182,7 +182,7 @@ namespace Snow
             Point3d ept = Doc.GetPoint(new Point(Doc.Width, Doc.Height));
             return FindEntityAll(spt, ept, false, filter);
         }
-        public List<Entity> FindEntityAll(Point3d spt, Point3d ept, bool isL, Func<Entity, bool> filter)
+        public List<Entity> FindEntityAll(Point3d spt, Point3d ept, bool isL = false, Func<Entity, bool> filter = null)
         {
             return (List<Entity>)Doc.Invoke((Func<SnowDraw, Point3d, Point3d, bool, Func<Entity, bool>, List<Entity>>)SnowDraw._FindEntityAll, Doc, spt, ept, isL, filter);
         }

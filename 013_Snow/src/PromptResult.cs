@@ -72,6 +72,7 @@ namespace Snow
         {
         }
         public Entity[] Value { get { return myES; } }
+        public bool IsOK { get { return my_Status == PromptStatus.OK; } }
         public bool isAlone { get { return Alone; } }
         public Bound2d Bound { get { return mBound; } }
     }

@@ -16,6 +16,9 @@ namespace Snow
         Keyword = 2,
         Modeless = 3,
         None = 4,
-        Other = 6
+        Other = 6,
+        // The names the host's tools use.
+        Ok = OK,
+        Normal = None
     }
 }

@@ -1822,7 +1822,7 @@ namespace Snow
         /// 出图
         /// </summary>
         [Obsolete]
-        public void PrintingEntity(Graphics g, List<Entity> es, Point2d minPt, Point2d maxPt, Rectangle size, bool zoom, int ColorMode, float LineW, float textLineW)
+        public void PrintingEntity(Graphics g, List<Entity> es, Point2d minPt, Point2d maxPt, Rectangle size, bool zoom, int ColorMode, float LineW = 1f, float textLineW = 1f)
         {
             double W = maxPt.X - minPt.X;
             double H = maxPt.Y - minPt.Y;

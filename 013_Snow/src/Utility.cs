@@ -719,5 +719,81 @@ namespace Snow
         }
 
 
+        /// <summary>The program's settings file, Option.ini beside the program.</summary>
+        public static readonly OptionFile Option = new OptionFile(System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "Option.ini"));
+
+        /// <summary>Assemblies the host loaded plug-ins from; Newobject looks in them too.</summary>
+        public static readonly List<System.Reflection.Assembly> AssemblyS = new List<System.Reflection.Assembly>();
+
+        /// <summary>A new instance of the named type from Snow or a plug-in assembly; null when no
+        /// such type exists.</summary>
+        public static object Newobject(string fullName)
+        {
+            foreach (var a in new[] { typeof(Utility).Assembly }.Concat(AssemblyS))
+            {
+                var t = a.GetType(fullName);
+                if (t != null) return Activator.CreateInstance(t);
+            }
+            return null;
+        }
+
+        /// <summary>Bars at spacing jj across len: the spaces, a part space counting once it
+        /// passes k of a spacing, plus the first bar.</summary>
+        public static int GetSL(int len, int jj, double k = 0)
+        {
+            if (jj <= 0 || len < 0) return 0;
+            int n = len / jj;
+            if (len - n * jj > k * jj) n++;
+            return n + 1;
+        }
+
+        /// <summary>A length in whole units: rounded, or rounded up when up is set.</summary>
+        public static int GetLen_1(double len, bool up = false)
+        {
+            return up ? (int)Math.Ceiling(len - 1e-9) : (int)Math.Round(len, MidpointRounding.AwayFromZero);
+        }
+
+        /// <summary>Takes the first text between start and end out of txt (both marks with it)
+        /// and returns it; "" when there is none.</summary>
+        public static string Extract(ref string txt, string start, string end)
+        {
+            int a = txt.IndexOf(start, StringComparison.Ordinal);
+            if (a < 0) return "";
+            int b = txt.IndexOf(end, a + start.Length, StringComparison.Ordinal);
+            if (b < 0) return "";
+            string r = txt.Substring(a + start.Length, b - a - start.Length);
+            txt = txt.Remove(a, b + end.Length - a);
+            return r;
+        }
+
+        /// <summary>Moves the items that match f out of ls, returning them in order.</summary>
+        public static List<T> WhereAndRemove<T>(this List<T> ls, Func<T, bool> f)
+        {
+            var r = ls.Where(f).ToList();
+            ls.RemoveAll(x => f(x));
+            return r;
+        }
+
+        public static bool isInteger(string txt)
+        {
+            int v;
+            return txt != null && int.TryParse(txt.Trim(), out v);
+        }
+
+        /// <summary>True when a sorts after b, numbers within the names compared by value
+        /// ("Q10" after "Q9").</summary>
+        public static bool MCompare(string a, string b)
+        {
+            var re = new System.Text.RegularExpressions.Regex(@"\d+|\D+");
+            var x = re.Matches(a ?? "").Cast<System.Text.RegularExpressions.Match>().Select(m => m.Value).ToList();
+            var y = re.Matches(b ?? "").Cast<System.Text.RegularExpressions.Match>().Select(m => m.Value).ToList();
+            for (int i = 0; i < Math.Min(x.Count, y.Count); i++)
+            {
+                long p, q;
+                int c = long.TryParse(x[i], out p) && long.TryParse(y[i], out q) ? p.CompareTo(q) : string.CompareOrdinal(x[i], y[i]);
+                if (c != 0) return c > 0;
+            }
+            return x.Count > y.Count;
+        }
     }
 }
