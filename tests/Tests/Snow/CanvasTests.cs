@@ -37,6 +37,26 @@ namespace Tests.Snow
         }
 
         [Fact]
+        public void EmptySpaceBetweenCirclesPicksNothing()
+        {
+            using (var c = new Canvas())
+            {
+                // (78, 0) lies in both circles' boxes but 18 px from either outline.
+                var a = new AcCircle2D(new Point2d(0, 60), 80);
+                c.AddEntity(a);
+                c.AddEntity(new AcCircle2D(new Point2d(0, -60), 80));
+                c.Draw();
+                c.Pick(78, 0);
+                Assert.Empty(c.SeleEntityS);
+                var min = new Point3d();
+                var max = new Point3d();
+                a.GetBoundingBox(ref min, ref max);
+                Assert.Equal(-80, min.X, 6);
+                Assert.Equal(140, max.Y, 6);
+            }
+        }
+
+        [Fact]
         public void SnapsToEndPointsAndIntersections()
         {
             using (var c = new Canvas())
