@@ -195,6 +195,8 @@ int SwapBuffers(void *hdc)
     struct xdc *dc = as_xdc(hdc);
     if (!dc || !dpy)
         return 0;
+    /* A single-buffered visual ignores the swap: finishing pushes what was drawn to the window. */
+    XI("glFinish")();
     XI("glXSwapBuffers")(dpy, dc->win);
     return 1;
 }
