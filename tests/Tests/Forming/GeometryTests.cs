@@ -119,6 +119,8 @@ namespace Tests.FormingCanvas
             Assert.Equal(new Pointf(8, 10), end);
             Assert.Equal(new System.Drawing.RectangleF(0, 0, 0, 10), strokes);
             Assert.Null(new Fonts.ShxFont(path).GetShape('A'));
+            var shipped = new Fonts.ShxFont(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Fonts", "Tssdeng.shx"));
+            Assert.NotNull(shipped.GetShape('A'));
         }
     }
 }
