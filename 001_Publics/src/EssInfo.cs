@@ -41,9 +41,12 @@ namespace Publics
             userPath = Application.StartupPath;
             InForm = "";
             maxTime = 0;
-            gjbPath = Application.StartupPath + @"\Doc\Building";
-            szPath = Application.StartupPath + @"\Doc\StandardSheet";
-            confPath = Application.StartupPath + @"\Doc\config";
+            gjbPath = Application.StartupPath + @"\Doc\Building\";
+            szPath = Application.StartupPath + @"\Doc\StandardSheet\";
+            confPath = Application.StartupPath + @"\Doc\config\";
+            dqszPath = confPath;
+            sh = "";
+            versionGD = "1";
             stateValue = 0;
             DomainName = "";
             ScaleRatio = 1;
@@ -136,14 +139,15 @@ namespace Publics
                     if (Directory.Exists(savedUserPath + @"\config"))
                     {
                         userPath = savedUserPath;
-                        gjbPath = userPath + @"\Doc\Building";
+                        gjbPath = userPath + @"\Doc\Building\";
                         if (Directory.Exists(userPath + @"\Doc\StandardSheet\砌体结构\建筑"))
                         {
-                            szPath = userPath + @"\Doc\StandardSheet";
+                            szPath = userPath + @"\Doc\StandardSheet\";
                         }
                         if (Directory.Exists(userPath + @"\Doc\StandardSheet\砌体结构"))
                         {
-                            confPath = userPath + @"\Doc\config";
+                            confPath = userPath + @"\Doc\config\";
+                            dqszPath = confPath;
                         }
                         // Returning here skips the DataPath check below, so the DataPath that was
                         // read is kept as it is.
@@ -210,6 +214,12 @@ namespace Publics
         public static string gjbPath;
         public static string szPath;
         public static string confPath;
+        /// <summary>The folder of the current table settings (tableSetup.xml).</summary>
+        public static string dqszPath;
+        /// <summary>This machine's code for the licence service; filled by Methods.getInof.</summary>
+        public static string sh;
+        /// <summary>The version written into saved work orders (E_Table.V).</summary>
+        public static string versionGD;
         public static bool IsFlagged;
         public static string userPath;
         public static string DataPath;

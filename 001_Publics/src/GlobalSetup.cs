@@ -650,5 +650,11 @@ namespace Publics
         /// Null until SteYuanCaiChangDu runs. Column 0 of RawLength maps to column 2.
         /// </summary>
         public static Hashtable has_flcd;
+
+        /// <summary>
+        /// The cover and label texts by name (项目名称, 材料名称, ...); null until the label style
+        /// editor seeds it.
+        /// </summary>
+        public static Hashtable has_fmsj;
     }
 }

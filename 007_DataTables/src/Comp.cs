@@ -356,10 +356,10 @@ namespace DataTables
                 foreach (string[] s in resultB)
                 {
                     if(s[0].ToString()!="0")
-                        nn += (nn==""?"":"+") + s[0].ToString()+ "|" + s[1];
+                        nn += (nn==""?"":"+") + s[0].ToString()+ "*" + s[1];
                 }
                 nn=nn.TrimEnd('+').TrimStart(' ');
-                string rr=new System.Data.DataTable().Compute((nn==""?"0":nn)+"+"+ value.ToString()+"/", "").ToString();
+                string rr=new System.Data.DataTable().Compute((nn==""?"0":nn)+"+"+ value.ToString()+"/1", "").ToString();
                 reslut.Add(rr);
             }
             return reslut;
@@ -488,7 +488,7 @@ namespace DataTables
                 foreach (string[] s in rptstr)
                 {
                     if (s[0].ToString() != "0")
-                        nn += (nn == "" ? "" : "+") + s[0].ToString() + "|" + s[1];
+                        nn += (nn == "" ? "" : "+") + s[0].ToString() + "*" + s[1];
                 }
                 nn = nn.TrimEnd('+').TrimStart(' ');
                 // With no nonzero offcut, the expression is "0+6000/2", which gives 3000.
@@ -863,8 +863,7 @@ namespace DataTables
                 // and the rest of the length is passed on.
                 if (rptn>0)
                 {
-                    str[0] += findNear[0].Name + "根，切料每谁1根，";
-                    str[0] += rptn + "用下一组b";
+                    str[0] += findNear[0].Name + "|" + rptn + "@";
                     findNear[0].Num =findNear[0].Num - rptn;//这包里所剩余的数量
                     int v = 余料长度 - rptn * findNear[0].Name;//下一个组的长度
                     str[1] += v.ToString();
@@ -874,7 +873,7 @@ namespace DataTables
                 }
                 else
                 {
-                    str[0] += findNear[0].Name + "根，切每组" + z + "料匹配";
+                    str[0] += findNear[0].Name + "|" + z + "@";
                     str[1] = b.ToString();
                     findNear[0].Num = findNear[0].Num - z;//切m根后所剩余的数量
                     if (b > 0)

@@ -74,7 +74,7 @@ namespace DataTables
                 string[] fname = TableSetup.Lb_yj.Split('_');
                 // "&P/&N" prints page number and page count in the footer. The left and right
                 // headers come from Lb_yj split on '_'.
-                NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE, false,
+                NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE_PAPERSIZE, false,
                     fname[0], fname.Length > 1 ? fname[1]:"",
                     "&P/&N" + (TableSetup.Dysj?@"   ":""));
 
@@ -252,7 +252,7 @@ namespace DataTables
             #region 计量单价分析
             // The default folder is written back to TableSetup, so later exports reuse it.
             if (TableSetup.ExcelPath == "")
-                TableSetup.ExcelPath = Publics.EssInfo.userPath + @"Excel\";
+                TableSetup.ExcelPath = Publics.EssInfo.userPath + @"\Excel\";
             string fileName1 = TableSetup.ExcelPath + firm + @"\" + project;
             if (arrL != null)
             {
@@ -274,6 +274,7 @@ namespace DataTables
                 }
             }
 
+            Directory.CreateDirectory(fileName1);
             // The time uses a full-width colon because an ASCII ':' is not allowed in a Windows
             // file name.
             NE.Save(fileName1 + @"\" + System.DateTime.Now.ToString("MM-dd HH：mm：ss")
@@ -381,7 +382,7 @@ namespace DataTables
                 lineCount = sList.Length;
                 for (int j = 0; j < lineCount; j++)
                 {
-                    NE.SetCellValue(dgv2.RowCount + 11, 0, "      " + sList[j], 20, "微软雅黑");
+                    NE.SetCellValue(dgv2.RowCount + 12 + j, 0, "      " + sList[j], 20, "微软雅黑");
                 }
             }
             // beizhu2 goes 6 - lineCount rows below the process line when there are fewer than 6
@@ -389,7 +390,7 @@ namespace DataTables
             NE.SetCellValue(dgv2.RowCount + 11 + (lineCount < 6 ? 6 - lineCount : 1), dgv2.ColumnCount - 1, beizhu2, 20, "微软雅黑");
 
 
-            NE.PrintSetup(PaperSize.A4_TRANSVERSE, false, 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
+            NE.PrintSetup(PaperSize.A4_TRANSVERSE_PAPERSIZE, false, 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
         }
 
         //计量统计分析报表 +
@@ -432,7 +433,7 @@ namespace DataTables
             }
 
             NE.SetCellValue(dgv.RowCount + 3, 0, note, 20, "微软雅黑");
-            NE.PrintSetup(PaperSize.A4_TRANSVERSE, true, 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
+            NE.PrintSetup(PaperSize.A4_TRANSVERSE_PAPERSIZE, true, 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
         }
         #endregion
 
@@ -444,7 +445,7 @@ namespace DataTables
             //新建表格
             NE.SetFileBase(NE.myBook);
             NE.CreateSheet(biaoming);
-            NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE, landscape, "", "",
+            NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE_PAPERSIZE, landscape, "", "",
                 "&P/&N" + (TableSetup.Dysj ? "   " : ""));
             NE.DataGridViewToExcel(dgv, biaoti, beizhu, ziti);
 
@@ -467,7 +468,7 @@ namespace DataTables
             {
                 NE.CreateSheet(biaoming[i]);
                 // The multi-sheet variant sets 0.5 margins and no page-number footer.
-                NE.PrintSetup(PaperSize.A4_TRANSVERSE, landscape[i], 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
+                NE.PrintSetup(PaperSize.A4_TRANSVERSE_PAPERSIZE, landscape[i], 0.5, 0.5, 0.5, 0.5, 0.5, 0.5);
                 NE.DataGridViewToExcel(dgv[i], biaoti[i], beizhu[i], ziti[i]);
             }
 
@@ -491,7 +492,7 @@ namespace DataTables
             for (int i = 0; i < dt.Count; i++)
             {
                 NE.CreateSheet(biaoming[i]);
-                NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE, landscape[i], "", "",
+                NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE_PAPERSIZE, landscape[i], "", "",
                     "&P/&N" + (TableSetup.Dysj ? "   " : ""));
                 NE.DataTableToExcel(dt[i], H_text[i], coiWidth[i], rowHeight[i], biaoti[i], beizhu[i], ziti[i]);
             }
@@ -511,7 +512,7 @@ namespace DataTables
             //新建表格
             NE.SetFileBase(NE.myBook);
             NE.CreateSheet(biaoming);
-            NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE, landscape, "", "",
+            NE.PrintSetup(2, 2, -1, -1, PaperSize.A4_TRANSVERSE_PAPERSIZE, landscape, "", "",
                 "&P/&N" + (TableSetup.Dysj ? "   " : ""));
             NE.DataTableToExcel(dt, H_text, coiWidth, rowHeight, biaoti, beizhu, ziti);
 
@@ -538,8 +539,9 @@ namespace DataTables
                 string fileExt = Path.GetExtension(filePath).ToLower();
                 if (fileExt == ".xlsx")
                 {
-                    // .xlsx is opened by path. Any other extension is read as .xls.
-                    myWorkbook = new XSSFWorkbook(filePath);
+                    // .xlsx is read from a stream, so its pictures are in memory: NPOI 2.4.1 cannot read
+                    // a picture's bytes from a package opened by path. Any other extension is read as .xls.
+                    myWorkbook = new XSSFWorkbook(File.OpenRead(filePath));
                 }
                 else
                 {

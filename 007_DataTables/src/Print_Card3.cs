@@ -229,7 +229,7 @@ namespace DataTables
             // and then scaled into the layout item's rectangle.
             if (neirong.Length > 2)
             {
-                com.google.zxing.common.ByteMatrix byteMatrix = new com.google.zxing.MultiFormatWriter().encode(neirong, com.google.zxing.BarcodeFormat.QR_CODE, 60, 60);
+                ZXing.Common.BitMatrix byteMatrix = new ZXing.MultiFormatWriter().encode(neirong, ZXing.BarcodeFormat.QR_CODE, 60, 60);
                 RectangleF rf = new RectangleF((int)x + ((LaPaiMember)LPstr).Spoint.X, (int)y + ((LaPaiMember)LPstr).Spoint.Y, ((LaPaiMember)LPstr).Width, ((LaPaiMember)LPstr).Heigth);
                 e.Graphics.DrawImage(toBitmap(byteMatrix), rf);
             }

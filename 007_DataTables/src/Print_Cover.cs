@@ -1,13 +1,9 @@
-using Cards;
 using Publics;
 using System.Windows.Forms;
-using System_Configure;
 using System.Drawing.Drawing2D;
-using Liaopai;
 using System.Data.OleDb;
 using System.Runtime.CompilerServices;
 using System.Drawing.Printing;
-using Earth_Adjable_Functions;
 using xls = NPOI.HSSF.UserModel;
 using xss = NPOI.XSSF.UserModel;
 

@@ -196,7 +196,7 @@ namespace DataTables
 				}
 				if (EssInfo.sh.Length > 15 && Methods.IsConnected())
 				{
-					int num = EssInfo.ser.jmsxf(EssInfo.sh);
+					int num = EssInfo.Service.jmsxf(EssInfo.sh);
 					if (num > 0)
 					{
 						label_xsbcysz.ForeColor = Color.PaleGreen;
@@ -276,14 +276,14 @@ namespace DataTables
 			// Called directly so the comboBox_lpbj items match the loaded style.
 			comboBox_lpys_SelectedIndexChanged(null, null);
 			// Column order is restored only when the saved list has one entry per grid column.
-			if (GlobalSetup.Lb_lmpl != null && GlobalSetup.Lb_lmpl.Count == dataGrid.ColumnCount)
+			if (GlobalSetup.ColumnNames != null && GlobalSetup.ColumnNames.Count == dataGrid.ColumnCount)
 			{
 				for (int i = 0; i < tb_arr.Length; i++)
 				{
 					// The name minus its three-character prefix is the column key, and the result
 					// is 1-based. For ["序号","长度"], a box named "tb_长度" gets "2", and a missing key
 					// gets "0".
-					tb_arr[i].Text = GlobalSetup.Lb_lmpl.IndexOf(tb_arr[i].Name.Substring(3)) + 1 + "";
+					tb_arr[i].Text = GlobalSetup.ColumnNames.IndexOf(tb_arr[i].Name.Substring(3)) + 1 + "";
 				}
 			}
 			SetDataGridview();

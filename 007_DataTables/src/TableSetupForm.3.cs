@@ -20,7 +20,7 @@ namespace DataTables
         {
             TableSetup.SetValue();
             // The list holds 13 empty entries.
-            GlobalSetup.Lb_lmpl = new List<string>() { "", "", "", "", "", "", "", "", "", "", "", "", "" };
+            GlobalSetup.ColumnNames = new List<string>() { "", "", "", "", "", "", "", "", "", "", "", "", "" };
             SetValve();
             // The save and column-width handlers are called directly with null arguments, so the
             // defaults are stored and the widths restored at once.

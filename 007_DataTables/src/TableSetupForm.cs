@@ -300,15 +300,15 @@ namespace DataTables
             if (string.IsNullOrEmpty(t.Text))
                 return;
             int hs1 = 2;
-            if (t.Name == "t_ygzc")
+            if (t.Name == "textBox2")
                 hs1 = 3;
-            else if (t.Name == "t_gjcd")
+            else if (t.Name == "textBox3")
                 hs1 = 4;
-            else if (t.Name == "t_gj")
+            else if (t.Name == "textBox4")
                 hs1 = 5;
-            else if (t.Name == "t_jbgj")
+            else if (t.Name == "textBox5")
                 hs1 = 6;
-            else if (t.Name == "t_zs")
+            else if (t.Name == "textBox6")
                 hs1 = 7;
             // The sender's name picks the target column, with the 归属 column (2) as the default.
             // When a check fails, the box is reset to a fixed value and the return skips the copy
@@ -369,7 +369,7 @@ namespace DataTables
 
         private void button_Reset_Click(object sender, EventArgs e)
         {
-            GlobalSetup.Lb_lmpl.Clear();
+            GlobalSetup.ColumnNames.Clear();
             for (int i = 0; i < dataGrid.ColumnCount; i++)
             {//让列按默认序列顺序
                 // The grid can have more columns than there are boxes. The extra columns are still
@@ -378,7 +378,7 @@ namespace DataTables
                     tb_arr[i].Text = (i + 1) + "";
                 dataGrid.Columns[i].DisplayIndex = i;
 
-                GlobalSetup.Lb_lmpl.Add(dataGrid.Columns[i].Name);
+                GlobalSetup.ColumnNames.Add(dataGrid.Columns[i].Name);
 
             }
         }
@@ -444,10 +444,10 @@ namespace DataTables
                 t1.DefaultView.Sort = "索引 asc";
                 DataTable t2 = t1.DefaultView.ToTable();
                 //设置
-                GlobalSetup.Lb_lmpl.Clear();
+                GlobalSetup.ColumnNames.Clear();
                 for (int i = 0; i < t2.Rows.Count; i++)
                 {
-                    GlobalSetup.Lb_lmpl.Add(t2.Rows[i]["列名"] + "");
+                    GlobalSetup.ColumnNames.Add(t2.Rows[i]["列名"] + "");
                 }
 
                 for (int i = 0; i < dataGrid.ColumnCount; i++)
@@ -456,7 +456,7 @@ namespace DataTables
                     // that have not been placed yet, and the final order matches Lb_lmpl. An
                     // unknown name, or a list shorter than ColumnCount, throws into the catch
                     // below.
-                    dataGrid.Columns[GlobalSetup.Lb_lmpl[i]].DisplayIndex = i;
+                    dataGrid.Columns[GlobalSetup.ColumnNames[i]].DisplayIndex = i;
                 }
             }
             catch (Exception ex)
@@ -472,7 +472,7 @@ namespace DataTables
             if (!checkBox_sfhx.Checked)
                 ge = new int[] { 100, 180, 50, 45, 45, 70, 55, 50, 60, 160, 60, 150, 150 };
             else ge = new int[] { 150, 300, 50, 45, 45, 70, 55, 50, 60, 250, 60, 150, 150 };
-            GlobalSetup.Lb_lk = new List<int>(ge);
+            GlobalSetup.ColumnWidths = new List<int>(ge);
         }
         //按当前设置重新计算各料单的长度和重量
         private void 重算_Click(object sender, EventArgs e)

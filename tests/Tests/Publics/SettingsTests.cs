@@ -7,6 +7,7 @@ using Xunit;
 
 namespace Tests.Publics
 {
+    [Collection("Settings")]
     public class SettingsTests
     {
         [Fact]
