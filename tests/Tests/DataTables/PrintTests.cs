@@ -88,6 +88,19 @@ namespace Tests.DataTables
         }
 
         [Fact]
+        public void PreviewRendersTheLabelPages()
+        {
+            Settings("系统样式", "不分页");
+            Print_Card3 printer = new Print_Card3 { dgvPrint = Labels(2) };
+            using (ModalReplies replies = new ModalReplies())
+            {
+                printer.Preview();
+                Assert.Single(replies.Captions);   // the preview, and no error box
+            }
+            Assert.Equal(2, printer.totalPage);
+        }
+
+        [Fact]
         public void LabelsInColumnsAndRowsPerPage()
         {
             Settings("系统样式", "标准*2*1");

@@ -9,7 +9,7 @@ namespace Tests.DataTables
 {
     /// <summary>
     /// Answers the modal windows a job opens while it runs: a file dialog gets FileName and Open,
-    /// a message box is closed; the captions are kept.
+    /// a message box or print preview is closed; the captions are kept.
     /// </summary>
     sealed class ModalReplies : IDisposable
     {
@@ -36,7 +36,7 @@ namespace Tests.DataTables
                     All(f).OfType<ComboBox>().First(c => c.DropDownStyle == ComboBoxStyle.DropDown).Text = fileName;
                     All(f).OfType<Button>().First(b => b.Text == "Open").PerformClick();
                 }
-                else if (type.Contains("MessageBox")) f.Close();
+                else if (type.Contains("MessageBox") || type == "PrintPreviewDialog") f.Close();
                 else continue;
                 seen.Add(f);
                 Captions.Add(f.Text);
