@@ -244,7 +244,7 @@ namespace DataTables
 			checkBox_xhmcybz.Checked = TableSetup.Xhmcybz;
 			checkBox_dysjcsj.Checked = TableSetup.Dysjcsj;
 			textBox_dgjzxzj.Text = TableSetup.Dgjzxzj + "";
-			textBox_dgjzdcd.Text = TableSetup.Dgjzdcd + "";
+			textBox_dgjzdcd.Text = TableSetup.Dgjzdcd.ToString("000");
 			textBox_dgjzxcd.Text = TableSetup.Dgjzxcd + "";
 			textBox_dgjzdgs.Text = TableSetup.Dgjzdgs + "";
 			textBox_xgjzdgs.Text = TableSetup.Xgjzdgs + "";

@@ -58,6 +58,8 @@ namespace Tests.DataTables
             Ui.Field<ComboBox>(f, "comboBox_xlcdqz").Text = "50";
             Ui.Field<TongYongBiao>(f, "MainTable")[1, 3].Value = "0.9";  // 12 mm: 0.9 kg/m
             Ui.Field<Button>(f, "确定").PerformClick();
+            Application.DoEvents();
+            Assert.Empty(replies.Captions);   // no box complains about a value the dialog itself showed
             Assert.True(f.IsDisposed);
             Assert.Equal("27.00", host["zhongliang", 0].Value);       // 3 m x 10 x 0.9
             Assert.Equal("长度(mmmm)", host.Columns["长度"].HeaderText);
