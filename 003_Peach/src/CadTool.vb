@@ -770,11 +770,10 @@ Partial Public Class CadTooL
     <CommandMethod("EHeldEntity")> _
     Public Sub HeldEntity()
         Using AcTrans = CAD_Transaction
-            Dim sftb(3) As TypedValue
+            Dim sftb(2) As TypedValue
             sftb.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
-            sftb.SetValue(New TypedValue(DxfCode.Start, "REGION"), 1)
-            sftb.SetValue(New TypedValue(DxfCode.Start, "MTEXT"), 2)
-            sftb.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 3)
+            sftb.SetValue(New TypedValue(DxfCode.Start, "REGION,MTEXT"), 1)
+            sftb.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 2)
             Dim sf As New SelectionFilter(sftb)
 
             Dim Res = CAD_Editor.GetSelection(sf)
@@ -801,14 +800,10 @@ Partial Public Class CadTooL
     <CommandMethod("EShowAllEntity")> _
     Public Sub ShowAllEntity()
         Using AcTrans = CAD_Transaction
-            Dim sftb(6) As TypedValue
-            sftb.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
-            sftb.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 1)
-            sftb.SetValue(New TypedValue(DxfCode.Start, "<AND"), 2)
-            sftb.SetValue(New TypedValue(DxfCode.Start, "AND>"), 3)
-            sftb.SetValue(New TypedValue(DxfCode.Operator, "<OR"), 4)
-            sftb.SetValue(New TypedValue(DxfCode.Visibility, 1), 5)
-            sftb.SetValue(New TypedValue(DxfCode.Operator, "OR>"), 6)
+            Dim sftb(2) As TypedValue
+            sftb.SetValue(New TypedValue(DxfCode.Operator, "<OR"), 0)
+            sftb.SetValue(New TypedValue(DxfCode.Visibility, 1), 1)
+            sftb.SetValue(New TypedValue(DxfCode.Operator, "OR>"), 2)
             Dim sf As New SelectionFilter(sftb)
             Dim Res = CAD_Editor.SelectAll(sf)
             If Res.Status <> PromptStatus.OK Then
@@ -829,14 +824,10 @@ Partial Public Class CadTooL
     <CommandMethod("EShowEntity")> _
     Public Sub ShowEntity()
 
-        Dim sftb(6) As TypedValue
-        sftb.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
-        sftb.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 1)
-        sftb.SetValue(New TypedValue(DxfCode.Start, "<AND"), 2)
-        sftb.SetValue(New TypedValue(DxfCode.Start, "AND>"), 3)
-        sftb.SetValue(New TypedValue(DxfCode.Operator, "<OR"), 4)
-        sftb.SetValue(New TypedValue(DxfCode.Visibility, 1), 5)
-        sftb.SetValue(New TypedValue(DxfCode.Operator, "OR>"), 6)
+        Dim sftb(2) As TypedValue
+        sftb.SetValue(New TypedValue(DxfCode.Operator, "<OR"), 0)
+        sftb.SetValue(New TypedValue(DxfCode.Visibility, 1), 1)
+        sftb.SetValue(New TypedValue(DxfCode.Operator, "OR>"), 2)
         Dim sf As New SelectionFilter(sftb)
         Dim Res1 = CAD_Editor.SelectAll(sf)
         Dim ObjIDCollection As New ObjectIdCollection
@@ -858,11 +849,10 @@ Partial Public Class CadTooL
                 Acctr.Commit()
             End Using
         End If
-        Dim sftb2(3) As TypedValue
+        Dim sftb2(2) As TypedValue
         sftb2.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
-        sftb2.SetValue(New TypedValue(DxfCode.Start, "REGION"), 1)
-        sftb2.SetValue(New TypedValue(DxfCode.Start, "MTEXT"), 2)
-        sftb2.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 3)
+        sftb2.SetValue(New TypedValue(DxfCode.Start, "REGION,MTEXT"), 1)
+        sftb2.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 2)
         Dim sf2 As New SelectionFilter(sftb2)
 
         Dim Res2 = CAD_Editor.GetSelection(sf2)
@@ -898,11 +888,10 @@ Partial Public Class CadTooL
     Public Sub SetTextGuoBiao()
         Dim s500 As New List(Of Object)
         Using AcTrans = CAD_Transaction
-            Dim sftb0(3) As TypedValue
+            Dim sftb0(2) As TypedValue
             sftb0.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
-            sftb0.SetValue(New TypedValue(DxfCode.Start, "REGION"), 1)
-            sftb0.SetValue(New TypedValue(DxfCode.Start, "MTEXT"), 2)
-            sftb0.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 3)
+            sftb0.SetValue(New TypedValue(DxfCode.Start, "REGION,MTEXT"), 1)
+            sftb0.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 2)
 
             Dim sf0 As New SelectionFilter(sftb0)
             Dim TEXTSTLSExt As New List(Of String)
@@ -1060,13 +1049,13 @@ Partial Public Class CadTooL
         Using AcTrans = CAD_Transaction
 
             Dim sftb0(6) As TypedValue
-            sftb0.SetValue(New TypedValue(DxfCode.Operator, "<NOT"), 0)
+            sftb0.SetValue(New TypedValue(DxfCode.Operator, "<OR"), 0)
             sftb0.SetValue(New TypedValue(DxfCode.Start, "LINE"), 1)
             sftb0.SetValue(New TypedValue(DxfCode.Start, "TEXT"), 2)
-            sftb0.SetValue(New TypedValue(DxfCode.Start, "POLYLINE"), 3)
+            sftb0.SetValue(New TypedValue(DxfCode.Start, "LWPOLYLINE"), 3)
             sftb0.SetValue(New TypedValue(DxfCode.Start, "ARC"), 4)
             sftb0.SetValue(New TypedValue(DxfCode.Start, "CIRCLE"), 5)
-            sftb0.SetValue(New TypedValue(DxfCode.Operator, "NOT>"), 6)
+            sftb0.SetValue(New TypedValue(DxfCode.Operator, "OR>"), 6)
 
             Dim sf0 As New SelectionFilter(sftb0)
             Dim Res0 = CAD_Editor.GetSelection(sf0)
@@ -1433,7 +1422,7 @@ Partial Public Class CadTooL
             Next
         End Using
         If count > 0 Then
-            bytes = ms.GetBuffer()
+            bytes = ms.ToArray()
 
             ' The 11-byte header is followed by a four-byte entity count, written as zero and
             ' patched here in little-endian order once the count is known. Offsets 11 to 14 hold
@@ -1558,7 +1547,7 @@ Partial Public Class CadTooL
         Else
             ' Text is UTF-16 little-endian, and the length prefix counts bytes, not characters, so
             ' "AB" writes a length of 4 and then 4 bytes.
-            Dim temp = Text.Encoding.Unicode.GetBytes(s)
+            Dim temp = System.Text.Encoding.Unicode.GetBytes(s)
             WriteInt32(temp.Length, f)
             f.Write(temp, 0, temp.Length)
         End If

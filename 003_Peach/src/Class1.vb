@@ -72,17 +72,13 @@ Public Class Class1
     End Sub
 
     ''' <summary>
-    ''' Returns True only when some event declared on the runtime type has an add accessor whose
-    ''' method name equals n exactly. It does not look at which handlers are attached.
+    ''' Returns True when the event n of obj already has a handler of this class, read from the
+    ''' event's backing delegate.
     ''' </summary>
     Private Shared Function IsAddEvent(obj As Object, n As String) As Boolean
-        For Each me1 As System.Reflection.EventInfo In obj.[GetType]().GetEvents()
-            Dim mim As System.Reflection.MethodInfo = me1.GetAddMethod()
-            If (Not mim Is Nothing AndAlso mim.Name = n) Then
-                Return True
-            End If
-        Next
-        Return False
+        Dim f = obj.[GetType]().GetField(n, System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
+        Dim d = TryCast(f?.GetValue(obj), [Delegate])
+        Return d IsNot Nothing AndAlso d.GetInvocationList().Any(Function(h) h.Method.DeclaringType Is GetType(Class1))
     End Function
     Private Shared Function IsAddEvent(obj As System.Type, n As String) As Boolean
         For Each me1 As System.Reflection.EventInfo In obj.GetEvents()

@@ -2,9 +2,9 @@ Public Class Expression
 
     Shared Function GetValue(ByRef txt As String, ByVal nm As String, Optional ByVal isD As Boolean = False) As String
 
-        ' The value is a single digit or a single dot between two copies of nm, as in "数 5 数;"
-        ' giving "5". nm is inserted into the pattern as regex text.
-        Dim pattern As String = "\s*" & nm & "\s*(?<name>[0-9]|\.)\s*" & nm & "\s*;"
+        ' The value is digits, dots and bars between two copies of nm, as SetValue writes it: "数
+        ' 3000|2000 数;" gives "3000|2000". nm is inserted into the pattern as regex text.
+        Dim pattern As String = "\s*" & nm & "\s*(?<name>[0-9|\.]*)\s*" & nm & "\s*;"
         If Text.RegularExpressions.Regex.IsMatch(txt, pattern) Then
             Dim Mh As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(txt, pattern)
             If isD = True Then
@@ -45,7 +45,7 @@ Public Class Expression
         Return ""
     End Function
     Shared Function GetChang2(ByRef txt As String, ByRef cd1 As Integer, ByRef cd2 As Integer, ByRef cd3 As Integer, ByRef m As String) As Integer
-        cd1 = cd2 = cd3 = 0
+        cd1 = 0 : cd2 = 0 : cd3 = 0
         m = ""
         ' Patterns run longest first. The name class also takes digits, so "变 1 2 3;" fails
         ' pattern1 and matches pattern2 with cd1 = 1, cd2 = 2 and m = "3".
@@ -84,7 +84,7 @@ Public Class Expression
         Return 0
     End Function
     Shared Function GetChang3(ByRef txt As String, ByRef cd1 As Integer, ByRef cd2 As Integer, ByRef cd3 As Integer, ByRef cd4 As Integer, ByRef cd5 As Integer, ByRef m As String) As Integer
-        cd1 = cd2 = cd3 = cd4 = cd5 = 0
+        cd1 = 0 : cd2 = 0 : cd3 = 0 : cd4 = 0 : cd5 = 0
         m = ""
         Dim pattern1 As String = "\s*变\s*(?<cd1>\d+|\.|\-)\s*(?<cd2>\d+|\.|\-)\s*(?<cd3>\d+|\.|\-)\s*(?<cd4>\d+|\.|\-)\s*(?<cd5>\d+|\.|\-)\s*(?<name>[\x21-\x7E\u2460-\u249B\u3200-\u32FF])\s*;"
         If Text.RegularExpressions.Regex.IsMatch(txt, pattern1) Then
@@ -173,8 +173,8 @@ Public Class Expression
         Dim pattern1 As String = "(?<Name>Jm [A-Z0-9a-z]\d* |y |yt |yu |yd |xqm |xqg |yt |yy )"
         While Text.RegularExpressions.Regex.IsMatch(Txt, pattern1)
             Dim Mh As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Txt, pattern1)
-            Dim Name As String = Mh.Value.ToUpper
-            Dim st As String = GetU(Name)
+            Dim Name As String = Mh.Value
+            Dim st As String = GetU(Name.Split(" "c)(0).ToLower)
             Txt = Txt.Replace(Name, st)
         End While
     End Sub

@@ -129,7 +129,7 @@ Public Structure LAGOUBAO
             Dim m1 = Regex.Match(txt, RegStr)
             JB = m1.Groups("300").Value.ToUpper() '数料
             ZJ = Val(m1.Groups("301").Value) '直径
-            JJ1 = CInt(m1.Groups("302").Value.ToUpper) '角
+            JJ1 = Val(m1.Groups("302").Value.ToUpper) '角
             JJ2 = Val(m1.Groups("303").Value) '角外
             If m1.Groups("304").Value = "M" Then M = True
             If isD Then txt = New Regex(RegStr).Replace(txt, "", 1)

@@ -665,23 +665,23 @@ Public Class LangPolyline
             FujaS = New List(Of String)
             ' Buffer positions 2 to 9 must follow the order GetXData writes: JiZong, the point
             ' holding X/H1/H2, then LZuS, RZuS, CZuS, CBaS, Byan and FujaS.
-            JiZong = xdata(2).GetValue
-            Dim vs As Object = xdata(3).GetValue
+            JiZong = xdata(2).Value
+            Dim vs As Object = xdata(3).Value
             ' A missing point gives the default Point3d, so X, H1 and H2 become 0.
             Dim VA As Point3d = If(vs Is Nothing, Nothing, CType(vs, Point3d))
             X = VA.X : H1 = VA.Y : H2 = VA.Z
-            Dim s1 As String = xdata(4).GetValue
-            Dim s02 As String = xdata(5).GetValue
-            Dim s03 As String = xdata(6).GetValue
-            Dim s04 As String = xdata(7).GetValue
+            Dim s1 As String = xdata(4).Value
+            Dim s02 As String = xdata(5).Value
+            Dim s03 As String = xdata(6).Value
+            Dim s04 As String = xdata(7).Value
             ' Split on "" yields one empty item, so every list read here has at least one item.
             LZuS.AddRange(Split(s1, "|"c))
             RZuS.AddRange(Split(s02, "|"c))
             CZuS.AddRange(Split(s03, "|"c))
             CBaS.AddRange(Split(s04, "|"c))
-            Dim sB5 As String = xdata(8).GetValue
+            Dim sB5 As String = xdata(8).Value
             Byan.AddRange(Split(sB5, "|"c))
-            Dim sB6 As String = xdata(9).GetValue
+            Dim sB6 As String = xdata(9).Value
             FujaS.AddRange(Split(sB6, "|"c))
         End Sub
 

@@ -80,7 +80,7 @@ L0:
         AddToolButton(ToolBarFF, "", "Line to Rotated Block", "Line to Rotated Block ", "1.ico")
         AddToolButton(ToolBarFF, "", "Value ", "X Value ", "2.ico")
         AddToolButton(ToolBarFF, "", "Value ", "Y Value ", "3.ico")
-        MedtTY = Val(get_Settin("4.0", "ToolbarType", ""))
+        MedtTY = Val(Settin("4.0", "ToolbarType", ""))
 
 
         ' Values 0 to 3 are dock positions, and 4 or above means floating at the saved
@@ -88,8 +88,8 @@ L0:
         If MedtTY < 4 Then
             ToolBarFF.Dock(MedtTY)
         Else
-            ToolBarFF.Left = Val(get_Settin("4.0", "ToolbarX", ""))
-            ToolBarFF.Top = Val(get_Settin("4.0", "ToolbarY", ""))
+            ToolBarFF.Left = Val(Settin("4.0", "ToolbarX", ""))
+            ToolBarFF.Top = Val(Settin("4.0", "ToolbarY", ""))
         End If
         ToolBarFF.Visible = True
         Return ToolBarFF

@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Structure SL2_JB2_ZJ2_JJ
 
-    Private Shared NUM As String = "(?<sl1>\d*)(\/(?<sl2>\d+))?(\((?<sl11>\d*)\/(?<sl22>\d+)\)|)((?<JB>[a-zA-Z])"
+    Private Shared NUM As String = "(?<sl1>\d*)(\/(?<sl2>\d+))?(\((?<sl11>\d*)\/(?<sl22>\d+)\)|)((?<JB>[a-zA-Z])(?<ZJ1>\d+(\.5)?))(\/((?<sl2>\d+)(\((?<sl22>\d+)\))?(?=[a-zA-Z]))?(?<JB1>[a-zA-Z])?(?<ZJ2>\d+(\.5)?))?(@(?<jj>\d+))?"
     Sub New(ByVal txt As String)
         _SL1 = 0
         _SL2 = 0

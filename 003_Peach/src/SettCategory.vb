@@ -110,7 +110,7 @@ Friend Class SettCategory
         If mData.Count = 0 Then Return
         f.WriteLine(String.Format(ChrW(8220) & "{0}" & ChrW(8221), Name))
         For Each kv As KeyValuePair(Of String, Object) In mData
-            f.WriteLine(ChrW(8214) & "{0}" & ChrW(8895) & "{1}" & ChrW(8842), kv.Key, kv.Value)
+            f.WriteLine(ChrW(65372) & "{0}" & ChrW(8220) & ChrW(8222) & "{1}", kv.Key, kv.Value)
         Next
     End Sub
 

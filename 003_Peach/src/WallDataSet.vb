@@ -157,7 +157,7 @@ Public Class WallDataSetE
                     .SL2 = 0
                     .ZJ2 = 0
 
-                    _Jin = v.ToString
+                    _Jin = b.ToString
                 End With
             End If
         End Set

@@ -98,7 +98,7 @@ Public Structure WallJBZJ
         End Get
         Set(ByVal value As String)
             NumEval.Deformation(value)
-            NewModule.Settin(BZTK, WG1Key, value.Trim)
+            NewModule.Settin(BZTK, WG1Key) = value.Trim
         End Set
     End Property
     <DisplayName("反弯钩")>
@@ -109,7 +109,7 @@ Public Structure WallJBZJ
         End Get
         Set(ByVal value As String)
             NumEval.Deformation(value)
-            NewModule.Settin(BZTK, WG2Key, value.Trim)
+            NewModule.Settin(BZTK, WG2Key) = value.Trim
         End Set
     End Property
 

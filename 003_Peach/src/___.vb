@@ -152,6 +152,10 @@ Public Class 墙设置
             Settin("墙水平筋", "原材长") = value.ToString
         End Set
     End Property
+    ''' <summary>The wall bars to keep when an entry gives no inner layer: the current ones.</summary>
+    Public Function GetDefault() As WallJBZJ
+        Return JJB
+    End Function
     ''' <summary>
     ''' Normalizes a vertical-bar entry and writes it to the 墙立筋 section itself when it matches
     ''' NUM1; input that does not match leaves the stored value unchanged. The return value is

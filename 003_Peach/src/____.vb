@@ -46,7 +46,7 @@ Imports System.ComponentModel
     End Property
 
     <Editor(GetType(WanGou_Editor), GetType(Drawing.Design.UITypeEditor)), Category("基本")> _
-    <DisplayName("左弯钩")> <TypeConverter(GetType(Converter_WanGou))> _
+    <DisplayName("左弯钩")> <TypeConverter(GetType(FaBanJin_WanGou))> _
     Public Property LWG As String
         Get
             Return Settin("工具", "左弯钩")
@@ -56,11 +56,11 @@ Imports System.ComponentModel
             ' setting stays unchanged.
             CalSteelLine.GetDanPot(value)
             Settin("工具", "左弯钩") = value
-            Converter_WanGou.AddText(value)
+            FaBanJin_WanGou.AddText(value)
         End Set
     End Property
     <DisplayName("右弯钩")> <Editor(GetType(WanGou_Editor), GetType(Drawing.Design.UITypeEditor))> _
-    <TypeConverter(GetType(Converter_WanGou))> <Category("基本")> _
+    <TypeConverter(GetType(FaBanJin_WanGou))> <Category("基本")> _
     Public Property RWG As String
         Get
             Return Settin("工具", "右弯钩")
@@ -68,7 +68,7 @@ Imports System.ComponentModel
         Set(ByVal value As String)
             CalSteelLine.GetDanPot(value)
             Settin("工具", "右弯钩") = value.Trim
-            Converter_WanGou.AddText(value)
+            FaBanJin_WanGou.AddText(value)
         End Set
     End Property
     <DisplayName("字高")> <Category("其它")>

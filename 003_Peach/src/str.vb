@@ -56,7 +56,7 @@ Public Class EMtext
                 Draw_Mtext.DrawText(wd, N, 400.0 * z, x0, y0 - 450.0 * z, 0)
                 y0 -= 500.0 * z
             Else
-                Draw_Mtext.DrawText(wd, "未命名", 100.0, 0, 0, 2)
+                Draw_Mtext.DrawText(wd, "未命名", 100.0, x0, y0, 2)
             End If
             ' Draws one separator above the first row, then one below each row, so n rows get
             ' n+1 lines.
@@ -252,7 +252,7 @@ End Class
 Public Class BlockReference_ObjectRule
     Inherits ObjectOverrule
 
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
+    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Integer
     Public Overrides Function DeepClone(ByVal dbObject As DBObject, ByVal ownerObject As DBObject, ByVal idMap As IdMapping, ByVal isPrimary As Boolean) As DBObject
         Dim Ret1 As Integer
         Ret1 = GetAsyncKeyState(17)

@@ -225,12 +225,12 @@ Public Class LineExplode
         xP.Extension(p0.X)
         Dim sp As Double() = xP.SPoint
 
-        Dim s$ = Expression.GetValue(Value(3).Value)
+        Dim s$ = Expression.GetValue(Value(3).Value, "偏距：")
 
         ' A text size that is not numeric or is below 100 becomes 100. The secondary label below
         ' uses t - 50.
         Dim t = CInt(Math.Max(Val(s), 100))
-        Dim k$ = Expression.GetValue(Value(3).Value)
+        Dim k$ = Expression.GetValue(Value(3).Value, "钢筋编号：")
         Dim t1$ = k
         If t1 <> "" Then
             Dim p5 As New Point3d(sp(0) - i * Math.Sin(ang) * (t + 80),
@@ -244,7 +244,7 @@ Public Class LineExplode
 
         Dim Js = Expression.GetJtouS(Value(3).Value)
         If Js IsNot Nothing Then
-            Dim JJ = Expression.GetValue(Value(3).Value)
+            Dim JJ = Expression.GetValue(Value(3).Value, "伸缩：")
             Dim jjj As Integer = Val(JJ)
             ' When the spec holds a segment list, the per-segment labels replace the single
             ' total-length label.
@@ -317,11 +317,11 @@ Public Class LineExplode
         xP.Extension(Value(2).Value)
         Dim sp As Double() = xP.SPoint
 
-        Dim s$ = Expression.GetValue(Value(3).Value)
+        Dim s$ = Expression.GetValue(Value(3).Value, "偏距：")
 
         Dim t = CInt(Math.Max(Val(s), 100))
 
-        Dim k$ = Expression.GetValue(Value(3).Value)
+        Dim k$ = Expression.GetValue(Value(3).Value, "钢筋编号：")
         Dim t1$ = k
         If t1 <> "" Then
             Dim p5 As New Point3d(sp(0) - i * Math.Sin(ang) * (t + 80),
@@ -335,7 +335,7 @@ Public Class LineExplode
 
         Dim Js = Expression.GetJtouS(Value(3).Value)
         If Js IsNot Nothing Then
-            Dim JJ = Expression.GetValue(Value(3).Value)
+            Dim JJ = Expression.GetValue(Value(3).Value, "伸缩：")
             Dim jjj As Integer = Val(JJ)
             DrawJtou2(line, Co, Sin, jjj, Js, Vec, i, Value, t, entitySet)
         Else
@@ -580,10 +580,10 @@ Public Class LineExplode
         ' perpendicular offsets.
         Dim p7() As Double = {Me0(0) + Math.Cos(ang) * 250 * i, Me0(1) + Math.Sin(ang) * 250 * i}
 
-        Dim ts$ = Expression.GetValue(Value(3).Value)
+        Dim ts$ = Expression.GetValue(Value(3).Value, "偏距：")
 
         Dim t = CInt(Math.Max(Val(ts), 100))
-        Dim t1$ = Expression.GetValue(Value(3).Value)
+        Dim t1$ = Expression.GetValue(Value(3).Value, "钢筋编号：")
 
         If t1 <> "" Then
             Dim p9 As New Point3d(p7(0) - i * Math.Sin(ang) * (t + 80),
@@ -598,7 +598,7 @@ Public Class LineExplode
 
         Dim JS As List(Of Integer) = Expression.GetJtouS(Value(3).Value)
         If JS IsNot Nothing Then
-            Dim js_L As Integer = Val(Expression.GetValue(Value(3).Value))
+            Dim js_L As Integer = Val(Expression.GetValue(Value(3).Value, "伸缩："))
             DrawJtou(line, Co, Sin, js_L, JS, Vec, i, Value, t, entitySet)
         Else
             Dim p9 As New Point3d(p7(0) + i * Math.Sin(ang) * (t + 40),

@@ -464,7 +464,7 @@ Public Class 整体识别
             If A >= 270 Then : A -= 360 : End If
             If A >= 180 Then : A -= 180 : End If
             Text = Symbol(DT.TextString)
-            DataType = GetDataType(Text)
+            DataType = Expression.GetDataType(Text)
             ' Texts that are not data keep DBText, X and Y unset.
             If DataType = 0 Then
                 isData = False

@@ -41,12 +41,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Database Database { get; }
         public Editor Editor { get; }
         public string Name => "Drawing1.dwg";
-        /// <summary>Runs a command the loaded plug-ins define; anything else is only logged.</summary>
-        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
-        {
-            string name = System.Text.RegularExpressions.Regex.Replace(command.Trim(), @"^(\^C)*[_.']*", "").Split(' ')[0];
-            if (!global::AutoCAD.Host.Run(name)) Editor.WriteMessage("command: " + command);
-        }
+        /// <summary>Runs a command the loaded plug-ins define, once the running command ends; anything else is only logged.</summary>
+        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand) => global::AutoCAD.Host.Send(command);
         public IDisposable LockDocument() => new Runtime.DisposableWrapper();
     }
 

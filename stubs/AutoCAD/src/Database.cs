@@ -245,6 +245,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (rule != null) rule.Explode(this, parts); else ExplodeOwn(parts);
         }
 
+        /// <summary>The grips offered for editing: a grip overrule's, else one grip at each defining point.</summary>
+        public void GetGripPoints(GripDataCollection grips, double curViewUnitSize, int gripSize, Vector3d curViewDir, GetGripPointsFlags bitFlags)
+        {
+            var rule = Overrule.For<GripOverrule>(this).FirstOrDefault() ?? new GripOverrule();
+            rule.GetGripPoints(this, grips, curViewUnitSize, gripSize, curViewDir, bitFlags);
+        }
+        /// <summary>Moves the given grips by offset: through a grip overrule, else the whole entity.</summary>
+        public void MoveGripPointsAt(GripDataCollection grips, Vector3d offset, MoveGripPointsFlags bitFlags)
+        {
+            var rule = Overrule.For<GripOverrule>(this).FirstOrDefault() ?? new GripOverrule();
+            rule.MoveGripPointsAt(this, grips, offset, bitFlags);
+        }
+        internal virtual IEnumerable<Point3d> GripPointsOwn() { yield return GeometricExtents.MinPoint; }
+
         internal static double SegDist(Point3d p, Point3d a, Point3d b)
         {
             var ab = b - a; double l2 = ab.DotProduct(ab);
@@ -905,7 +919,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class GripOverrule : Overrule
     {
-        public virtual void GetGripPoints(Entity entity, GripDataCollection grips, double curViewUnitSize, int gripSize, Vector3d curViewDir, GetGripPointsFlags bitFlags) { }
-        public virtual void MoveGripPointsAt(Entity entity, GripDataCollection grips, Vector3d offset, MoveGripPointsFlags bitFlags) { }
+        /// <summary>The default offers the entity's own grips and moves the whole entity.</summary>
+        public virtual void GetGripPoints(Entity entity, GripDataCollection grips, double curViewUnitSize, int gripSize, Vector3d curViewDir, GetGripPointsFlags bitFlags)
+        { foreach (var p in entity.GripPointsOwn()) grips.Add(new GripData { GripPoint = p }); }
+        public virtual void MoveGripPointsAt(Entity entity, GripDataCollection grips, Vector3d offset, MoveGripPointsFlags bitFlags) => entity.TransformBy(Matrix3d.Displacement(offset));
     }
 }

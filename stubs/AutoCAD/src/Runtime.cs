@@ -43,12 +43,14 @@ namespace Autodesk.AutoCAD.Runtime
         }
         public static void RemoveOverrule(RXClass target, Overrule overrule) =>
             rules.RemoveAll(p => p.Key == target.Type && p.Value == overrule);
-        /// <summary>The overrules of kind T that apply to o, when overruling is on.</summary>
+        /// <summary>Whether the overrule takes this object; the default takes every object of its class.</summary>
+        public virtual bool IsApplicable(RXObject overruledSubject) => true;
+        /// <summary>The overrules of kind T that apply to o, when overruling is on, in the order added.</summary>
         internal static IEnumerable<T> For<T>(object o) where T : Overrule
         {
             if (!Overruling) yield break;
             foreach (var p in rules.ToArray())
-                if (p.Value is T t && p.Key.IsInstanceOfType(o)) yield return t;
+                if (p.Value is T t && p.Key.IsInstanceOfType(o) && (!(o is RXObject x) || t.IsApplicable(x))) yield return t;
         }
     }
 
