@@ -14,6 +14,8 @@ Public Module Cad
 
     ''' <summary>A new empty drawing, the replies queued; windows are cancelled unless OnWindow says otherwise.</summary>
     Public Sub Start(ParamArray replies As Object())
+        ' As on the Chinese systems the plug-in is made for (its Chr codes need code page 936).
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("zh-CN")
         If Not Loaded Then
             Host.Load(GetType(Peach.ExtensionApp).Assembly)
             Loaded = True
