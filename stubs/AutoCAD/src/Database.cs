@@ -158,8 +158,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ResultBuffer GetXDataForApplication(string app)
         {
+            // Wildcards as in selection filters: "*" gives the first application's data.
             foreach (var p in xdata)
-                if (string.Equals(p.Key, app, StringComparison.OrdinalIgnoreCase))
+                if (EditorInput.SelectionFilter.Wild(app, p.Key))
                 {
                     var rb = new ResultBuffer(new TypedValue(1001, p.Key));
                     foreach (var v in p.Value) rb.Add(v);
