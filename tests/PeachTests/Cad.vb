@@ -26,12 +26,16 @@ Public Module Cad
         Answer = Sub(f) f.DialogResult = DialogResult.Cancel
         Clock?.Dispose()
         Clock = New Timer With {.Interval = 50}
+        ' The answer runs after the tick, with the clock going again, so that a window it opens is answered too.
         AddHandler Clock.Tick, Sub()
-                                   For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToList()
-                                       If Windows.Count > 20 Then f.Close() : Continue For
-                                       Windows.Add(f.Text)
-                                       Answer(f)
-                                   Next
+                                   Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                   If f Is Nothing Then Return
+                                   Clock.Stop()
+                                   Windows.Add(f.Text)
+                                   f.BeginInvoke(New Action(Sub()
+                                                                Clock.Start()
+                                                                If Windows.Count > 20 Then f.Close() Else Answer(f)
+                                                            End Sub))
                                End Sub
         Clock.Start()
     End Sub
