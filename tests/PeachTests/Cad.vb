@@ -17,6 +17,8 @@ Public Module Cad
         ' As on the Chinese systems the plug-in is made for (its Chr codes need code page 936).
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("zh-CN")
         If Not Loaded Then
+            ' Settings saved by an earlier run are not this run's.
+            IO.File.Delete(IO.Path.Combine(Peach.GetDLLPath(), "Peach.ini"))
             Host.Load(GetType(Peach.ExtensionApp).Assembly)
             Loaded = True
         End If

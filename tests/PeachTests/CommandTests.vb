@@ -100,6 +100,29 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub ESD_ends_on_a_reply_that_is_neither_a_direction_nor_a_scale()
+        Cad.Start("abc", P(0, 0), 2.0, Input.All)
+        Dim l = Cad.Add(New Line(P(100, 50), P(300, 50)))
+        Cad.Run("ESD")
+        Assert.Equal(P(100, 50), l.StartPoint)
+        Assert.Equal(3, Input.Count)
+    End Sub
+
+    <Fact>
+    Public Sub The_toolbar_gets_three_buttons_at_the_saved_place()
+        Cad.Start()
+        Peach.Settin("4.0", "ToolbarType") = "4"
+        Peach.Settin("4.0", "ToolbarX") = "120"
+        Peach.Settin("4.0", "ToolbarY") = "80"
+        Dim tb = Peach.MenuGroup.AddToolbarFF()
+        Assert.Equal("Peach", tb.Name)
+        Assert.Equal(3, tb.Count)
+        Assert.Equal("^C^C_X Value  ", tb.Item(1).Macro)
+        Assert.Equal({120, 80}, New Integer() {tb.Left, tb.Top})
+        Assert.True(tb.Visible)
+    End Sub
+
+    <Fact>
     Public Sub ELines_sends_the_width_script_clamped_to_100()
         Cad.Start(250)
         Cad.Run("ELines")

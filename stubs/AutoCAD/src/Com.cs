@@ -115,9 +115,11 @@ namespace AutoCAD
         public AcadMenu Menus => menus ?? (menus = new AcadMenu("Menus"));
         public AcadMenu Toolbars => toolbars ?? (toolbars = new AcadMenu("Toolbars"));
 
+        /// <summary>Inserts at a numeric index; any other index (such as "") adds at the end.</summary>
         private AcadMenu Insert(object index, AcadMenu m)
         {
-            Items.Insert(Math.Max(0, Math.Min(Items.Count, Convert.ToInt32(index))), m);
+            int i = index is string s && !int.TryParse(s, out _) ? Items.Count : Convert.ToInt32(index);
+            Items.Insert(Math.Max(0, Math.Min(Items.Count, i)), m);
             return m;
         }
         public AcadMenu Add(string name) => Insert(Items.Count, new AcadMenu(name));
