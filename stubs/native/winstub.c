@@ -58,3 +58,10 @@ int ReleaseDC(void *hwnd, void *hdc)
     gdip("GdipDeleteGraphics")(hdc);
     return 1;
 }
+
+/* user32 GetAsyncKeyState: no keyboard is read here, so no key is ever down. */
+short GetAsyncKeyState(int key)
+{
+    (void)key;
+    return 0;
+}

@@ -155,6 +155,15 @@ Public Class OverruleTests
     End Sub
 
     <Fact>
+    Public Sub BlockReference_ObjectRule_copies_a_tagged_wall_block_as_a_plain_one()
+        Cad.Start()
+        Dim b = Cad.Add(New BlockReference(P(0, 0), ObjectId.Null), "EWDSM50", 2)
+        Dim c = Host.Copy(b)
+        Assert.Equal(2, Cad.All(Of BlockReference).Count)
+        Assert.Equal(2, CInt(c.GetXDataForApplication("EWDSM50").AsArray(1).Value))
+    End Sub
+
+    <Fact>
     Public Sub LineExplode_turns_a_stirrup_line_into_its_outline_and_labels()
         Cad.Start()
         Dim l = Cad.Add(New Line(P(0, 0), P(2000, 0)), "Cg_Jzb", 5, {0.0, " 偏距： 150 偏距：; 钢筋编号： 3 钢筋编号：;", P3(0, 100, 100)})
