@@ -1,0 +1,22 @@
+Imports Peach
+
+''' <summary>The text rules of Expression that the bar data rests on.</summary>
+Public Class ExpressionTests
+    <Fact>
+    Public Sub RaiseA_replaces_the_codes_and_ends()
+        Dim t = "Jm A1 xqg y C20"
+        Expression.RaiseA(t)
+        Assert.Equal(";蠶C20", t)
+    End Sub
+
+    <Fact>
+    Public Sub GetChang2_reads_each_code_and_GetValue_the_value_SetValue_wrote()
+        Dim cd1, cd2 As Integer, cd3 As Integer = 9, m As String = Nothing
+        Dim t = "变 1 2 A;"
+        Assert.Equal(2, Expression.GetChang2(t, cd1, cd2, cd3, m))
+        Assert.Equal({1, 2, 0}, {cd1, cd2, cd3})
+        Dim d = ""
+        Expression.SetValue(d, "偏距：", "150")
+        Assert.Equal("150", Expression.GetValue(d, "偏距："))
+    End Sub
+End Class
