@@ -164,6 +164,19 @@ Public Class OverruleTests
     End Sub
 
     <Fact>
+    Public Sub LineExplode_turns_a_bar_with_a_lap_into_its_pieces_and_lengths()
+        Cad.Start()
+        Dim l = Bar()
+        Dim a = l.XData.AsArray.ToList
+        a.Add(New TypedValue(1010, P3(1200, 0, 600)))
+        l.XData = New ResultBuffer(a.ToArray)
+        Dim parts = Explode(l)
+        Assert.True(l.IsErased)
+        Assert.Equal({"C20@200", "1500", "2100"}, parts.OfType(Of DBText).Select(Function(t) t.TextString))
+        Assert.Equal(2, parts.OfType(Of Polyline).Count)
+    End Sub
+
+    <Fact>
     Public Sub LineExplode_turns_a_stirrup_line_into_its_outline_and_labels()
         Cad.Start()
         Dim l = Cad.Add(New Line(P(0, 0), P(2000, 0)), "Cg_Jzb", 5, {0.0, " 偏距： 150 偏距：; 钢筋编号： 3 钢筋编号：;", P3(0, 100, 100)})
