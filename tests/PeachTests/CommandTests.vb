@@ -91,7 +91,7 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub ESD_scales_the_selection_along_X_from_the_base_point()
+    Public Sub ESD_scales_the_selection_along_X()
         Cad.Start("大方", P(0, 0), 2.0, Input.All)
         Dim l = Cad.Add(New Line(P(100, 50), P(300, 50)))
         Cad.Run("ESD")
