@@ -436,7 +436,7 @@ namespace Earth
         [MethodImpl(MethodImplOptions.NoInlining)]
         public bool ReceiveInput(string txt,int t)
         {
-            SLength v = (SLength)txt;
+            SLength v = SLength.Extract(ref txt) ?? SLength.ZERO;
 
             // A zero length removes the leg only when it is the last one. A zero on an inner leg
             // falls through to the minimum check and is refused.
@@ -696,7 +696,7 @@ namespace Earth
         internal static Hpart Read(SnowFile f)
         {
             short a = f.ReadInt16();
-            SLength l = SLength.Read(f);
+            SLength l = f.ReadObject<SLength>();
             return new Hpart(a, l);
 
         }

@@ -9,8 +9,6 @@ using System.Reflection;
 using System.Runtime.CompilerServices;
 
 using Snow;
-using Snow.Geom;
-using EPlate;
 namespace BasePlate
 {
 	/// <summary>

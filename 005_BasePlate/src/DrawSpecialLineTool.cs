@@ -5,8 +5,6 @@ using System.Windows.Forms;
 
 using Snow;
 using Grand;
-using EGrand.算术;
-using Grand.Algebra;
 
 
 namespace BasePlate

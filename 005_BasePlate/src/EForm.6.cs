@@ -1,8 +1,6 @@
 using System.Windows.Forms;
 using Snow;
-using Snow.Geom;
 using Grand;
-using ECore.UI;
 using System.Runtime.CompilerServices;
 using System.IO.Compression;
 

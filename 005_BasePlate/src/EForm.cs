@@ -2,9 +2,7 @@
 using EControls;
 using ICSharpCode.SharpZipLib.Zip;
 using Snow;
-using Snow.Db;
 using BasePlate.Properties;
-using Snow.Tool;
 using System;
 using System.Collections.Generic;
 using System.Data.OleDb;

@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using System.ComponentModel;
 using System.Drawing;
-using Snow.Geom;
 using Snow;
 using Grand;
 using System.Drawing.Imaging;

@@ -1,10 +1,8 @@
 using Grand;
-using Grand.Display;
 using Snow;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BaseCAD;
 
 namespace BasePlate
 {

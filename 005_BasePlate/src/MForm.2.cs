@@ -1,4 +1,3 @@
-using Lead;
 using Grand;
 using Snow;
 using System.IO;

@@ -113,8 +113,6 @@ namespace BasePlate
 
         #region 控件
 
-        private System.ComponentModel.IContainer components;
-
         private Ribbon ribbon1;
 
         private RibbonTab ribbonTab1;

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using Snow;
-using EGrand.算术;
 using Grand;
 
 namespace BasePlate

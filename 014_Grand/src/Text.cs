@@ -21,6 +21,22 @@ namespace Grand
         }
 
         /// <summary>
+        /// Reads a whole number, with an optional sign, starting at i, and leaves i after it; null
+        /// (and i unmoved) when no digit is there.
+        /// </summary>
+        public static int? ReadInt(string v, ref int i)
+        {
+            int j = i;
+            if (j < v.Length && (v[j] == '+' || v[j] == '-')) j++;
+            int k = j;
+            while (k < v.Length && char.IsDigit(v[k])) k++;
+            if (k == j) return null;
+            int r = int.Parse(v.Substring(i, k - i));
+            i = k;
+            return r;
+        }
+
+        /// <summary>
         /// 将匹配到的放在Group中，参数del指是否删除匹配到的部分，删除完会修改参数中的v，并返回Group
         /// </summary>
         /// <param name="v"></param>
