@@ -28,19 +28,25 @@ namespace BasePlate
             switch (txt)
             {
                 case "editor":
+                case "钢筋放样":
+                case "局部放样":
+                case "划线转钢筋":
+                case "输出cad":
+                case "复制图元":
+                case "粘贴图元":
                     {
-                        Snow.SnowDraw sd = (Snow.SnowDraw)eFormMDI1.GetProperty("snowdraw");
+                        Snow.SnowDraw sd = (Snow.SnowDraw)eFormMDI1.GetProperty("Current_SnowDraw");
                         return sd;
                     }
                 case "geteditor":
                     {
-                        Snow.SnowDraw sd = (Snow.SnowDraw)eFormMDI1.GetProperty("snowdraw");
+                        Snow.SnowDraw sd = (Snow.SnowDraw)eFormMDI1.GetProperty("Current_SnowDraw");
                         return sd?.GetEditor;
                     }
                 case "fileclosing":
                 case "filesaveing":
                     {
-                        Grand.Drawing drwa = (Drawing)eFormMDI1.GetProperty("drawing1");
+                        Grand.Drawing drwa = (Drawing)eFormMDI1.GetProperty("Current_Drawing");
                         if (drwa != null)
                             if (val != null)
                                 if (val.GetType() == typeof(object[]))
@@ -61,7 +67,7 @@ namespace BasePlate
                     break;
                 case "getsetval":
                     {
-                        Grand.Drawing drwa = (Drawing)eFormMDI1.GetProperty("drawing1");
+                        Grand.Drawing drwa = (Drawing)eFormMDI1.GetProperty("Current_Drawing");
                         if (drwa != null)
                             if (val != null && val is string)
                                 return drwa.GetValue((string)val);
@@ -163,13 +169,13 @@ namespace BasePlate
                 { icon.Save(fs); }
             }
 
-            string basePath = @"Software\Classes";
+            string basePath = @"HKEY_CURRENT_USER\Software\Classes";
             string DebugFlagPath1 = @"\.JCS";
             string DebugFlagPath4 = @"\shell\open\command";
-            string DebugFlagPath5 = @"Software\Microsoft\Windows\CurrentVersion\App Paths\EGC.exe";
-            string DebugFlagPath52 = @"Software\Microsoft\Windows\CurrentVersion\Uninstall\EGC";
+            string DebugFlagPath5 = @"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\App Paths\EGC.exe";
+            string DebugFlagPath52 = @"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Uninstall\EGC";
             string cmd2 = Application.StartupPath + "\\E.exe";
-            string cmd1 = "\"" + Application.ExecutablePath + "\"" + "\"" + "%1" + "\"";
+            string cmd1 = "\"" + Application.ExecutablePath + "\"" + " \"" + "%1" + "\"";
             string cmd5 = "EGC";
 
             // Each registry value is read first and written only when it differs, so repeat
@@ -414,6 +420,7 @@ namespace BasePlate
                 catch (Exception es)
                 {
                     project = new EProject();
+                    FileCatalog.AddDrawing = project.AddDrawing;
                     project.AddDrawingEvent += AddDrawing;
                     MessageBox.Show(es.Message, "提示");
                 }
@@ -597,6 +604,9 @@ namespace BasePlate
         }
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]private void Print()
         {
+            var db = (Snow.SnowDraw)Snow.SnowAttribute.Command("editor", null);
+            if (db == null) return;
+            db.Command(new Snow.SnowDraw.CommandVoid(Printing));
         }
 
 

@@ -134,7 +134,7 @@ namespace BasePlate
 				FormCollection fc = System.Windows.Forms.Application.OpenForms;
 				for (int i = 0; i < fc.Count; i++)
 				{
-					if (fc[i] is CADForm) { } else if (fc[i] is JCForm) { }
+					if (fc[i] is CADForm) { } else if (fc[i] is CADForm) { }
 				}
 			}
 		}

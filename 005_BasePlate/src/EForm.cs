@@ -12,7 +12,6 @@ using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
-using ToCAD;
 using Point = System.Drawing.Point;
 using Font = System.Drawing.Font;
 using System.Security.Cryptography;
@@ -110,6 +109,7 @@ namespace BasePlate
             // the catalogue and property panels exist, so their load methods can rely on all of
             // these.
             Loaddll();//加载dll文件之前，先加载程序集
+            pushPanel1.Items.AddItemControl(new FreeDrawControl(), "钢筋放样", false, null);
 
             // A value of zero or less keeps the SnowDraw default. The same applies to CROSSBOX
             // below.
@@ -131,7 +131,7 @@ namespace BasePlate
         #region -- *窗体加载 EForm_Load* --
         private void EForm_Load(object sender, EventArgs e)
         {
-            bool f = Settings.Default.c;
+            string f = Settings.Default.c;
             this.AddPathMenuItem();//增加路径菜单
             // argv[0] is the program path, so argv[1] is the first file passed in, for example by
             // a file association. Any further arguments are ignored.

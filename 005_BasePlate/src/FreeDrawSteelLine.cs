@@ -6,6 +6,7 @@ using Snow;
 using ToCAD;
 using Grand;
 using Entity = ToCAD.Entity;
+using Utility = ToCAD.Utility;
 
 namespace BasePlate
 {
@@ -24,6 +25,19 @@ namespace BasePlate
         /// An empty string means "do not set a layer". InCAD sets it before each entity is drawn.
         /// </summary>
         private string Layer;
+
+        /// <summary>
+        /// Draws into the connected CAD drawing: the point sp of this drawing lands on the CAD
+        /// point cp.
+        /// </summary>
+        public OutGeometry(Point2d sp, Point2d cp, Dictionary<string, DimType> dims)
+            : base(null, sp, sp, new Point2d(1, 1), 0, 1, 1, dims)
+        {
+            minPt = sp;
+            CadPt = cp;
+            Layer = "";
+            worldMatrax = Matrax3d.CreateTranslated(new Vector3d(-sp.X, -sp.Y, 0));
+        }
         /// <summary>
         /// 设置Layer
         /// </summary>

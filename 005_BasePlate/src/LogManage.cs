@@ -166,4 +166,9 @@ namespace BasePlate
             return;
         }
     }
+    enum ELogType
+    {
+        DEBUG,
+        ERROR
+    }
 }

@@ -130,7 +130,7 @@ namespace BasePlate
             string filesub3 = "\\Command";
             string subIco = "\\DefaultIcon";
             // The command is the quoted executable path followed by the quoted "%1".
-            string Com = "\"" + Application.ExecutablePath + "\"" + "\"" + "%1" + "\"";
+            string Com = "\"" + Application.ExecutablePath + "\"" + " \"" + "%1" + "\"";
 
             string Icon = Application.StartupPath + "\\.EGC\\egc.ico";
             string value;
@@ -156,15 +156,15 @@ namespace BasePlate
             {
                 Microsoft.Win32.Registry.SetValue(filesup + filesub1 + filesub2, "", Com);
             }
-            value = (string)Microsoft.Win32.Registry.GetValue(filesub3, "", "");
-            if (value != Icon)
+            value = (string)Microsoft.Win32.Registry.GetValue(filesup + filesub1 + filesub2 + filesub3, "", "");
+            if (value != Com)
             {
-                Microsoft.Win32.Registry.SetValue(filesub3, "", Icon);
+                Microsoft.Win32.Registry.SetValue(filesup + filesub1 + filesub2 + filesub3, "", Com);
             }
-            value = (string)Microsoft.Win32.Registry.GetValue(subIco, "", "");
+            value = (string)Microsoft.Win32.Registry.GetValue(filesup + subIco, "", "");
             if (value != "\"" + Icon + "\"")
             {
-                Microsoft.Win32.Registry.SetValue(subIco, "", "\"" + Icon + "\"");
+                Microsoft.Win32.Registry.SetValue(filesup + subIco, "", "\"" + Icon + "\"");
             }
         }
 
@@ -371,7 +371,9 @@ namespace BasePlate
             }
             else
             {
-                color = System.Drawing.Color.FromName(text);
+                // The items read "红(1)" to "灰(8)": the number is the AutoCAD colour index.
+                int aci = (int)Grand.Text.Val(text.Substring(text.IndexOf('(') + 1));
+                color = aci >= 1 && aci <= 8 ? new[] { System.Drawing.Color.Red, System.Drawing.Color.Yellow, System.Drawing.Color.Lime, System.Drawing.Color.Cyan, System.Drawing.Color.Blue, System.Drawing.Color.Magenta, System.Drawing.Color.White, System.Drawing.Color.Gray }[aci - 1] : System.Drawing.Color.FromName(text);
                 ComboBox_color.Image = button.SmallImage;
             }
 
@@ -518,6 +520,7 @@ namespace BasePlate
             catch (Exception ex)
             {
                 project = new EProject();
+                this.FileCatalog.AddDrawing = this.project.AddDrawing;
                 project.AddDrawingEvent += AddDrawing;
                 System.Windows.Forms.MessageBox.Show(ex.Message, "打开文件异常");
             }

@@ -12,7 +12,7 @@ using System.Threading;
 using BasePlate.Properties;
 using Grand;
 using ICSharpCode.SharpZipLib.Zip;
-using ToCAD;
+using Snow;
 
 namespace BasePlate
 {

@@ -6,6 +6,9 @@ namespace BasePlate
 {
 	public partial class MForm : Form
 	{
+		/// <summary>The project file's type, also its extension.</summary>
+		private const string EGC = "EGC";
+		private const string Filter = "S-E夹角板文件(*." + EGC + ")|*." + EGC;
 		protected override void WndProc(ref Message m)
 		{
 			// Default handling runs first, so its result stands wherever the checks below set

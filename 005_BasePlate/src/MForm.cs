@@ -17,6 +17,8 @@ using System.Windows.Forms;
 
 using EControls;
 
+using Grand;
+
 
 
 namespace BasePlate

@@ -12,6 +12,9 @@ namespace BasePlate
     class SteelLineEndGrip : Grip
     {
         internal SteelLine SteelLine;
+        public SteelLineEndGrip(Point3d pt, object obj) : base(pt, obj)
+        {
+        }
         public override void Draw(Geometry g, double z)
         {
             base.Draw(g, z);
@@ -623,7 +626,7 @@ namespace BasePlate
                         jle.BH = bianhao;
                         jle.BZ = "";
                         jle.Cang = (int)Utility.Val(m.Groups[7].Value);
-                        jle.JB = new JB_ZJ(new JB(m.Groups[3].Value), new ZJ((m.Groups[5].Value)));
+                        jle.JB = new JB_ZJ((JB)m.Groups[4].Value, (float)new ZJ((m.Groups[5].Value)));
                         jle.SL = (int)Utility.Val(m.Groups[1].Value);
                         jle.LEN = new string[] { jle.Cang.ToString() };
                         outS.Add(jle);

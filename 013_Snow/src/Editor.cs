@@ -344,7 +344,7 @@ namespace Snow
         /// <summary>
         /// Called directly rather than through Doc.Invoke, so it runs on the caller's thread.
         /// </summary>
-        public void PrintingEntity(Graphics g, List<Entity> es, Point2d minPt, Point2d maxPt, Rectangle size, bool zoom, int ColorMode, float LineW, float textLineW)
+        public void PrintingEntity(Graphics g, List<Entity> es, Point2d minPt, Point2d maxPt, Rectangle size, bool zoom, int ColorMode, float LineW = 1f, float textLineW = 1f)
         {
             Doc.PrintingEntity(g, es, minPt, maxPt, size, zoom, ColorMode, LineW, textLineW);
         }

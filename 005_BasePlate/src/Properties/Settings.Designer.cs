@@ -1,6 +1,7 @@
 using System.CodeDom.Compiler;
 using System.Configuration;
 using System.Diagnostics;
+using System.Reflection;
 using System.Runtime.CompilerServices;
 
 namespace BasePlate.Properties
@@ -102,6 +103,26 @@ namespace BasePlate.Properties
 			{
 				this[eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69776)] = value;
 			}
+		}
+
+		/// <summary>
+		/// The protector's look-up (stubs/Protector) hands each accessor a placeholder instead of its
+		/// property's name, and a getter and its setter different ones. The setting read or written
+		/// is the one of the property whose accessor calls; other callers use the name they give.
+		/// </summary>
+		public override object this[string propertyName]
+		{
+			[MethodImpl(MethodImplOptions.NoInlining)]
+			get { return base[Caller(propertyName)]; }
+			[MethodImpl(MethodImplOptions.NoInlining)]
+			set { base[Caller(propertyName)] = value; }
+		}
+
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		private static string Caller(string name)
+		{
+			MethodBase m = new StackFrame(2).GetMethod();
+			return m.DeclaringType == typeof(Settings) && m.IsSpecialName ? m.Name.Substring(4) : name;
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
