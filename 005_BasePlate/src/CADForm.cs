@@ -73,20 +73,31 @@ namespace BasePlate
 				
 				if(snowDraw.OpenDwg(fd.FileName) == false)
 				{
-					OpenThread.Abort();
+					CloseShow();
 					MessageBox.Show ("该文件不是标准A4（297×210mm的DXF或DWG格式文件），请选择重新导出(标准A4)。");
 				}
 				else
 				{
-					OpenThread.Abort();
+					CloseShow();
 				}
-				myFileShowForm.Close();
 				
 			}
 
 		}
 		
 		
+		/// <summary>
+		/// Closes the splash on its own thread once it is up, and waits for that thread to end.
+		/// </summary>
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		private void CloseShow()
+		{
+			while (OpenThread.IsAlive && (myFileShowForm == null || !myFileShowForm.IsHandleCreated))
+				Thread.Sleep(10);
+			if (OpenThread.IsAlive)
+				myFileShowForm.Invoke(new Action<FileShowForm>(FileShowForm.CloseForm), myFileShowForm);
+			OpenThread.Join();
+		}
 		/// <summary>
 		/// Returns null when the name is not a type in the Snow assembly; otherwise the type needs
 		/// a public parameterless constructor.

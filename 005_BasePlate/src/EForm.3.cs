@@ -56,7 +56,8 @@ namespace BasePlate
 			sec.Reduction();
 			byte[] bytes = f.ToArray();
 			f.Close();
-			System.Windows.Forms.Clipboard.SetDataObject(bytes, true);
+			// Wrapped under its type's name, as .NET wraps it; Mono's clipboard keeps only wrapped data.
+			System.Windows.Forms.Clipboard.SetDataObject(new System.Windows.Forms.DataObject(typeof(byte[]).FullName, bytes), true);
 		}
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		void Paste()

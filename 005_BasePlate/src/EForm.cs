@@ -109,7 +109,7 @@ namespace BasePlate
             // the catalogue and property panels exist, so their load methods can rely on all of
             // these.
             Loaddll();//加载dll文件之前，先加载程序集
-            pushPanel1.Items.AddItemControl(new FreeDrawControl(), "钢筋放样", false, null);
+            pushPanel1.Items.AddItemControl(new FreeDrawControl(), "钢筋放样", true, null);
 
             // A value of zero or less keeps the SnowDraw default. The same applies to CROSSBOX
             // below.

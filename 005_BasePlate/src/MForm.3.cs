@@ -92,7 +92,8 @@ namespace BasePlate
 			draw.Reduction();
 			byte[] data = file.ToArray();
 			file.Close();
-			Clipboard.SetDataObject(data, true);
+			// Wrapped under its type's name, as .NET wraps it; Mono's clipboard keeps only wrapped data.
+			Clipboard.SetDataObject(new DataObject(typeof(byte[]).FullName, data), true);
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

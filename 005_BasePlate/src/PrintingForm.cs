@@ -273,6 +273,9 @@ namespace BasePlate
 			}
 			this.printDocument1.PrinterSettings.Copies = (short)decimal.ToInt16(this.numericUpDown.Value);
 			this.printDocument1.PrinterSettings.PrinterName = this.toolStripComboBox2.Items[this.toolStripComboBox2.SelectedIndex].ToString();
+			// Mono's preview leaves its own controller on the document, which would print into the
+			// preview again.
+			this.printDocument1.PrintController = new StandardPrintController();
 			this.printDocument1.Print();
 			base.Close();
 		}

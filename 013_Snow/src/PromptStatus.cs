@@ -19,6 +19,6 @@ namespace Snow
         Other = 6,
         // The names the host's tools use.
         Ok = OK,
-        Normal = None
+        Normal = OK
     }
 }
