@@ -17,6 +17,8 @@ using System.Windows.Forms;
 
 using EControls;
 
+using Grand;
+
 
 
 namespace BasePlate
@@ -112,8 +114,6 @@ namespace BasePlate
 
 
         #region 控件
-
-        private System.ComponentModel.IContainer components;
 
         private Ribbon ribbon1;
 

@@ -21,6 +21,7 @@ namespace Tests.DataTables
         public ModalReplies(string fileName = null)
         {
             this.fileName = fileName;
+            MonoDialogs.ForgetLastFolder();
             timer.Tick += (o, e) => Reply();
             timer.Start();
         }

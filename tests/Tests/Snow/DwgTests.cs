@@ -205,6 +205,7 @@ EOF
             string path = Temp("plan.dxf", Plan.Replace("AC1015", "AC1032"));
             string copy = Path.Combine(Path.GetDirectoryName(path), "plan(\u8f6c\u6362).dwg");
             string said = null;
+            MonoDialogs.ForgetLastFolder();
             var timer = new Timer { Interval = 100 };
             // Answers the program's open dialog with the file, and reads and closes its message.
             timer.Tick += (s, a) =>
