@@ -34,6 +34,12 @@ namespace BasePlate
                 case "输出cad":
                 case "复制图元":
                 case "粘贴图元":
+                case "绘图-钢筋图":
+                case "修改-删水平筋":
+                case "绘图-立筋":
+                case "绘图-墙筋 采集":
+                case "修改-匹配钢筋图":
+                case "修改-修改水平筋":
                     {
                         Snow.SnowDraw sd = (Snow.SnowDraw)eFormMDI1.GetProperty("Current_SnowDraw");
                         return sd;

@@ -44,24 +44,37 @@ namespace BasePlate
             return res;
         }
 
-        /// <summary>Sends the rows to the schedule program through Grand's BookOutput.</summary>
+        /// <summary>
+        /// Sends the rows to the schedule program through Grand's BookOutput: JianTu rows, and table
+        /// rows as BookOutputF gives them (name, shape, lengths, spec, count "n" or "n*m", note).
+        /// </summary>
         public static void WriteJianTuList(List<object> rows)
         {
             var b = new BookOutput();
-            foreach (var t in rows.OfType<JianTu>())
+            foreach (var o in rows)
             {
+                var r = o as string[];
+                if (r != null)
+                {
+                    b.Start();
+                    b.AddBH(r[0]);
+                    b.JBZJ = r[3];
+                    var n = r[4].Split('*');
+                    b.SL = (int)Text.Val(n[0]);
+                    b.JSL = n.Length > 1 ? (int)Text.Val(n[1]) : 0;
+                    b.BeiZhu = r[5];
+                    AddLengths(b, r[2].Split(';'));
+                    b.End();
+                }
+                var t = o as JianTu;
+                if (t == null)
+                    continue;
                 b.Start();
                 b.AddBH(t.BH);
                 b.JBZJ = new JB_2ZJ(t.JB.JB, t.JB.ZJ);
                 b.SL = t.SL;
                 b.BeiZhu = t.BZ;
-                foreach (var s in t.LEN ?? new string[0])
-                {
-                    string v = s;
-                    var len = SLength.Extract(ref v);
-                    if (len != null)
-                        b.AddLength(len.Value);
-                }
+                AddLengths(b, t.LEN ?? new string[0]);
                 if (t.LWG != null && t.LWG.Length > 0)
                     b.SetLwg(t.LWG[0], t.LWG.Skip(1).Select(x => (int)Text.Val(x)).ToArray());
                 if (t.RWG != null && t.RWG.Length > 0)
@@ -69,6 +82,17 @@ namespace BasePlate
                 b.End();
             }
             b.SendOut();
+        }
+
+        static void AddLengths(BookOutput b, string[] lens)
+        {
+            foreach (var s in lens)
+            {
+                string v = s;
+                var len = SLength.Extract(ref v);
+                if (len != null)
+                    b.AddLength(len.Value);
+            }
         }
     }
 

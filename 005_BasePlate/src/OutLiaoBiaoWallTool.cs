@@ -38,7 +38,7 @@ namespace BasePlate
                 PS[i].GetJinData(JDS[i]);
             }
             List<Object> ls = new List<Object>();
-            WS.Sort((t1, t2) => { if (Utility.MCompare(t1.Name, t2.Name)) return 1; return 0; });
+            WS.Sort((t1, t2) => { if (Utility.MCompare(t1.Name, t2.Name)) return 1; if (Utility.MCompare(t2.Name, t1.Name)) return -1; return 0; });
             while (WS.Count > 0)
             {
                 String name = WS[0].Name;

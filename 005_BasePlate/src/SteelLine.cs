@@ -390,6 +390,18 @@ namespace BasePlate
             Created();
         }
 
+        /// <summary>
+        /// A stirrup laid flat: one side from sp to ep, the ends closing it w wide to one side (the
+        /// far side as the right end's second leg). Null when it has no length or width.
+        /// </summary>
+        public static SteelLine CreateStirrup(SL_2JB_2ZJ spec, Point2d sp, Point2d ep, double w)
+        {
+            int len = (int)Math.Round((ep - sp).Length());
+            if (len <= 0 || w <= 0)
+                return null;
+            return new SteelLine(spec, sp, ep, 0.5) { LEnd = new SteelEnd_1((int)w, 90, true), REnd = new SteelEnd_2(w, -len, 90, true) };
+        }
+
         public override void Draw(Geometry g)
         {
             var len = Length;

@@ -475,11 +475,11 @@ namespace BasePlate
             {
                 for (int i = 0; i < result.Value.Length; i++)
                 {
-                    var properInfos = result.Value[i].GetType().GetProperty(p);
+                    var properInfos = Array.Find(result.Value[i].GetType().GetProperties(), q => Attribute.GetCustomAttribute(q, typeof(DisplayNameAttribute)) is DisplayNameAttribute d && d.DisplayName == p);
                     if (properInfos != null)
                     {
-                        // Each target is rebuilt with Created only when it has a property with
-                        // that name.
+                        // Each target is rebuilt with Created only when it has a property shown
+                        // under that name.
                         properInfos.SetValue(result.Value[i], Property_Value, null);
                         result.Value[i].Created();
                     }

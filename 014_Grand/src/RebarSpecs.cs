@@ -361,6 +361,11 @@ namespace Grand
             get { return new SL_2JB_2ZJ((int)SL, JB1, ZJ1, JB2, ZJ2); }
         }
 
+        public static implicit operator SL_2JB_2ZJ(SL_2JB_2ZJ_JJ v)
+        {
+            return v.SL_2JB_2ZJ;
+        }
+
         public override string ToString()
         {
             return SL_2JB_2ZJ + (JJ > 0 ? "@" + JJ : "");
