@@ -110,7 +110,6 @@ namespace BasePlate
             // these.
             Loaddll();//加载dll文件之前，先加载程序集
             pushPanel1.Items.AddItemControl(new FreeDrawControl(), "钢筋放样", false, null);
-            pushPanel1.Items.AddItemControl(new WallGrapControl(), "墙钢筋图", false, null);
 
             // A value of zero or less keeps the SnowDraw default. The same applies to CROSSBOX
             // below.
@@ -126,6 +125,7 @@ namespace BasePlate
             }
 
             SnowDraw.CURSORCOLOR = (System.Drawing.Color)Utility.Option["用户设置", "CURSORCOLOR"];//十字线颜色
+            pushPanel1.Items.AddItemControl(new WallGrapControl(), "墙钢筋图", false, null);
         }
         #endregion
 

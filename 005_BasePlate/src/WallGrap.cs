@@ -117,20 +117,20 @@ namespace BasePlate
 
         /// <summary>
         /// Where the line of vertical bars p runs in the wall's outline (the axis, half the width to
-        /// each side, 1 of tolerance), that part is added to wl; false when it misses the wall.
+        /// each side), that part is added to wl; false when it misses the wall.
         /// </summary>
         public bool Intersect(WallGrapPoint p, List<SegmentLine2d> wl)
         {
             var u = (ep - sp).Normal();
             var a = p.StartPoint;
             var d = p.EndPoint - a;
-            double h = width / 2.0 + 1, t0 = 0, t1 = 1;
+            double h = width / 2.0, t0 = 0, t1 = 1;
             // Along the axis, then across it: place of a, change over a→b, and the two bounds.
-            foreach (var f in new[] { new[] { u * (a - sp), u * d, -1, (ep - sp).Length() + 1 }, new[] { u.Rotate90() * (a - sp), u.Rotate90() * d, -h, h } })
+            foreach (var f in new[] { new[] { u * (a - sp), u * d, 0, (ep - sp).Length() }, new[] { u.Rotate90() * (a - sp), u.Rotate90() * d, -h, h } })
             {
                 if (Math.Abs(f[1]) < 1e-9)
                 {
-                    if (f[0] < f[2] || f[0] > f[3])
+                    if (f[0] < f[2] - 1e-6 || f[0] > f[3] + 1e-6)
                         return false;
                     continue;
                 }
@@ -149,7 +149,7 @@ namespace BasePlate
         {
             var u = (ep - sp).Normal();
             double x = u * (d.PT - sp), y = u.Rotate90() * (d.PT - sp);
-            return x >= -1 && x <= (ep - sp).Length() + 1 && Math.Abs(y) <= width / 2.0 + 1;
+            return x >= -1e-6 && x <= (ep - sp).Length() + 1e-6 && Math.Abs(y) <= width / 2.0 + 1e-6;
         }
 
         /// <summary>
@@ -203,7 +203,7 @@ namespace BasePlate
             if (v.JJ <= 0 || wl.Count == 0)
                 return;
             int along = wl.Sum(s => Utility.GetSL(Utility.GetLen_1(s.Vector().Length()), v.JJ, 0.3));
-            var b = new BookOutputF { Name = name };
+            var b = new BookOutputF();
             b.Start();
             b.JBZJ = new JB_2ZJ(v.JB, v.ZJ);
             b.SL = along * Utility.GetSL((int)height - 100, v.JJ, 0.3);

@@ -196,7 +196,7 @@ namespace BasePlate
                 set
                 {
                     // Text that can't be parsed leaves the stored value untouched. The first "n/m"
-                    // left after extraction is appended, and GetLiJin reads it back.
+                    // left after extraction is appended after a space, and GetLiJin reads it back.
                     JB_2ZJ_JJ? parsed = JB_2ZJ_JJ.Extract(ref value, true);
                     if (!parsed.HasValue) return;
                     string s = parsed.ToString();
@@ -204,7 +204,7 @@ namespace BasePlate
                     if (Regex.IsMatch(value, @"\d+/\d+"))
                     {
                         Match match = Regex.Match(value, @"\d+/\d+");
-                        s += match.Value.ToLower();
+                        s += " " + match.Value.ToLower();
                     }
                     Utility.Option["墙钢筋图", "立筋"] = (BVal)s;
                 }
