@@ -125,6 +125,7 @@ namespace BasePlate
             }
 
             SnowDraw.CURSORCOLOR = (System.Drawing.Color)Utility.Option["用户设置", "CURSORCOLOR"];//十字线颜色
+            pushPanel1.Items.AddItemControl(new WallGrapControl(), "墙钢筋图", false, null);
         }
         #endregion
 
