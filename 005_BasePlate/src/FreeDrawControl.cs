@@ -92,7 +92,7 @@ namespace BasePlate
             // and BHao is not changed.
             if (string.IsNullOrWhiteSpace(tHao)) return "";
             //如果找到了编号就替换
-            string Reg = @"\Ⓑ(?<num>[\d]+)[^\d]";
+            string Reg = @"\Ⓑ(?<num>[\d]+)(?!\d)";
             if (System.Text.RegularExpressions.Regex.IsMatch(tHao, Reg))
             {
                 System.Text.RegularExpressions.Match match = System.Text.RegularExpressions.Regex.Match(tHao, Reg);
@@ -102,7 +102,7 @@ namespace BasePlate
                 // BHao is rewritten with the next number, so the next call gives the following
                 // rebar number.
                 int i = (int)Grand.Text.Val(num) + 1; //组成后面的编号
-                tHao = new System.Text.RegularExpressions.Regex(Reg).Replace(tHao, i + "Ⓑ" + match.Groups[0].Value, 1);
+                tHao = new System.Text.RegularExpressions.Regex(Reg).Replace(tHao, "Ⓑ" + i, 1);
                 this.Setup.BHao = tHao;
                 //在界面中才会显示更改的编号
                 this.propertyGrid1.SelectedObject = this.Setup;

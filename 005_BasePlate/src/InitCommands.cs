@@ -114,6 +114,8 @@ namespace BasePlate
 					text += nn + ",";
 			};
 			string ta;
+			// The lengths are typed and kept separated by ','; each is read as a "(…)" piece.
+			txt = "(" + txt.Replace(",", ")(") + ")";
 			for (ta = Utility.Extract(ref txt, "(", ")"); ta != ""; ta = Utility.Extract(ref txt, "(", ")"))
 			{
 				f(ta);
@@ -132,6 +134,8 @@ namespace BasePlate
 					vs.Add(nn);
 			};
 			string ta;
+			// The lengths are typed and kept separated by ','; each is read as a "(…)" piece.
+			txt = "(" + txt.Replace(",", ")(") + ")";
 			for (ta = Utility.Extract(ref txt, "(", ")"); ta != ""; ta = Utility.Extract(ref txt, "(", ")"))
 			{
 				f(ta);

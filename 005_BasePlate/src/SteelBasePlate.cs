@@ -243,10 +243,6 @@ namespace BasePlate
                 line.BZstring = "@" + JBZJ.JJ;
                 line.YuanCai = YanCai;
                 line.JeTouJiShuan(JType, JText);//设置接头
-                #region 设置编号
-                if (GetHao != null)
-                    line.NumString = GetHao();
-                #endregion
             }
 
             return line.SL > 0;

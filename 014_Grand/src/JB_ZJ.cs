@@ -60,7 +60,10 @@ namespace Grand
         /// <returns>如果可以，则返回结构，否则返回空</returns>
         public static JB_ZJ? Extract(ref string txt, bool del = false)
         {
-            // txt must not be null, since Regex.IsMatch throws on null.
+            if (string.IsNullOrEmpty(txt))
+            {
+                return null;
+            }
             if (ExpRegex == null)
             {
                 ExpRegex = new Regex(Exp);

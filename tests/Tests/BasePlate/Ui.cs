@@ -157,9 +157,10 @@ namespace Tests.BasePlate
             Pump();
         }
 
-        /// <summary>A click with no prompt waiting (picking, grips).</summary>
+        /// <summary>A click with no prompt waiting (picking, grips) on the painted canvas.</summary>
         public static void Pick(SnowDraw d, double x, double y)
         {
+            d.Draw();
             var p = d.FormPoint(new Point3d(x, y, 0));
             Mouse(d, "OnMouseMove", MouseButtons.None, p);
             Mouse(d, "OnMouseDown", MouseButtons.Left, p);
