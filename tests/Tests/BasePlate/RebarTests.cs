@@ -274,5 +274,50 @@ namespace Tests.BasePlate
                 Assert.Contains("TEXT \"3\"", cad);
             }
         }
-    }
+    
+        [Fact]
+        public void RebarEntitiesKeepTheirEndsJointsAndLayoutThroughTheProjectFile()
+        {
+            var bar = new SteelLine(new SL_2JB_2ZJ_JJ("4B14").SL_2JB_2ZJ, new Point2d(0, 0), new Point2d(20000, 0), 0.5) { NumString = "5", LEnd = SteelEnd.NewEnd("90~150+90~200"), REnd = new SteelEnd_1(300, 90, true) };
+            bar.JeTouJiShuan(JointType.Daje, "");
+            var layout = new SpecialLine(new JB_2ZJ_JJ("C12/10@150"), new Line2d(new Point2d(0, 0), new Point2d(0, 1)), new Line2d(new Point2d(1000, 0), new Point2d(1200, 2000)), new Point2d(500, 0), new Point2d(500, 2000)) { LinVal = 40, QbLong = 50 };
+            var project = new EProject();
+            project.AddDrawing("", new Entity[] { bar, layout });
+            var path = Temp(".JCS");
+            project.SaveFile(path);
+            var again = new EProject();
+            again.OpenFile(path);
+            var es = again.DrawingS[0].EntityS;
+            var b = (SteelLine)es[0];
+            Assert.Equal("4B14", b.JBZJString);
+            Assert.Equal("5", b.NumString);
+            Assert.True(SteelEnd.Identical(bar.LEnd, b.LEnd));
+            Assert.Equal(bar.REnd.Length(14), b.REnd.Length(14));
+            Assert.Equal(bar.JeTouCount, b.JeTouCount);
+            Assert.Equal(bar.GetJeTou(1).X, b.GetJeTou(1).X);
+            var l = (SpecialLine)es[1];
+            Assert.Equal("C12/10@150", l.JBZJ.ToString());
+            Assert.Equal(layout.Bars().Select(x => Math.Round(x.Vector().Length(), 3)), l.Bars().Select(x => Math.Round(x.Vector().Length(), 3)));
+        }
+
+        [Fact]
+        public void SpecsReadCountGradeDiametersAndSpacing()
+        {
+            var s = new SL_2JB_2ZJ_JJ("4B14/C12 @ 100");
+            Assert.Equal(4u, s.SL);
+            Assert.Equal("4B14/C12@100", s.ToString());
+            // A grade letter is required; text without one is no spec (count and spacing stay 0).
+            Assert.Equal(0f, new SL_2JB_2ZJ_JJ("14@100").ZJ1);
+            Assert.Equal("B12@150", new JB_2ZJ_JJ("B12@150").ToString());
+            Assert.True(JB_2ZJ_JJ.isJB_2ZJ_JJ(" B12/10@150 "));
+            Assert.False(JB_2ZJ_JJ.isJB_2ZJ_JJ("B12"));
+            var t = "底筋 3B16@200 面筋";
+            var c = SL_JB_ZJ_JJ.Create(ref t, "@").Value;
+            Assert.Equal(3, c.SL);
+            Assert.Equal(200, c.JJ);
+            Assert.Equal("底筋 \n 面筋", t);
+            JB_ZJ_JJ spacingOnly = "10@200";
+            Assert.Equal("10@200", spacingOnly.ToString());
+        }
+}
 }
