@@ -37,6 +37,86 @@ namespace Snow
 
 
         /// <summary>
+        /// An outline that cuts bars (see Division): each cut end is moved offset back from the
+        /// edge it meets. A negative offset moves none, the caller lengthening the ends itself.
+        /// </summary>
+        public Polygon(IList<Point2d> ps, int offset) : this(ps)
+        {
+            m_Offset = Math.Max(0, offset);
+        }
+
+        private int m_Offset;
+
+        /// <summary>The edges, the last closing back to the first vertex; null below two vertices.</summary>
+        public List<SegmentLine2d> Lines
+        {
+            get { return Count < 2 ? null : Enumerable.Range(0, Count).Select(GetLine).ToList(); }
+        }
+
+        public int LineCount { get { return Count < 2 ? 0 : Count; } }
+
+        public SegmentLine2d GetLine(int i)
+        {
+            return new SegmentLine2d(At(i), At(i + 1));
+        }
+
+        public Point2d MinPoint { get { return new Point2d(m_X1, m_Y1); } }
+
+        public Point2d MaxPoint { get { return new Point2d(m_X2, m_Y2); } }
+
+        /// <summary>A piece of a bar; St and Et mark an end made by a cut at the outline.</summary>
+        public class Line
+        {
+            public Point2d SP, EP;
+            public bool St, Et;
+            /// <summary>The direction the piece had when made, so a shift that turns it back shows.</summary>
+            public readonly Vector2d Vector;
+
+            public Line(Point2d sp, Point2d ep)
+            {
+                SP = sp;
+                EP = ep;
+                Vector = (ep - sp).Normal();
+            }
+        }
+
+        public List<SegmentLine2d> Division(SegmentLine2d l, int keep)
+        {
+            return Division(new Line(l.StartPoint, l.EndPoint), keep).Select(p => new SegmentLine2d(p.SP, p.EP)).ToList();
+        }
+
+        /// <summary>
+        /// Cuts li where it crosses the edges. Each cut end stands the offset back from its edge,
+        /// and pieces that this leaves empty are dropped. keep 2 returns only the pieces inside the
+        /// outline; any other value returns every piece, so one not crossed comes back whole.
+        /// Example: offset 50, a bar from x=-100 to 1100 through a square 0..1000 gives, with keep
+        /// 2, the piece 50..950.
+        /// </summary>
+        public List<Line> Division(Line li, int keep)
+        {
+            var s = new SegmentLine2d(li.SP, li.EP);
+            var ts = new List<double> { 0, li.Vector * (li.EP - li.SP) };
+            foreach (SegmentLine2d e in Lines ?? new List<SegmentLine2d>())
+            {
+                Point2d[] x = s.IntersectPoint(e);
+                if (x != null) ts.Add(li.Vector * (x[0] - li.SP));
+            }
+            ts.Sort();
+            var r = new List<Line>();
+            for (int i = 1; i < ts.Count; i++)
+            {
+                Point2d a = li.SP + li.Vector * ts[i - 1], b = li.SP + li.Vector * ts[i];
+                // A crossing at a vertex is found on both its edges; the empty piece between goes.
+                if (ts[i] - ts[i - 1] < 1e-6 || keep == 2 && PointInPolygon(a + (b - a) * 0.5) == 0) continue;
+                bool st = i > 1, et = i < ts.Count - 1;
+                a += li.Vector * (st ? m_Offset : 0);
+                b -= li.Vector * (et ? m_Offset : 0);
+                if (li.Vector * (b - a) > 0) r.Add(new Line(a, b) { St = st, Et = et });
+            }
+            return r;
+        }
+
+        /// <summary>
         /// 构造函数
         /// </summary>
         public Polygon()

@@ -774,6 +774,15 @@ namespace Snow
             return r;
         }
 
+        /// <summary>The first item that f accepts, in v; false, v untouched, when none does.</summary>
+        public static bool GetFirst<T>(this List<T> ls, Func<T, bool> f, ref T v)
+        {
+            int i = ls.FindIndex(x => f(x));
+            if (i < 0) return false;
+            v = ls[i];
+            return true;
+        }
+
         public static bool isInteger(string txt)
         {
             int v;

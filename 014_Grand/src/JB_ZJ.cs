@@ -60,7 +60,8 @@ namespace Grand
         /// <returns>如果可以，则返回结构，否则返回空</returns>
         public static JB_ZJ? Extract(ref string txt, bool del = false)
         {
-            // txt must not be null, since Regex.IsMatch throws on null.
+            // Null text, as in a field set to null, holds no spec.
+            if (txt == null) return null;
             if (ExpRegex == null)
             {
                 ExpRegex = new Regex(Exp);

@@ -142,6 +142,16 @@ namespace Grand
             this = Extract(ref txt) ?? new JB_2ZJ_JJ();
         }
 
+        /// <summary>
+        /// A spec from its parts: grade letter, first diameter, (second grade), second diameter,
+        /// spacing, (second spacing), (text). This spec holds one grade and one spacing, so the
+        /// parts in brackets are not kept.
+        /// </summary>
+        public JB_2ZJ_JJ(string jb, int zj1, int jb2, int zj2, int jj, int jj2, string txt)
+        {
+            this = new JB_2ZJ_JJ { JB = string.IsNullOrEmpty(jb) ? new JB() : (JB)jb, ZJ1 = (ZJ)(float)zj1, ZJ2 = (ZJ)(float)zj2, JJ = jj };
+        }
+
         public static JB_2ZJ_JJ? Extract(ref string txt, bool del = false)
         {
             Match m = Spec.Match(ref txt, Exp, del);

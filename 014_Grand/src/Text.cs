@@ -439,6 +439,7 @@ namespace Grand
     /// Recursive-descent evaluator: ReadAddAndSub calls ReadMulAndDiv, which calls ReadValue, so *
     /// and / bind tighter than + and -. When Ignore is false, variable names are lowercased on both
     /// add and lookup, making them case-insensitive; when it is true, names must match exactly.
+    /// A diameter (ZJ) given as a variable's value counts as its number.
     /// </summary>
     public class Exp
     {
@@ -458,7 +459,7 @@ namespace Grand
                         string n = variable[i-1] as string;
                         if (!string.IsNullOrWhiteSpace(n))
                         {
-                            double v = Convert.ToDouble(variable[i]);
+                            double v = variable[i] is ZJ ? (float)(ZJ)variable[i] : Convert.ToDouble(variable[i]);
                             ex.AddVariable(n, v);
                         }
                     }
@@ -494,7 +495,7 @@ namespace Grand
                         string n = variable[i - 1] as string;
                         if (!string.IsNullOrWhiteSpace(n))
                         {
-                            double v = Convert.ToDouble(variable[i]);
+                            double v = variable[i] is ZJ ? (float)(ZJ)variable[i] : Convert.ToDouble(variable[i]);
                             ex.AddVariable(n, v);
                         }
                     }
