@@ -90,7 +90,7 @@ namespace BasePlate
         public override void ReadFiele(SnowFile f)
         {
             base.ReadFiele(f);
-            JB=JB_ZJ.Read(f);
+            JB.Read(f);
             // Each flag says whether the end data that follows exists. A false flag leaves the end
             // null.
             bool isHave = f.ReadBool();

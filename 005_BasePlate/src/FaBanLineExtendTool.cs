@@ -19,7 +19,7 @@ namespace BasePlate
         [MethodImplAttribute(MethodImplOptions.NoInlining)]
         static FaBanLineExtendTool()
         {
-            LONG = new int[1];
+            LONG = new int[] { 50 };
             InText = "50";
         }
 

@@ -675,6 +675,7 @@ namespace BasePlate
             this.ribbonButton61.MaximumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton61.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton61.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton61.SmallImage")));
+            this.ribbonButton61.Click += new System.EventHandler(ribbonButton61_Click);
             this.ribbonButton61.Text = "板上负筋";
             // 
             // ribbonButton62
@@ -683,6 +684,7 @@ namespace BasePlate
             this.ribbonButton62.MaximumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton62.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton62.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton62.SmallImage")));
+            this.ribbonButton62.Click += new System.EventHandler(ribbonButton62_Click);
             this.ribbonButton62.Text = "板下部筋";
             // 
             // ribbonButton63
@@ -691,6 +693,7 @@ namespace BasePlate
             this.ribbonButton63.MaximumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton63.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton63.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton63.SmallImage")));
+            this.ribbonButton63.Click += new System.EventHandler(ribbonButton63_Click);
             this.ribbonButton63.Text = "板钢筋";
             // 
             // ribbonButton65
@@ -707,6 +710,7 @@ namespace BasePlate
             this.ribbonButton66.MaximumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton66.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton66.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton66.SmallImage")));
+            this.ribbonButton66.Click += new System.EventHandler(ribbonButton66_Click);
             this.ribbonButton66.Text = "板筋";
             // 
             // ribbonTextBox18
@@ -761,6 +765,7 @@ namespace BasePlate
             this.ribbonButton64.MaxSizeMode = System.Windows.Forms.RibbonElementSizeMode.Medium;
             this.ribbonButton64.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton64.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton64.SmallImage")));
+            this.ribbonButton64.Click += new System.EventHandler(ribbonButton64_Click);
             this.ribbonButton64.Text = "切板";
             // 
             // ribbonButton54

@@ -280,8 +280,8 @@ namespace BasePlate
             int slX = 0;
             int slY = 0;
 
-            FenXi2(LSx, ref sB, ref eB, ref swX, ref ewX, ref ptX, ref slX, x_jj.JJ);
-            FenXi2(LSy, ref sA, ref eA, ref swY, ref ewY, ref ptY, ref slY, y_jj.JJ);
+            FenXi2(LSx, ref sB, ref eB, ref swX, ref ewX, ref ptX, ref slX, (uint)x_jj.JJ);
+            FenXi2(LSy, ref sA, ref eA, ref swY, ref ewY, ref ptY, ref slY, (uint)y_jj.JJ);
 
             // sB and eB run along X and sA and eA along Y. ptA→ptB is the X bar and ptF→ptC the Y
             // bar, both starting at the first corner.

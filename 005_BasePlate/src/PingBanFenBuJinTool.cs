@@ -213,7 +213,7 @@ namespace BasePlate
             var 宽2 = 法方向 * (YPS[1] - XPS[0]);
             var 宽中 = 宽 + (宽2 - 宽) / 2;
             var 基点 = XPS[0] + 法方向 * 宽中;
-            var 长定位点 = new double[] { 0, 方向 * (XPS[1] - XPS[0]), 方向 * (XPS[2] - XPS[0]), 方向 * (XPS[2] - XPS[0]) }.OrderBy(v => v).ToArray();
+            var 长定位点 = new double[] { 0, 方向 * (XPS[1] - XPS[0]), 方向 * (XPS[2] - XPS[0]), 方向 * (XPS[3] - XPS[0]) }.OrderBy(v => v).ToArray();
             基点 += 方向 * (长定位点[1] + (长定位点[2] - 长定位点[1]) / 2);
 
             int 起步1 = Math.Abs((int)Exp.Eval(Setting.起步距, false, "起步距", (double)ZJ1.Value.JJ));

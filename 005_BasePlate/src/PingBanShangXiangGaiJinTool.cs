@@ -80,7 +80,7 @@ namespace BasePlate
 				else if (entity is IText)
 				{
 					var e = (IText)entity;
-					var t = JB.Replace(e.Text);
+					var t = JB.Replace(e.Text, false);
 					if (JB_2ZJ_JJ.isJB_2ZJ_JJ(t))
 						TS.Add(new Tuple<double, Point, string, Entity>(e.Angle, e.Point.To2d(), t, entity));
 				}
@@ -163,8 +163,8 @@ namespace BasePlate
 			Line LXS2B = default(Line), LXS2E = default(Line);
 			Line LYS2B = default(Line), LYS2E = default(Line);
 			int XS2 = 0, YS2 = 0;
-			FenXi2(LS1, ref LXS2B, ref LXS2E, ref Y3, ref Y4, ref P2, ref XS2, xJ.JJ);
-			FenXi2(LS2, ref LYS2B, ref LYS2E, ref X3, ref X4, ref P1, ref YS2, yJ.JJ);
+			FenXi2(LS1, ref LXS2B, ref LXS2E, ref Y3, ref Y4, ref P2, ref XS2, (uint)xJ.JJ);
+			FenXi2(LS2, ref LYS2B, ref LYS2E, ref X3, ref X4, ref P1, ref YS2, (uint)yJ.JJ);
 
 			Point x1y1 = LYS2B.IntersectPoint(LXS2B);
 			Point x2y1 = LYS2E.IntersectPoint(LXS2B);

@@ -10,7 +10,7 @@ using Snow;
 namespace BasePlate
 {
     /// <summary>How the stock pieces of a bar are joined (cast from the settings' number).</summary>
-    enum JointType
+    public enum JointType
     {
         Daje,
         Danmian,
@@ -253,10 +253,10 @@ namespace BasePlate
 
         /// <summary>The shortest and longest bar of a group whose lengths vary (0 when they do not).</summary>
         [Browsable(false)]
-        public int CustomLen_1 { get { return customLen1; } }
+        public uint CustomLen_1 { get { return (uint)customLen1; } set { customLen1 = (int)value; } }
 
         [Browsable(false)]
-        public int CustomLen_2 { get { return customLen2; } }
+        public uint CustomLen_2 { get { return (uint)customLen2; } set { customLen2 = (int)value; } }
 
         public void SetCustomLen(int len1, int len2)
         {
