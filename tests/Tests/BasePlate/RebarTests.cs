@@ -151,7 +151,7 @@ namespace Tests.BasePlate
                 Near(25, bar.StartPoint.X);
                 Near(2975, bar.EndPoint.X);
                 Near(200, bar.StartPoint.Y);
-                Assert.Equal(3000, bar.CustomLen_1);
+                Assert.Equal(3000u, bar.CustomLen_1);
             }
         }
 
