@@ -186,7 +186,7 @@ namespace Publics
                         array[1] = (((double[])GetStartPoint(this.PolylineEntity))[1] + ((double[])GetEndPoint(this.PolylineEntity))[1]) / 2.0;
                         // The new text shows the line length rounded to a multiple of 5, at height
                         // bzzg. The polyline itself is left unchanged.
-                        this.currentEntity = (ToCAD.Entity)AddText(ToStringValue2(this.RoundToMultiple(GetLength2(this.PolylineEntity), 5)), array, bzzg);
+                        this.currentEntity = (ToCAD.Entity)AddText(ToStringValue2(RoundToMultiple(GetLength2(this.PolylineEntity), 5)), array, bzzg);
                     }
                     else if (AreStringsEqual(GetObjectName(GetSelectionItem(selec, i)), "标注文本"))
                     {

@@ -41,7 +41,7 @@ namespace Publics
         /// <summary>
         /// 将数字调整为分模数的倍数。
         /// </summary>
-        private int RoundToMultiple(double Number, int J)
+        public static int RoundToMultiple(double Number, int J)
         {
             // J must be nonzero, since the division is done in floating point. The (int) cast
             // truncates whatever RoundValue returns.

@@ -259,9 +259,9 @@ namespace EvvaNor
                     "线",
                     "线段",
                     "多段线",
-                    "圆弧",
                     "面积",
-                    "属性"
+                    "属性",
+                    "面积"
                 };
                 int num = 1;
                 try
@@ -323,7 +323,7 @@ namespace EvvaNor
                                     array3 = Utility.GetPoint(array2, "");
                                     double num2 = Math.Abs(array2[0] - array3[0]);
                                     double num3 = Math.Abs(array2[1] - array3[1]);
-                                    double num4 = Common.ceiling(Math.Sqrt(num2 * num2 + num3 * num3), 5);
+                                    double num4 = Publics.Acad.RoundToMultiple(Math.Sqrt(num2 * num2 + num3 * num3), 5);
                                     list.Add(num4 + "");
                                     BiaoZhuChiCun(num4 + "", array2, array3, bzzg);
                                     c_Line = Document.AddLine(array2, array3);
@@ -352,7 +352,7 @@ namespace EvvaNor
                                     BoFang("终点选取结束");
                                     double num5 = Math.Abs(array2[0] - array3[0]);
                                     double num6 = Math.Abs(array2[1] - array3[1]);
-                                    double num7 = Common.ceiling(Math.Sqrt(num5 * num5 + num6 * num6), 5);
+                                    double num7 = Publics.Acad.RoundToMultiple(Math.Sqrt(num5 * num5 + num6 * num6), 5);
                                     list.Add(num7 + "");
                                     BiaoZhuChiCun(num7 + "", array2, array3, bzzg);
                                     // The end point becomes the next start, so the segments chain
@@ -386,7 +386,7 @@ namespace EvvaNor
                                 if (ss[l].ObjectName == "AcDbLine")
                                 {
                                     c_Line = ss[l];
-                                    double num4 = Common.ceiling(c_Line.Length, 5);
+                                    double num4 = Publics.Acad.RoundToMultiple(c_Line.Length, 5);
                                     array2[0] = c_Line.StartPoint[0];
                                     array2[1] = c_Line.StartPoint[1];
                                     array3[0] = c_Line.EndPoint[0];
@@ -397,7 +397,7 @@ namespace EvvaNor
                                 else if (ss[l].ObjectName == "AcDbArc")
                                 {
                                     c_Arc = ss[l];
-                                    double num4 = Common.ceiling(c_Arc.ArcLength, 5);
+                                    double num4 = Publics.Acad.RoundToMultiple(c_Arc.ArcLength, 5);
                                     array2[0] = c_Arc.StartPoint[0];
                                     array2[1] = c_Arc.StartPoint[1];
                                     array3[0] = c_Arc.EndPoint[0];
@@ -417,7 +417,7 @@ namespace EvvaNor
                                     // the last vertex. Eight values give vertex 3.
                                     array3[0] = c_PLine.get_Coordinate(c_PLine.Coordinates.Length / 2 - 1)[0];
                                     array3[1] = c_PLine.get_Coordinate(c_PLine.Coordinates.Length / 2 - 1)[1];
-                                    double num4 = Common.ceiling(c_PLine.Length, 5);
+                                    double num4 = Publics.Acad.RoundToMultiple(c_PLine.Length, 5);
                                     list.Add(num4 + "");
                                     BiaoZhuChiCun(num4 + "", array2, array3, bzzg);
                                 }
@@ -1134,7 +1134,7 @@ namespace EvvaNor
                 Match match = Regex.Match(str, "^((?<1>(\\d{2,4})+(\\.\\d+)?)|(1/8|(\\d+)/(\\d+)))$");
                 str = match.Value;
                 if (str.Contains("/"))
-                    num = Common.ceiling((double)float.Parse(str), 1);
+                    num = Publics.Acad.RoundToMultiple((double)float.Parse(str), 1);
                 else
                     num = int.Parse(str);
             }

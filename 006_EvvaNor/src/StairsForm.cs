@@ -52,7 +52,7 @@ namespace EvvaNor
             double height = double.Parse(HeightBox.Text);
             double rise = double.Parse(RiseBox.Text);
             // ResultBox holds "width/stepCount", so index 1 is the step count; "270/11" gives 11.
-            int stepCount = int.Parse(EditableGridView.TextSplit(ResultBox.Text, "/", 1));
+            int stepCount = int.Parse(DataGridViewHelper.TextSplit(ResultBox.Text, "/", 1));
             // Inputs are in millimetres. Dividing by 1000 gives metres, e.g. length 300 and width
             // 270 give sqrt(162900)/1000 ≈ 0.404.
             double slopeLength = Math.Round(Math.Sqrt(length * length + width * width) / 1000d, 3);
@@ -82,13 +82,13 @@ namespace EvvaNor
                 MessageBox.Show("请正确输入内容！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
             // Copies the width part back so WidthBox matches ResultBox.
-            WidthBox.Text = EditableGridView.TextSplit(ResultBox.Text, "/", 0);
+            WidthBox.Text = DataGridViewHelper.TextSplit(ResultBox.Text, "/", 0);
         }
 
         private void WidthBox_Validating(object sender, CancelEventArgs e)
         {
             // Replaces only the width part and keeps the existing step count after the slash.
-            ResultBox.Text = WidthBox.Text + "/" + EditableGridView.TextSplit(ResultBox.Text, "/", 1);
+            ResultBox.Text = WidthBox.Text + "/" + DataGridViewHelper.TextSplit(ResultBox.Text, "/", 1);
         }
 
         protected override void Dispose(bool disposing)

@@ -38,16 +38,16 @@ namespace EvvaNor
                         {
                             // Saving runs before the grid is reloaded below; otherwise the pending
                             // edits would be overwritten.
-                            SaveDataGridTable(dgv1, dgv1, "");
+                            SaveDataGridTable(TemplateGrid, TemplateGrid, "");
                         }
                     }
                     CompareSplitPaths(previousPath, currentPath);
-                    MB_Table table = (MB_Table)OpenTableView(dgv1, dgv1, rootPath + currentPath);
+                    MB_Table table = (MB_Table)OpenTableView(TemplateGrid, TemplateGrid, rootPath + currentPath);
                     // When no table opens, the grid stays disabled until a later click loads one.
                     if (table == null)
                     {
                         this.label_lbmc.Text = StringTable.StringTable.f1E52Jtgp3(2176);
-                        dgv1.Enabled = false;
+                        TemplateGrid.Enabled = false;
                     }
                     else
                     {

@@ -257,7 +257,7 @@ namespace EvvaNor
 
         /// <summary>
         /// Creates a numbered folder and selects a node for it. For example, mainpath "abc" with
-        /// lbid 3 gives the text "abc3" and the name f + "/g_projects/exe" + "abc3".
+        /// lbid 3 gives the text "abc3" and the name f + "abc3".
         /// </summary>
         [MethodImplAttribute(MethodImplOptions.NoInlining)]
         private void BuildTreeNodes(TreeNode nt, string mainpath, string f, int tp)
@@ -271,7 +271,7 @@ namespace EvvaNor
 
             objs = new object[4];
             objs[0] = f;
-            objs[1] = "/g_projects/exe";
+            objs[1] = "";
             objs[2] = mainpath;
             objs[3] = lbid;
 
@@ -285,8 +285,8 @@ namespace EvvaNor
             // The selected icon is always the next index after tp.
             SetSelectedImageIndex(childNode, tp + 1);
 
-            // An empty mainpath puts the node at the tree's root level, not under nt.
-            if (StringEquals(mainpath, ""))
+            // Depth 0 (a building) puts the node at the tree's root level, not under nt.
+            if (tp == 0)
             {
                 AddNode(GetTreeNodes(this), childNode);
             }

@@ -80,7 +80,7 @@ namespace EvvaNor
                             string name = child.Name;
                             // The child's icon depends on its Name, not the segment text it was
                             // matched by.
-                            child.ImageIndex = name.Contains(StringTable.f1E52Jtgp3(3536)) ? 6 : 3;
+                            child.ImageIndex = name.Contains(StringTable.StringTable.f1E52Jtgp3(3536)) ? 6 : 3;
                             newIndex[level] = i;
                             break;
                         }
@@ -130,7 +130,7 @@ namespace EvvaNor
 
                 // Nodes without the marker in their Name are descended into. Marked nodes are
                 // leaves here, and their children are never visited.
-                if (!n.Nodes[i].Name.Contains(StringTable.f1E52Jtgp3(3796)))
+                if (!n.Nodes[i].Name.Contains(StringTable.StringTable.f1E52Jtgp3(3796)))
                 {
                     BuildRowData(n.Nodes[i], o, a, a1);
                     continue;
@@ -138,7 +138,7 @@ namespace EvvaNor
 
                 currentPath = "";
                 AppendNodeNames(this, n.Nodes[i]);
-                DataTable drPrint = (DataTable)XmlToDataTable(TemplateGrid, rootPath + currentPath + StringTable.f1E52Jtgp3(3808));
+                DataTable drPrint = (DataTable)XmlToDataTable(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3808));
                 if (drPrint.Rows.Count <= 0)
                 {
                     continue;
@@ -147,7 +147,7 @@ namespace EvvaNor
                 // Item positions are fixed, so inserting or reordering an item shifts every later
                 // one.
                 ArrayList rowData = new ArrayList();
-                rowData.Add(StringTable.f1E52Jtgp3(3820));
+                rowData.Add(StringTable.StringTable.f1E52Jtgp3(3820));
                 rowData.Add(drPrint);
                 rowData.Add(a);
                 rowData.Add(a1);
@@ -155,8 +155,8 @@ namespace EvvaNor
                 rowData.Add(DataTables.MB_Setup.Lb_bt);
                 rowData.Add(o);
                 // Removes the o prefix, leaving the path relative to o.
-                string dingjia = currentPath.Replace(o + StringTable.f1E52Jtgp3(3828), "");
-                dingjia = dingjia.Replace(StringTable.f1E52Jtgp3(3834), StringTable.f1E52Jtgp3(3840));
+                string dingjia = currentPath.Replace(o + StringTable.StringTable.f1E52Jtgp3(3828), "");
+                dingjia = dingjia.Replace(StringTable.StringTable.f1E52Jtgp3(3834), StringTable.StringTable.f1E52Jtgp3(3840));
                 rowData.Add(dingjia);
                 rowData.Add(dingjia);
                 rowData.Add(DataTables.MB_Setup.Hxdy);
@@ -173,7 +173,7 @@ namespace EvvaNor
                     continue;
                 }
 
-                if (!n.Nodes[i].Name.Contains(StringTable.f1E52Jtgp3(3846)))
+                if (!n.Nodes[i].Name.Contains(StringTable.StringTable.f1E52Jtgp3(3846)))
                 {
                     SumNodeValues(n.Nodes[i], o);
                     continue;
@@ -181,7 +181,7 @@ namespace EvvaNor
 
                 currentPath = "";
                 AppendNodeNames(this, n.Nodes[i]);
-                float[] values = (float[])XmlToNumber(TemplateGrid, rootPath + currentPath + StringTable.f1E52Jtgp3(3858));
+                float[] values = (float[])XmlToNumber(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3858));
                 // The totals accumulate across calls and are not reset here. They use unrounded
                 // values, while the table gets values rounded to 3 decimals.
                 ScaleX += values[0];
@@ -189,15 +189,15 @@ namespace EvvaNor
                 ScaleFactor += values[2];
 
                 DataRow r1 = TemplateTable.NewRow();
-                r1[StringTable.f1E52Jtgp3(3870)] = currentPath.Replace(o + StringTable.f1E52Jtgp3(3878), "");
-                r1[StringTable.f1E52Jtgp3(3884)] = Math.Round(values[0], 3);
-                r1[StringTable.f1E52Jtgp3(3894)] = Math.Round(values[1], 3);
-                r1[StringTable.f1E52Jtgp3(3902)] = Math.Round(values[2], 3);
+                r1[StringTable.StringTable.f1E52Jtgp3(3870)] = currentPath.Replace(o + StringTable.StringTable.f1E52Jtgp3(3878), "");
+                r1[StringTable.StringTable.f1E52Jtgp3(3884)] = Math.Round(values[0], 3);
+                r1[StringTable.StringTable.f1E52Jtgp3(3894)] = Math.Round(values[1], 3);
+                r1[StringTable.StringTable.f1E52Jtgp3(3902)] = Math.Round(values[2], 3);
                 // The result needs at least four values. The fourth column is set only above 1 and
                 // otherwise keeps the column's default.
                 if (values[3] > 1f)
                 {
-                    r1[StringTable.f1E52Jtgp3(3910)] = string.Concat(StringTable.f1E52Jtgp3(3918), values[3], StringTable.f1E52Jtgp3(3928));
+                    r1[StringTable.StringTable.f1E52Jtgp3(3910)] = string.Concat(StringTable.StringTable.f1E52Jtgp3(3918), values[3], StringTable.StringTable.f1E52Jtgp3(3928));
                 }
                 TemplateTable.Rows.Add(r1);
             }

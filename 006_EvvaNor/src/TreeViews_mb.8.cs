@@ -66,6 +66,7 @@ namespace EvvaNor
                             n2 = n2.Parent;
                         }
                     }
+                    dt.Rows.Add(dr);
                 }
 
                 // 子ノードがあるなら再帰

@@ -39,8 +39,8 @@ namespace EvvaNor
             InitializeDependencies();
             this.contextMenuStrip2 = new System.Windows.Forms.ContextMenuStrip();
             this.PathParts = new string[] { "", "", "", "" };
-            rootPath = EssInfo.userPath + StringTable.GetString(1932);
-            TemplateFolder = EssInfo.userPath + StringTable.GetString(1946);
+            rootPath = EssInfo.userPath + StringTable.StringTable.GetString(1932);
+            TemplateFolder = EssInfo.userPath + StringTable.StringTable.GetString(1946);
 
             IsInitialized = true;
             InitializeLayout(this);
@@ -49,7 +49,7 @@ namespace EvvaNor
             this.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left | System.Windows.Forms.AnchorStyles.Right);
             // With OwnerDrawAll, HandleDrawNode paints every node.
             this.DrawMode = System.Windows.Forms.TreeViewDrawMode.OwnerDrawAll;
-            this.Font = new System.Drawing.Font(StringTable.GetString(1978), 10.5F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(134)));
+            this.Font = new System.Drawing.Font(StringTable.StringTable.GetString(1978), 10.5F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(134)));
             this.HideSelection = false;
             this.ItemHeight = 22;
             this.LabelEdit = true;
@@ -69,14 +69,14 @@ namespace EvvaNor
         {
             BuildTreeNodes();
             string selectedpath;
-            selectedpath = label_lbmc.Text.Replace(StringTable.GetString(1986), StringTable.GetString(1992));
+            selectedpath = label_lbmc.Text.Replace(StringTable.StringTable.GetString(1986), StringTable.StringTable.GetString(1992));
             MB_Table localtable1;
             localtable1 = (MB_Table)OpenTableView(this.TemplateGrid, this.TemplateGrid, rootPath + selectedpath);
             // If no table opens at the selected path, the label is reset and the grid is disabled
             // until a template loads.
             if (localtable1 == null)
             {
-                label_lbmc.Text = StringTable.GetString(1998);
+                label_lbmc.Text = StringTable.StringTable.GetString(1998);
                 TemplateGrid.Enabled = false;
             }
             else
@@ -131,14 +131,14 @@ namespace EvvaNor
                 // the deepest match, so the nearest found ancestor gets selected.
                 for (int i = 1; i < parts.Length; i++)
                 {
-                    key = key + StringTable.GetString(2014) + parts[i];
+                    key = key + StringTable.StringTable.GetString(2014) + parts[i];
                     if (node.Nodes[key] != null)
                     {
                         node = node.Nodes[key];
                     }
-                    else if (node.Nodes[key + StringTable.GetString(2020)] != null)
+                    else if (node.Nodes[key + StringTable.StringTable.GetString(2020)] != null)
                     {
-                        node = node.Nodes[key + StringTable.GetString(2032)];
+                        node = node.Nodes[key + StringTable.StringTable.GetString(2032)];
                     }
                 }
                 this.SelectedNode = node;
@@ -150,7 +150,7 @@ namespace EvvaNor
 
         private void LoadTemplate(string path, MB_Table table)
         {
-            label_lbmc.Text = path.Replace(StringTable.GetString(2044), StringTable.GetString(2050));
+            label_lbmc.Text = path.Replace(StringTable.StringTable.GetString(2044), StringTable.StringTable.GetString(2050));
             DeleteTempData(TemplateGrid);
             SaveTempData(TemplateGrid);
             // Right after loading, the save flag is cleared and the save button disabled.
@@ -175,7 +175,7 @@ namespace EvvaNor
                 return;
             }
             contextMenuStrip2.Items.Clear();//清空气泡菜单里 的项目 之后在添加新项目  防止子节点增加 不断添加菜单项目
-            string[] popChoice = { StringTable.GetString(2056), StringTable.GetString(2072), StringTable.GetString(2084), StringTable.GetString(2094) };
+            string[] popChoice = { StringTable.StringTable.GetString(2056), StringTable.StringTable.GetString(2072), StringTable.StringTable.GetString(2084), StringTable.StringTable.GetString(2094) };
             foreach (string choice in popChoice)
             {
                 ToolStripMenuItem messageLIstToolStripMenuItem = new ToolStripMenuItem();

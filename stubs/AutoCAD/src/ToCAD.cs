@@ -288,7 +288,8 @@ namespace ToCAD
 
         public double[] TextPosition { get => A(As<Dimension>().TextPosition); set => As<Dimension>().TextPosition = P(value); }
         public string TextOverride { get => As<Dimension>().DimensionText; set => As<Dimension>().DimensionText = value; }
-        public double LinearScaleFactor { get => As<Dimension>().Dimlfac; set => As<Dimension>().Dimlfac = value; }
+        // A block reference answers with its scale, as the scale pickers read it.
+        public double LinearScaleFactor { get => Ent is BlockReference b ? b.ScaleFactors.X : As<Dimension>().Dimlfac; set => As<Dimension>().Dimlfac = value; }
         public double Measurement() => As<Dimension>().Measurement;
 
         /// <summary>Lower left and upper right corners: x1, y1, x2, y2.</summary>
