@@ -88,7 +88,7 @@ namespace FilesList
             // folder without ".emb", and selects its node.
             ShowTreeView();
             //打开缺省料表
-            Table dt = dgv1.OpenTable(dgv1, this.gjbPath + this.m_setup.Open_path);
+            MB_Table dt = dgv1.OpenTable(dgv1, this.gjbPath + this.m_setup.Open_path);
             if (dt != null) OpenTableOK(m_setup.Open_path, dt);
             this.ExpandNode(this.m_setup.Open_path);
         }
@@ -157,7 +157,7 @@ namespace FilesList
             }
         }
 
-        private void OpenTableOK(string open_path, Table table)
+        private void OpenTableOK(string open_path, MB_Table table)
         {
             // The label shows the path with "》" between parts, e.g. "栋1》区段1》表1".
             this.label_lbmc.Text = open_path.Replace("\\", "》");
@@ -221,7 +221,7 @@ namespace FilesList
 
                     // The icons of the old and new path are swapped before the new sheet loads.
                     gengxinjiediantupian(m_setup.Open_path, nodePath);
-                    Table dt = dgv1.OpenTable(dgv1, this.gjbPath + nodePath);
+                    MB_Table dt = dgv1.OpenTable(dgv1, this.gjbPath + nodePath);
                     if (dt != null) OpenTableOK(nodePath, dt);
                 }
             }
@@ -317,8 +317,12 @@ namespace FilesList
                     {
                         File.Move(gjbPath + nodePath + ".emb", newpath + ".emb");
 
-                        label_lbmc.Text = nodeParentPath.Replace("\\", "》") + e.Label;
-                        m_setup.Open_path = nodeParentPath + e.Label;
+                        // The open sheet follows its file; renaming another leaves it open.
+                        if (m_setup.Open_path == nodePath)
+                        {
+                            label_lbmc.Text = nodeParentPath.Replace("\\", "》") + e.Label;
+                            m_setup.Open_path = nodeParentPath + e.Label;
+                        }
                     }
                     else
                     {
@@ -390,7 +394,7 @@ namespace FilesList
                     }
                     else
                     {
-                        Table dt = dgv1.OpenTable(dgv1, this.gjbPath + nodePath);
+                        MB_Table dt = dgv1.OpenTable(dgv1, this.gjbPath + nodePath);
                         if (dt != null) OpenTableOK(nodePath, dt);
                         m_setup.Open_path = nodePath;
                     }
@@ -457,7 +461,9 @@ namespace FilesList
                         RecycleOption.SendToRecycleBin);
                 }
 
-                Nodes.Remove(SelectedNode);
+                // The node leaves its parent's collection, wherever it is (Mono's Nodes.Remove
+                // removes only the tree's own top-level nodes).
+                SelectedNode.Remove();
             }
         }
 
@@ -1125,7 +1131,7 @@ namespace FilesList
                             mbtable.Add(H_text); //表头
                             mbtable.Add(widths); //宽度
                             mbtable.Add(30); //行高度
-                            mbtable.Add(this.m_setup.Lb_bt);
+                            mbtable.Add(MB_Setup.Lb_bt);
                             mbtable.Add(tnName); //栋号
                             // The worksheet name is the path below the building with "_" for "\":
                             // "栋1\区段1\表1" under "栋1" gives "区段1_表1".
@@ -1133,7 +1139,7 @@ namespace FilesList
                             lbbh = lbbh.Replace("\\", "_");
                             mbtable.Add(lbbh); //料表路径
                             mbtable.Add(lbbh); //工作表名
-                            mbtable.Add(this.m_setup.Hxdy); //行选跳跃
+                            mbtable.Add(MB_Setup.Hxdy); //行选跳跃
                             arrL.Add(mbtable);
                         }
                     }
@@ -1243,8 +1249,8 @@ namespace FilesList
             }
             else
             {
-                NumForm f = new NumForm();
-                f.dt = Num_table;
+                EvvaNor.NumForm f = new EvvaNor.NumForm();
+                f.Records = Num_table;
                 f.Show();
             }
         }
