@@ -82,6 +82,19 @@ namespace Snow
                     foreach (Grip g in Doc.Grips)
                     {
                         spt = Doc.FormPoint(g.Point);
+                        // A button grip takes the click within its own hit box instead of being
+                        // dragged; when it reports a change, the entity is redrawn with new grips.
+                        if (g.isButton)
+                        {
+                            if (!g.Pick(pt, spt)) continue;
+                            if (g.MouseDown(pt, spt))
+                            {
+                                g.entity?.Created();
+                                Doc.UpdateGrips();
+                            }
+                            Doc.Draw();
+                            return;
+                        }
                         // A grip is hit within 5 pixels on each axis. A grip at (100,100) takes
                         // clicks from (95,95) to (105,105).
                         if (System.Math.Abs(spt.X - pt.X) <= 5 && System.Math.Abs(spt.Y - pt.Y) <= 5)

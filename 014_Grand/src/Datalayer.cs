@@ -79,6 +79,10 @@ namespace Grand
             {
                 this.V = (byte)((t - 'a') + 1);
             }
+            if ((char)130 <= t && t <= (char)133)
+            {
+                this.V = (byte)((t - 130) + 1);
+            }
         }
         /// <summary>
         /// Only the first char counts; empty text, like any char outside A-E, gives code 1.
@@ -208,9 +212,9 @@ namespace Grand
             return j;
         }
         /// <summary>
-        /// Matches one of the four grade letters in either case, the same set Replace converts.
+        /// Matches one of the four grade letters in either case, or the code Replace turns it into.
         /// </summary>
-        public static readonly string Exp = "[ABCDabcd]";
+        public static readonly string Exp = "[ABCDabcd\u0082-\u0085]";
     }
 
 

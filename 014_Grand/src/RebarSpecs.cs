@@ -9,7 +9,7 @@ namespace Grand
     /// </summary>
     internal static class Spec
     {
-        internal const string Grade = "[A-Ea-e]";
+        internal const string Grade = "[A-Ea-e\u0082-\u0085]";
         internal const string Dia = @"\d{1,2}(?:\.\d)?";
 
         internal static Match Match(ref string txt, string pattern, bool del)
@@ -230,6 +230,9 @@ namespace Grand
         {
             return Create(ref v, "@") ?? new SL_JB_ZJ_JJ();
         }
+
+        /// <summary>The spec a stacked bar holds until it is given its own: none.</summary>
+        public static readonly SL_JB_ZJ_JJ diejin = new SL_JB_ZJ_JJ();
 
         public string RepString
         {
