@@ -1,9 +1,7 @@
 using System.Drawing;
 using System.Windows.Forms;
 
-using Grand.Algebra;
 using Snow;
-using Graph = Snow.GraphWin;
 using Grand;
 
 
@@ -65,6 +63,7 @@ namespace BasePlate
 		{
 			if (Doc.DynamicEntity != null) {
 				var d = (DbAlignedDim)Doc.DynamicEntity;
+				d.EndPoint = Doc.FindPoint().To2d();
 			}
 		}
 	}

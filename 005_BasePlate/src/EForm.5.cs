@@ -1697,6 +1697,7 @@ namespace BasePlate
             this.ribbonButton52.MinimumSize = new System.Drawing.Size(45, 0);
             this.ribbonButton52.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton52.SmallImage")));
             this.ribbonButton52.Text = "钢筋统计表";
+            this.ribbonButton52.Click += new System.EventHandler(this.Button_totable_Click);
             // 
             // ribbonButton53
             // 

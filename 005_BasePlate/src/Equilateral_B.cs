@@ -391,7 +391,7 @@ namespace BasePlate
 
                 mOutF.AddLength((int)Math.Round((mData.Jins_3[0].EndPoint.Y - mData.Jins_3[0].StartPoint.Y) / 10) * 10);//长度
 
-                mOutF.SetJBZJ(FBJ.Value.JB, FBJ.Value.ZJ);
+                mOutF.SetJBZJ((int)FBJ.Value.JB, FBJ.Value.ZJ);
 
                 // Jins_4 is mirrored in Draw, so it counts twice. All aux bars share the length of
                 // Jins_3[0].

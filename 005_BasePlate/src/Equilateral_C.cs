@@ -260,7 +260,7 @@ namespace BasePlate
     public override void ReadFiele(SnowFile f)
     {
       base.ReadFiele(f);
-      byte v = f.ReadByte();
+      byte v = (byte)f.ReadByte();
       Point = f.ReadPoint2d();
       mName = f.ReadText();
       for (int i = 0; i < 5; i++)
@@ -346,7 +346,7 @@ namespace BasePlate
         r.Start();
         r.AddLength((int)(Math.Round((mData.Jins_3[0].EndPoint.Y - mData.Jins_3[0].StartPoint.Y) / 10) * 10), 0);
         // Jins_3 and Jins_4 are only built when FBJ has a value, so FBJ.Value is set here.
-        r.SetJBZJ(FBJ.Value.JB, FBJ.Value.ZJ);
+        r.SetJBZJ((int)FBJ.Value.JB, FBJ.Value.ZJ);
         // Mirrored diagonal range bars count twice. The length comes from the first vertical range
         // bar.
         r.SL = mData.Jins_3.Length + mData.Jins_4.Length * 2;

@@ -72,18 +72,30 @@ namespace BasePlate
         }
     }
 
-    /// <summary>The rebar table: the rows of the selected entities that go in the book.</summary>
+    /// <summary>
+    /// The rebar table: the rows of the selected entities that go in the book, the numbered
+    /// labels' merged rows, then a row per multi-line or sleeve.
+    /// </summary>
     static class OutLiaoBiaoTool
     {
         internal static void Draw(Editor t)
         {
-            var pr = t.SelectEntityS("选择要统计的钢筋编号", e => e is SteelFenBu);
+            var pr = t.SelectEntityS("选择要统计的钢筋编号", e => e is SteelFenBu || e is MultiLines || e is RingSleeve);
             if (pr.Status != PromptStatus.OK)
                 return;
             var rows = new List<object>();
-            foreach (SteelFenBu e in pr.Value)
-                e.GetLiaoBiao(rows);
+            var book = new BookOutput();
+            foreach (var e in pr.Value)
+            {
+                if (e is SteelFenBu)
+                    ((SteelFenBu)e).GetLiaoBiao(rows);
+                else if (e is MultiLines)
+                    ((MultiLines)e).SendOut(book);
+                else
+                    ((RingSleeve)e).SendOut(book);
+            }
             JianTu.WriteJianTuList(JianTu.MergeJianTu(rows));
+            book.SendOut();
         }
     }
 }

@@ -55,13 +55,13 @@ namespace BasePlate
 			});
 			// Two stacked dimensions 500 right of the panel: 0 to JicuH (data 0), then JicuH to
 			// Height (data 1).
-			base.ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, 0.0), new Point2d(width, (double)this.JicuH), new Point2d(width + 500.0, (double)this.JicuH), true);
+			ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, 0.0), new Point2d(width, (double)this.JicuH), new Point2d(width + 500.0, (double)this.JicuH), true);
 			g.EditText(new object[]
 			{
 				this,
 				1
 			});
-			base.ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, (double)this.JicuH), new Point2d(width, (double)this.Height), new Point2d(width + 500.0, (double)this.Height), true);
+			ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, (double)this.JicuH), new Point2d(width, (double)this.Height), new Point2d(width + 500.0, (double)this.Height), true);
 		}
 		
 		[MethodImpl(MethodImplOptions.NoInlining)]

@@ -1648,6 +1648,7 @@ namespace BasePlate
             this.ribbonButton50.MinimumSize = new System.Drawing.Size(0, 0);
             this.ribbonButton50.SmallImage = ((System.Drawing.Image)(resources.GetObject("ribbonButton50.SmallImage")));
             this.ribbonButton50.Text = "钢筋总表";
+            this.ribbonButton50.Click += new System.EventHandler(this.Button_totable_Click);
             // 
             // ribbonSeparator9
             // 

@@ -20,6 +20,7 @@ namespace BasePlate
 		}
 	}
 
+	delegate void TextBoxChangedHandle(object sender, Mo_MovePointEventArgs e);
 
 	/// <summary>
 	/// Point that can raise a change event.

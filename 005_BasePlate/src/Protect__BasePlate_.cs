@@ -192,7 +192,7 @@ namespace BasePlate
             if (data is object[])
             {//传输过来的上下梁指针
                 object[] m = (object[])data;
-                var Method = m[0].GetType().GetMethod("ReceiveInput", new Type[] { typeof(string), typeof(object) });
+                var Method = m[0].GetType().GetMethod("ReceiveInput", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic, null, new Type[] { typeof(string), typeof(object) }, null);
                 if (Method != null)
                 {
                     var re = Method.Invoke(m[0], new object[] { txt, m[1] });

@@ -97,6 +97,19 @@ namespace BasePlate
             return Hook.GetLength(zj);
         }
 
+        /// <summary>The end's number in the table: how many legs it has.</summary>
+        internal int GetNumber()
+        {
+            return Hook.Count;
+        }
+
+        /// <summary>The legs' lengths joined by ';', read from the tip at a left end, from the bar at a right one.</summary>
+        internal string GetLens(bool isR)
+        {
+            var ls = Enumerable.Range(0, Hook.Count).Select(i => Hook[i].LenString());
+            return string.Join(";", isR ? ls : ls.Reverse());
+        }
+
         /// <summary>
         /// Draws the legs from pt, outward along n at the right end and against it at the left,
         /// with their lengths beside them.

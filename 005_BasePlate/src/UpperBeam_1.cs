@@ -59,14 +59,14 @@ namespace BasePlate
 			});
 			// Stacks the two dimensions 500 to the right of the panel: first JicuH from the top,
 			// then FubanH directly below it.
-			base.ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, num - (double)this.JicuH), new Point2d(width, num), new Point2d(width + 500.0, num), true);
+			ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, num - (double)this.JicuH), new Point2d(width, num), new Point2d(width + 500.0, num), true);
 			num -= (double)this.JicuH;
 			g.EditText(new object[]
 			{
 				this,
 				1
 			});
-			base.ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, num - (double)this.FubanH), new Point2d(width, num), new Point2d(width + 500.0, num), true);
+			ThisPlate.DrawRotatedDim(g, 1, new Point2d(width, num - (double)this.FubanH), new Point2d(width, num), new Point2d(width + 500.0, num), true);
 		}
 		
 		

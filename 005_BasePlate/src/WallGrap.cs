@@ -58,19 +58,4 @@ namespace BasePlate
             }
         }
     }
-
-    /// <summary>A polyline of bars joined end to end, made from a drawn polyline.</summary>
-    class MultiLines : DbPolyline
-    {
-        public MultiLines()
-        {
-        }
-
-        public MultiLines(DbPolyline p)
-            : base(Enumerable.Range(0, p.Count).Select(p.P_Point).ToList(), p.Width, p.Colsed)
-        {
-            Layer = p.Layer;
-            Color = p.Color;
-        }
-    }
 }

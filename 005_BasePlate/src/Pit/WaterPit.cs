@@ -219,5 +219,17 @@ namespace BasePlate.Pit
             f.ShowDialog();
             return true;
         }
+
+        public override void WriteFiele(SnowFile f)
+        {
+            base.WriteFiele(f);
+            PitSize.Write(f);
+        }
+
+        public override void ReadFiele(SnowFile f)
+        {
+            base.ReadFiele(f);
+            PitSize.Read(f);
+        }
     }
 }
