@@ -111,14 +111,6 @@ namespace BasePlate
         }
     }
 
-    /// <summary>
-    /// The grid's editor of a bar end (弯钩). The end is typed as its text, which SteelEnd's
-    /// converter reads, so it opens no window of its own.
-    /// </summary>
-    class WanGouEditor : UITypeEditor
-    {
-    }
-
     partial class FaBanLine
     {
         public FaBanLine(Point2d sp, Point2d ep, string layer, JB_ZJ jb, SteelEnd lEnd, SteelEnd rEnd)
