@@ -10,6 +10,7 @@ using EControls;
 using Grand;
 using Snow;
 using Xunit;
+using static Tests.BasePlate.Ui;
 
 namespace Tests.BasePlate
 {
@@ -131,42 +132,6 @@ namespace Tests.BasePlate
                 answer(f);
             };
             t.Start();
-        }
-
-        static void Pump(int ms = 0)
-        {
-            var end = DateTime.Now.AddMilliseconds(ms);
-            do { Application.DoEvents(); System.Threading.Thread.Sleep(5); } while (DateTime.Now < end);
-        }
-
-        static void Until(Func<bool> done)
-        {
-            var end = DateTime.Now.AddSeconds(15);
-            while (!done())
-            {
-                if (DateTime.Now > end) throw new TimeoutException();
-                Pump();
-            }
-        }
-
-        static object Get(object o, string name)
-        {
-            for (var t = o.GetType(); t != null; t = t.BaseType)
-            {
-                var f = t.GetField(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic);
-                if (f != null) return f.GetValue(o);
-            }
-            throw new MissingMemberException(name);
-        }
-
-        static void Call(object o, string name, params object[] args)
-        {
-            for (var t = o.GetType(); t != null; t = t.BaseType)
-            {
-                var m = t.GetMethod(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public, null, args.Select(a => a.GetType()).ToArray(), null);
-                if (m != null) { m.Invoke(o, args); return; }
-            }
-            throw new MissingMethodException(name);
         }
 
         static IEnumerable<T> Find<T>(Control c)
