@@ -19,11 +19,12 @@ namespace Tests.EvvaNor
     {
         public readonly string Root;
         public readonly MainForm Form;
-        /// <summary>Closes the message boxes the window opens, keeping their captions.</summary>
-        public readonly Answers Replies = new Answers();
+        /// <summary>Answers the message boxes the window opens with the buttons given, or closes them, keeping their captions.</summary>
+        public readonly Answers Replies;
 
-        public Window()
+        public Window(params string[] buttons)
         {
+            Replies = new Answers(buttons);
             string user = DataTables.Ui.TempDir();
             EssInfo.userPath = user;
             Root = user + "#1932";

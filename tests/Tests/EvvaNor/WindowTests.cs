@@ -55,6 +55,23 @@ namespace Tests.EvvaNor
         }
 
         [Fact]
+        public void TheMenuDeletesABuildingAfterAskingFirst()
+        {
+            using (Window w = new Window("OK"))
+            {
+                w.Button("新增栋号").PerformClick();
+                w.Button("新增栋号").PerformClick();
+                w.Form.Tree.SelectedNode = w.Form.Tree.Nodes.Cast<TreeNode>().First(n => n.Text == "#32641");
+                w.Menu("删除文件");
+                Assert.Equal(new[] { "提示" }, w.Replies.Captions);
+                Assert.False(Directory.Exists(w.Root + "#32641"));
+                Assert.Equal(new[] { "#32642", "1号楼", "2号楼" }, w.Form.Tree.Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s, StringComparer.Ordinal));
+                Assert.Equal("#32642", w.Form.Tree.SelectedNode.Text);
+                Assert.False(w.Form.Grid.Enabled);
+            }
+        }
+
+        [Fact]
         public void TheMenuTurnsCheckBoxesOnAndOff()
         {
             using (Window w = new Window())
