@@ -96,10 +96,8 @@ namespace Snow
 
         private void Curve(IList<Point2d> ps, bool close)
         {
-            if (ps == null || ps.Count < 2) return;
             curve = true;
-            for (int i = 1; i < ps.Count; i++) Segment(ps[i - 1].To3d(), ps[i].To3d());
-            if (close) Segment(ps[ps.Count - 1].To3d(), ps[0].To3d());
+            DrawPolyline(ps, close);
             curve = false;
         }
 

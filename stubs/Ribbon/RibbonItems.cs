@@ -241,7 +241,7 @@ namespace System.Windows.Forms
             label.Size = new Size(LabelWidth > 0 ? LabelWidth : Measure(Text) + 4 + (Image == null ? 0 : 18), 20);
             box.Bounds = new Rectangle(label.Right, 0, TextBoxWidth, 20);
             host.Enabled = Enabled;
-            host.Size = new Size(box.Right + (this is RibbonComboBox ? 16 : 2), 20);
+            host.Size = new Size(box.Right + 2, 20);
         }
     }
 
@@ -284,7 +284,9 @@ namespace System.Windows.Forms
         protected override void Sync()
         {
             base.Sync();
-            if (host != null) host.Controls[2].Left = box.Right;
+            if (host == null) return;
+            host.Controls[2].Left = box.Right;
+            host.Width += 14;
         }
 
         private void Pick(RibbonItem item)

@@ -3,6 +3,7 @@
 // and degrees in the file.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using WW.Cad.Model.Tables;
 using WW.Math;
 
@@ -43,13 +44,15 @@ namespace WW.Cad.Model.Entities
             return c(5) << 16 | c(3) << 8 | c(1);
         }
 
+        private static readonly int[] palette = Enumerable.Range(0, 256).Select(IndexToRgb).ToArray();
+
         private static short NearestIndex(int rgb)
         {
             short best = 7;
             long bestD = long.MaxValue;
             for (short i = 1; i < 256; i++)
             {
-                int p = IndexToRgb(i);
+                int p = palette[i];
                 long dr = (p >> 16) - (rgb >> 16), dg = (p >> 8 & 255) - (rgb >> 8 & 255), db = (p & 255) - (rgb & 255);
                 long d = dr * dr + dg * dg + db * db;
                 if (d < bestD) { bestD = d; best = i; }
