@@ -32,30 +32,14 @@ namespace BasePlate
             bars[1].Points.AddRange(new[] { outline[8], outline[7] });
         }
 
-        /// <summary>The bar's path: its corners moved Pan to the right of the way it runs (left when negative).</summary>
-        internal static List<Point2d> BarPath(Mo_Baozhu b)
-        {
-            var ps = new[] { b.SP }.Concat(b.Points).Concat(new[] { b.EP }).Select(m => new Point2d(m.X, m.Y)).ToList();
-            var lines = new List<Line2d>();
-            for (int i = 0; i + 1 < ps.Count; i++)
-            {
-                var v = (ps[i + 1] - ps[i]).Normal();
-                lines.Add(new Line2d(v, ps[i] - v.Rotate90() * b.Pan));
-            }
-            var res = new List<Point2d> { lines[0].Point };
-            for (int i = 0; i + 1 < lines.Count; i++)
-                res.Add(lines[i].IntersectPoint(lines[i + 1]));
-            res.Add(lines.Last().Point + lines.Last().Vector * (ps.Last() - ps[ps.Count - 2]).Length());
-            return res;
-        }
-
         internal override void Draw(Geometry g)
         {
             g.SetColor(Color.White);
             g.DrawPolyline(outline.Select(m => new Point2d(m.X, m.Y)).ToList(), false);
             g.SetColor(Color.Red);
             foreach (var b in bars)
-                g.DrawPolyline(BarPath(b), 20, false);
+                // The bar runs Pan to the right of its corners (left when negative).
+                g.DrawPolyline(Utility.OffsetPolyline(new[] { b.SP }.Concat(b.Points).Concat(new[] { b.EP }).Select(m => new Point2d(m.X, m.Y)).ToList(), -b.Pan, 0), 20, false);
         }
     }
 }

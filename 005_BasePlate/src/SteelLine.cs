@@ -24,7 +24,6 @@ namespace BasePlate
     /// </summary>
     class Joint
     {
-        static readonly string[] Names = { "搭接", "单面焊", "双面焊", "直接" };
         public JointType Type;
         public int Len;
         public double X;
@@ -39,11 +38,6 @@ namespace BasePlate
         public double BW
         {
             get { return Len / 2.0; }
-        }
-
-        public override string ToString()
-        {
-            return Names[(int)Type] + (Len > 0 ? Len.ToString() : "");
         }
     }
 
