@@ -41,7 +41,7 @@ namespace EvvaNor
             layers.TextChanged += (s, e) => save.Enabled = TableSetup.bool_save = true;
             save.Click += (s, e) =>
             {
-                Grid.SaveTable(Grid, Grid.OpenPath, "");
+                Tree.SaveDataGridTable(Grid, Grid, "");
                 Grid.SaveTemp();
                 save.Enabled = TableSetup.bool_save = false;
             };

@@ -52,11 +52,8 @@ namespace EvvaNor
             }
             if (file) File.Move(from + ".xml", rootPath + name + ".xml");
             else Directory.Move(from, rootPath + name);
-            if (file && TemplateGrid.OpenPath == from)
-            {
-                TemplateGrid.OpenPath = rootPath + name;
+            if (file && OpenTemplate == from)
                 label_lbmc.Text = name.Replace(StringTable.StringTable.f1E52Jtgp3(2044), StringTable.StringTable.f1E52Jtgp3(2050));
-            }
         }
 
         /// <summary>
@@ -89,8 +86,9 @@ namespace EvvaNor
         }
 
         MB_Table OpenTableView(GridTemplate n, GridTemplate o, string path) => n.OpenTable(o, path);
-        // The open template is the one the label names.
-        void SaveDataGridTable(GridTemplate n, GridTemplate o, string ext) => n.SaveTable(o, rootPath + label_lbmc.Text.Replace(StringTable.StringTable.GetString(1986), StringTable.StringTable.GetString(1992)), ext);
+        /// <summary>The open template: the one the label names, full path without extension.</summary>
+        string OpenTemplate => rootPath + label_lbmc.Text.Replace(StringTable.StringTable.GetString(1986), StringTable.StringTable.GetString(1992));
+        internal void SaveDataGridTable(GridTemplate n, GridTemplate o, string ext) => n.SaveTable(o, OpenTemplate, ext);
         void DeleteTempData(GridTemplate n) => n.DeleteTemp();
         void SaveTempData(GridTemplate n) => n.SaveTemp();
         DataTable XmlToDataTable(GridTemplate n, string file) => n.XmlToDataTable_mb(file);

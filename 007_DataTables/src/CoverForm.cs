@@ -16,8 +16,6 @@ namespace DataTables
     public class CoverForm : Form
     {
         readonly string path;
-        /// <summary>The caller's print resolution in px per mm; the preview is drawn at screen size.</summary>
-        public readonly float Bili;
         public DataGridView Items = new DataGridView { Dock = DockStyle.Fill };
         public TextBox LabelWidth = new TextBox { Text = "400", Width = 60 }, LabelHeight = new TextBox { Text = "250", Width = 60 };
         public Button Save = new Button { Text = "保存" };
@@ -26,7 +24,6 @@ namespace DataTables
         public CoverForm(string file, string title, float bili)
         {
             path = file;
-            Bili = bili;
             Text = title;
             Size = new Size(900, 500);
             foreach (string c in new[] { "类型", "X1", "Y1", "X2", "Y2", "字号", "文字" })

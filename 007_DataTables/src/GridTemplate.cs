@@ -23,8 +23,6 @@ namespace DataTables
         public string Extension = ".xml";
         /// <summary>The host's layer-count box, saved and read with the sheet.</summary>
         public TextBox Layers;
-        /// <summary>The sheet last opened or saved, full path without extension.</summary>
-        public string OpenPath = "";
         string temp;
 
         public GridTemplate() : this("砼量(m3)", "模板量(m2)", "面积(m2)")
@@ -59,7 +57,6 @@ namespace DataTables
                     if (g.Columns.Contains(c.ColumnName)) row.Cells[c.ColumnName].Value = r[c];
             }
             if (g.Layers != null) g.Layers.Text = t.ExtendedProperties["Layers"] + "";
-            g.OpenPath = path;
             return t;
         }
 
@@ -72,7 +69,6 @@ namespace DataTables
                 if (!r.IsNewRow) t.Rows.Add(r.Cells.Cast<DataGridViewCell>().Select(c => c.Value ?? "").ToArray());
             t.ExtendedProperties["Layers"] = g.Layers == null ? "1" : g.Layers.Text;
             t.WriteXml(g.Folder + path + (ext == "" ? g.Extension : ext), XmlWriteMode.WriteSchema);
-            g.OpenPath = g.Folder + path;
         }
 
         /// <summary>Takes the snapshot that later edits are compared with.</summary>

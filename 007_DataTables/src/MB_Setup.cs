@@ -20,29 +20,9 @@ namespace DataTables
         /// <summary>The open sheet's path below the data folder, without its extension.</summary>
         public string Open_path = "";
 
-        public static void XmlSerialize(string path)
-        {
-            // The path may be written with backslashes (the program's folder + @"\Doc\config\...").
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(path.Replace('\\', Path.DirectorySeparatorChar))));
-            XmlDocument doc = new XmlDocument();
-            XmlElement root = doc.CreateElement("MB_Setup");
-            doc.AppendChild(root);
-            foreach (FieldInfo f in typeof(MB_Setup).GetFields(BindingFlags.Public | BindingFlags.Static))
-                root.AppendChild(doc.CreateElement(f.Name)).InnerText = Convert.ToString(f.GetValue(null), CultureInfo.InvariantCulture);
-            doc.Save(path);
-        }
+        public static void XmlSerialize(string path) => SettingsXml.Save(typeof(MB_Setup), path);
 
         /// <summary>Reads the settings saved by XmlSerialize; a missing file or element leaves the value as it is.</summary>
-        public static void XmlDeserialize(string path)
-        {
-            if (!File.Exists(path)) return;
-            XmlDocument doc = new XmlDocument();
-            doc.Load(path);
-            foreach (XmlNode n in doc.DocumentElement.ChildNodes)
-            {
-                FieldInfo f = typeof(MB_Setup).GetField(n.Name, BindingFlags.Public | BindingFlags.Static);
-                if (f != null) f.SetValue(null, Convert.ChangeType(n.InnerText, f.FieldType, CultureInfo.InvariantCulture));
-            }
-        }
+        public static void XmlDeserialize(string path) => SettingsXml.Load(typeof(MB_Setup), path);
     }
 }

@@ -71,14 +71,27 @@ namespace DataTables
             }
         }
 
-        public static void XmlSerialize(string path)
+        public static void XmlSerialize(string path) => SettingsXml.Save(typeof(TableSetup), path);
+
+        /// <summary>Reads the settings saved by XmlSerialize; a missing file or element leaves the value as it is.</summary>
+        public static void XmlDeserialize(string path) => SettingsXml.Load(typeof(TableSetup), path);
+    }
+
+    /// <summary>
+    /// A settings class's public static fields as one XML element each under an element named after
+    /// the class: string arrays as JSON, hash tables not saved.
+    /// </summary>
+    internal static class SettingsXml
+    {
+        internal static void Save(Type settings, string path)
         {
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(path)));
+            // The path may be written with backslashes (the program's folder + @"\Doc\config\...").
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(path.Replace('\\', Path.DirectorySeparatorChar))));
             XmlDocument doc = new XmlDocument();
-            XmlElement root = doc.CreateElement("TableSetup");
+            XmlElement root = doc.CreateElement(settings.Name);
             doc.AppendChild(root);
             JavaScriptSerializer js = new JavaScriptSerializer();
-            foreach (FieldInfo f in typeof(TableSetup).GetFields(BindingFlags.Public | BindingFlags.Static))
+            foreach (FieldInfo f in settings.GetFields(BindingFlags.Public | BindingFlags.Static))
             {
                 if (f.FieldType == typeof(Hashtable)) continue;
                 object v = f.GetValue(null);
@@ -89,8 +102,8 @@ namespace DataTables
             doc.Save(path);
         }
 
-        /// <summary>Reads the settings saved by XmlSerialize; a missing file or element leaves the value as it is.</summary>
-        public static void XmlDeserialize(string path)
+        /// <summary>Reads the values saved by Save; a missing file or element leaves the value as it is.</summary>
+        internal static void Load(Type settings, string path)
         {
             if (!File.Exists(path)) return;
             XmlDocument doc = new XmlDocument();
@@ -98,7 +111,7 @@ namespace DataTables
             JavaScriptSerializer js = new JavaScriptSerializer();
             foreach (XmlNode n in doc.DocumentElement.ChildNodes)
             {
-                FieldInfo f = typeof(TableSetup).GetField(n.Name, BindingFlags.Public | BindingFlags.Static);
+                FieldInfo f = settings.GetField(n.Name, BindingFlags.Public | BindingFlags.Static);
                 if (f == null) continue;
                 f.SetValue(null, f.FieldType == typeof(string[]) ? js.Deserialize<string[]>(n.InnerText)
                     : Convert.ChangeType(n.InnerText, f.FieldType, CultureInfo.InvariantCulture));
