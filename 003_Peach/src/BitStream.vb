@@ -4,11 +4,6 @@ Imports System.ComponentModel
 ''' <summary>A memory stream with 16-bit little-endian numbers.</summary>
 Public Class BitStream
     Inherits MemoryStream
-    Public Sub New()
-    End Sub
-    Public Sub New(ByVal data As Byte())
-        MyBase.New(data)
-    End Sub
     Public Sub WUI16(ByVal v As Integer)
         Write(BitConverter.GetBytes(CUShort(v)), 0, 2)
     End Sub

@@ -13,8 +13,6 @@ Public Module NumEval
             Select Case c
                 Case "×"c : sb.Append("*"c)
                 Case "÷"c : sb.Append("/"c)
-                Case "（"c : sb.Append("("c)
-                Case "）"c : sb.Append(")"c)
                 Case " "c, "　"c
                 Case Else
                     sb.Append(If(AscW(c) >= &HFF01 AndAlso AscW(c) <= &HFF5E, ChrW(AscW(c) - &HFEE0), c))

@@ -43,7 +43,6 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public string Name => "Drawing1.dwg";
         /// <summary>Runs a command the loaded plug-ins define, once the running command ends; anything else is only logged.</summary>
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand) => global::AutoCAD.Host.Send(command);
-        public IDisposable LockDocument() => new Runtime.DisposableWrapper();
     }
 
     public class DocumentCollection : IEnumerable
@@ -74,10 +73,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         internal static void DoubleClick(Point3d p) => BeginDoubleClick?.Invoke(null, new BeginDoubleClickEventArgs(p));
         public static DialogResult ShowModalDialog(Form form) => form.ShowDialog();
         public static DialogResult ShowModalDialog(IWin32Window owner, Form form) => form.ShowDialog(owner);
-        public static void ShowModelessDialog(Form form) => form.Show();
         public static void ShowAlertDialog(string message) => DocumentManager.MdiActiveDocument.Editor.WriteMessage("alert: " + message);
-        public static object GetSystemVariable(string name) => global::AutoCAD.Host.Variable(name);
-        public static void SetSystemVariable(string name, object value) => global::AutoCAD.Host.Variables[name.ToUpperInvariant()] = value;
     }
 }
 

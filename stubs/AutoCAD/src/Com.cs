@@ -38,7 +38,6 @@ namespace AutoCAD
         public ToCAD.Layer ActiveLayer { get => Layers[Host.Database.Clayer]; set => ToCAD.Document.ActiveLayer(value.Name); }
         public ToCAD.TextStyle ActiveTextStyle { get => TextStyles[((TextStyleTableRecord)Host.Database.Textstyle.Object)?.Name ?? "Standard"]; set => ToCAD.Document.ActiveTextStyle(value.Name); }
         public object GetVariable(string name) => Host.Variable(name);
-        public void SetVariable(string name, object value) => Host.Variables[name] = value;
         /// <summary>Runs a plug-in command; anything else is only logged.</summary>
         public void SendCommand(string command) => Host.Document.SendStringToExecute(command, true, false, false);
     }
@@ -84,10 +83,9 @@ namespace AutoCAD
         {
             var e = Input.Pick(Host.Database, Input.Next(prompt as string), out var p);
             entity = Need(e == null ? null : new ToCAD.Entity(e));
-            pickedPoint = new[] { p.X, p.Y, p.Z };
+            pickedPoint = p.ToArray();
         }
         public int GetInteger(object prompt = null) => Input.Number(Need(Input.Next(prompt as string)), out double d) ? (int)d : throw new COMException("Invalid input");
-        public double GetReal(object prompt = null) => Input.Number(Need(Input.Next(prompt as string)), out double d) ? d : throw new COMException("Invalid input");
         public string GetString(object hasSpaces, object prompt = null) => Convert.ToString(Need(Input.Next(prompt as string)));
         public double AngleFromXAxis(object a, object b) => ToCAD.Utility.AngleFromXAxis((double[])a, (double[])b);
     }
@@ -126,11 +124,9 @@ namespace AutoCAD
         public AcadMenu AddMenuItem(object index, string label, string macro) => Insert(index, new AcadMenu(label) { Macro = macro });
         public AcadMenu AddSubMenu(object index, string label) => Insert(index, new AcadMenu(label));
         public AcadMenu AddToolbarButton(object index, string name, string helpString, string macro) => Insert(index, new AcadMenu(name) { HelpString = helpString, Macro = macro });
-        public AcadMenu AddSeparator(object index) => Insert(index, new AcadMenu("--"));
         public void SetBitmaps(string small, string large) => Bitmaps = new[] { small, large };
         public void Dock(int side) => DockStatus = side;
         public void InsertInMenuBar(object index) => Application.Bar.Insert(index, this);
-        public void RemoveFromMenuBar() => Application.Bar.Items.Remove(this);
         public void Delete() { }
         public override string ToString() => Name;
     }

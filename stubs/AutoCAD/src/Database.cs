@@ -62,11 +62,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal DBObject Object { get; }
         public static ObjectId Null => default;
         public bool IsNull => Object == null;
-        public bool IsValid => Object != null;
         public bool IsErased => Object != null && Object.IsErased;
         public Handle Handle => Object?.Handle ?? default;
         public Database Database => Object?.Database;
-        public RXClass ObjectClass => Object == null ? null : RXObject.GetClass(Object.GetType());
         public DBObject GetObject(OpenMode mode) => Object;
         public static bool operator ==(ObjectId a, ObjectId b) => a.Object == b.Object;
         public static bool operator !=(ObjectId a, ObjectId b) => a.Object != b.Object;
@@ -101,7 +99,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 new Point3d(a.Max(p => p.X), a.Max(p => p.Y), a.Max(p => p.Z)));
         }
         public void AddPoint(Point3d p) => this = Of(new[] { MinPoint, MaxPoint, p });
-        public void AddExtents(Extents3d e) => this = Of(new[] { MinPoint, MaxPoint, e.MinPoint, e.MaxPoint });
         public override string ToString() => $"{MinPoint}-{MaxPoint}";
     }
 
@@ -115,14 +112,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public class DBObject : Drawable
     {
-        private readonly List<KeyValuePair<string, List<TypedValue>>> xdata = new List<KeyValuePair<string, List<TypedValue>>>();
+        private List<KeyValuePair<string, List<TypedValue>>> xdata = new List<KeyValuePair<string, List<TypedValue>>>();
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
         public ObjectId Id => ObjectId;
         public ObjectId OwnerId { get; internal set; }
         public Database Database { get; internal set; }
         public Handle Handle { get; internal set; }
         public bool IsErased { get; private set; }
-        public bool IsWriteEnabled => true;
         public ObjectId ExtensionDictionary { get; private set; }
 
         /// <summary>All the object's extended data, each application's group led by its 1001 name.</summary>
@@ -174,7 +170,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Erase() => Erase(true);
         public void Erase(bool erasing) { IsErased = erasing; }
         public void UpgradeOpen() { }
-        public void DowngradeOpen() { }
         public void CreateExtensionDictionary()
         {
             if (ExtensionDictionary.IsNull && Database != null) ExtensionDictionary = Database.Register(new DBDictionary());
@@ -185,8 +180,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             var c = (DBObject)MemberwiseClone();
             c.Database = null; c.OwnerId = ObjectId.Null; c.Handle = default; c.ExtensionDictionary = ObjectId.Null; c.IsErased = false;
-            typeof(DBObject).GetField("xdata", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
-                .SetValue(c, new List<KeyValuePair<string, List<TypedValue>>>());
+            c.xdata = new List<KeyValuePair<string, List<TypedValue>>>();
             c.XData = XData;
             c.CloneParts();
             return c;
@@ -213,8 +207,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public int ColorIndex { get => Color.ColorIndex; set => Color = Color.FromColorIndex(ColorMethod.ByAci, (short)value); }
         public bool Visible { get; set; } = true;
         public string Linetype { get; set; } = "ByLayer";
-        public double LinetypeScale { get; set; } = 1;
-        public ObjectId BlockId => OwnerId;
 
         /// <summary>Takes the current layer of the working drawing.</summary>
         public void SetDatabaseDefaults()
@@ -301,7 +293,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Circle(Point3d center, Vector3d normal, double radius) { Center = center; Radius = radius; }
         public Point3d Center { get; set; }
         public double Radius { get; set; }
-        public double Diameter => Radius * 2;
         public double Circumference => 2 * Math.PI * Radius;
         public override double Length => Circumference;
         public override double Area => Math.PI * Radius * Radius;
@@ -435,9 +426,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     s += a[0] * b[1] - b[0] * a[1];
                 }
                 s /= 2;
-                for (int i = 0; i < v.Count; i++)
+                for (int i = 0; i < Segments; i++)
                 {
-                    if (i >= Segments && !Closed) break;
                     Seg(i, out var c, out var t, out var r);
                     if (t != 0) s += Math.Sign(t) * r * r / 2 * (Math.Abs(t) - Math.Sin(Math.Abs(t)));
                 }
@@ -616,38 +606,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>The text override: "" shows the measurement, "&lt;&gt;" stands for it.</summary>
         public string DimensionText { get; set; } = "";
         public double Dimlfac { get; set; } = 1;
-        public double TextRotation { get; set; }
         public string DimensionStyleName { get; set; } = "Standard";
         public virtual double Measurement => 0;
         internal virtual Point3d[] DefPoints => new[] { TextPosition };
         public override Extents3d GeometricExtents => Extents3d.Of(DefPoints.Concat(new[] { TextPosition }));
         public override void TransformBy(Matrix3d m) => TextPosition = TextPosition.TransformBy(m);
         internal override string Describe() => $"DIMENSION {F(Measurement)} \"{DimensionText}\" text at {F(TextPosition)}";
-    }
-
-    public class AlignedDimension : Dimension
-    {
-        public AlignedDimension() { }
-        public AlignedDimension(Point3d p1, Point3d p2, Point3d line, string text, ObjectId style)
-        { XLine1Point = p1; XLine2Point = p2; DimLinePoint = line; DimensionText = text ?? ""; TextPosition = line; }
-        public Point3d XLine1Point { get; set; }
-        public Point3d XLine2Point { get; set; }
-        public Point3d DimLinePoint { get; set; }
-        public override double Measurement => XLine1Point.DistanceTo(XLine2Point) * Dimlfac;
-        internal override Point3d[] DefPoints => new[] { XLine1Point, XLine2Point, DimLinePoint };
-        public override void TransformBy(Matrix3d m)
-        {
-            XLine1Point = XLine1Point.TransformBy(m); XLine2Point = XLine2Point.TransformBy(m); DimLinePoint = DimLinePoint.TransformBy(m); base.TransformBy(m);
-        }
-    }
-
-    public class RotatedDimension : AlignedDimension
-    {
-        public RotatedDimension() { }
-        public RotatedDimension(double rotation, Point3d p1, Point3d p2, Point3d line, string text, ObjectId style) : base(p1, p2, line, text, style) { Rotation = rotation; }
-        public double Rotation { get; set; }
-        /// <summary>The distance measured along the rotation direction.</summary>
-        public override double Measurement => Math.Abs((XLine2Point - XLine1Point).DotProduct(new Vector3d(Math.Cos(Rotation), Math.Sin(Rotation), 0))) * Dimlfac;
     }
 
     public class BlockReference : Entity
@@ -720,7 +684,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private readonly List<DBDictionaryEntry> entries = new List<DBDictionaryEntry>();
         public int Count => entries.Count;
         public bool Contains(string key) => entries.Any(e => e.Key == key);
-        public ObjectId GetAt(string key) => entries.FirstOrDefault(e => e.Key == key).Value;
         public ObjectId SetAt(string key, DBObject o)
         {
             entries.RemoveAll(e => e.Key == key);
@@ -783,7 +746,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string BigFontFileName { get; set; } = "";
         public double XScale { get; set; } = 1;
         public double TextSize { get; set; }
-        public double ObliquingAngle { get; set; }
         /// <summary>A TrueType face instead of a font file (typeface, bold, italic).</summary>
         public string Typeface { get; set; } = "";
         public bool Bold { get; set; }
@@ -796,7 +758,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public static string PaperSpace => "*Paper_Space";
         private readonly List<ObjectId> ids = new List<ObjectId>();
         public Point3d Origin { get; set; }
-        public bool HasAttributeDefinitions => ids.Any(i => i.Object is AttributeDefinition);
         public ObjectId AppendEntity(Entity e)
         {
             var id = (Database ?? HostApplicationServices.WorkingDatabase).Register(e);
@@ -882,7 +843,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal TransactionManager(Database db) { Database = db; }
         internal Database Database { get; }
         internal Transaction Top { get; set; }
-        public Transaction TopTransaction => Top;
         public Transaction StartTransaction() => Top = new Transaction(this);
         public OpenCloseTransaction StartOpenCloseTransaction() => new OpenCloseTransaction(this);
         public DBObject GetObject(ObjectId id, OpenMode mode) => id.Object;
@@ -911,7 +871,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class GripData : DisposableWrapper
     {
         public Point3d GripPoint { get; set; }
-        public object AppData { get; set; }
     }
 
     public class GripDataCollection : List<GripData>

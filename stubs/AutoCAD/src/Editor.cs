@@ -56,9 +56,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public PromptOptions(string message) { Message = message; }
         public string Message { get; set; }
         public KeywordCollection Keywords { get; } = new KeywordCollection();
-        public bool AppendKeywordsToMessage { get; set; } = true;
         public bool AllowNone { get; set; }
-        public void SetMessageAndKeywords(string message, string keywords) { Message = message; foreach (var k in keywords.Split(' ')) Keywords.Add(k); }
     }
     public class PromptIntegerOptions : PromptOptions
     {
@@ -96,7 +94,6 @@ namespace Autodesk.AutoCAD.EditorInput
     {
         public PromptEntityOptions(string message) : base(message) { }
         internal List<Tuple<Type, bool>> Allowed { get; } = new List<Tuple<Type, bool>>();
-        public void SetRejectMessage(string message) { }
         public void AddAllowedClass(Type type, bool exactMatch) => Allowed.Add(Tuple.Create(type, exactMatch));
     }
     public class PromptSelectionOptions : PromptOptions
@@ -252,8 +249,6 @@ namespace Autodesk.AutoCAD.EditorInput
         /// <summary>Entities whose extents lie inside the polygon or cross its edges.</summary>
         public PromptSelectionResult SelectCrossingPolygon(Point3dCollection polygon, SelectionFilter filter) =>
             Selected(Entities.Where(e => (filter == null || filter.Matches(e)) && Host.Crosses(polygon, e.GeometricExtents)));
-        public PromptSelectionResult SelectWindow(Point3d a, Point3d b, SelectionFilter filter) =>
-            Selected(Entities.Where(e => (filter == null || filter.Matches(e)) && Host.Inside(e.GeometricExtents, a, b)));
 
         /// <summary>Takes replies until one fits; a keyword reply ends with Keyword.</summary>
         private PromptResult Ask(PromptOptions o, Func<object, PromptResult> take)

@@ -41,8 +41,6 @@ namespace Autodesk.AutoCAD.Runtime
             var p = new KeyValuePair<Type, Overrule>(target.Type, overrule);
             if (addAtHead) rules.Insert(0, p); else rules.Add(p);
         }
-        public static void RemoveOverrule(RXClass target, Overrule overrule) =>
-            rules.RemoveAll(p => p.Key == target.Type && p.Value == overrule);
         /// <summary>Whether the overrule takes this object; the default takes every object of its class.</summary>
         public virtual bool IsApplicable(RXObject overruledSubject) => true;
         /// <summary>The overrules of kind T that apply to o, when overruling is on, in the order added.</summary>
@@ -95,7 +93,6 @@ namespace Autodesk.AutoCAD.Colors
         public short ColorIndex { get; }
         public bool IsByLayer => ColorMethod == ColorMethod.ByLayer;
         public bool IsByBlock => ColorMethod == ColorMethod.ByBlock;
-        public bool IsByAci => ColorMethod == ColorMethod.ByAci;
         public bool IsByColor => ColorMethod == ColorMethod.ByColor;
         public byte Red => ColorValue.R;
         public byte Green => ColorValue.G;
@@ -109,7 +106,6 @@ namespace Autodesk.AutoCAD.Colors
             return new Color(m, m == ColorMethod.ByLayer ? (short)256 : m == ColorMethod.ByBlock ? (short)0 : index, default);
         }
         public static Color FromRgb(byte r, byte g, byte b) => new Color(ColorMethod.ByColor, -1, System.Drawing.Color.FromArgb(r, g, b));
-        public static Color FromColor(System.Drawing.Color c) => FromRgb(c.R, c.G, c.B);
         public override string ToString() => IsByColor ? $"{Red},{Green},{Blue}" : IsByLayer ? "BYLAYER" : IsByBlock ? "BYBLOCK" : ColorIndex.ToString();
 
         /// <summary>
@@ -190,7 +186,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public WorldGeometry Geometry { get; }
         public SubEntityTraits SubEntityTraits { get; } = new SubEntityTraits();
         public List<string> Drawn { get; } = new List<string>();
-        public bool RegenAbort => false;
         internal bool Record(string s) { Drawn.Add($"[{SubEntityTraits.Color}] {s}"); return true; }
     }
 
@@ -200,7 +195,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public string FileName { get; set; } = "txt.shx";
         public string BigFontFileName { get; set; } = "";
         public double XScale { get; set; } = 1;
-        public double ObliquingAngle { get; set; }
         /// <summary>A box of 0.7 text heights a character (a full one for wide CJK glyphs).</summary>
         public Extents2d ExtentsBox(string text, bool ignoreLength, bool raw, WorldDraw wd)
         {

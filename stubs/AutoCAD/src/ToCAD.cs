@@ -28,7 +28,6 @@ namespace ToCAD
     public static class Document
     {
         private static Db.Database D => Host.Database;
-        private static Point3d P(double[] p) => new Point3d(p[0], p[1], p.Length > 2 ? p[2] : 0);
 
         internal static Entity Add(Db.Entity e)
         {
@@ -37,9 +36,9 @@ namespace ToCAD
             D.ModelSpaceRecord.AppendEntity(e);
             return new Entity(e);
         }
-        public static Entity AddText(string text, double[] pt, double height) => Add(new DBText { TextString = text, Position = P(pt), AlignmentPoint = P(pt), Height = height });
+        public static Entity AddText(string text, double[] pt, double height) => Add(new DBText { TextString = text, Position = new Point3d(pt), AlignmentPoint = new Point3d(pt), Height = height });
         public static Entity AddText(string text, double x, double y, double height) => AddText(text, new[] { x, y }, height);
-        public static Entity AddLine(double[] a, double[] b) => Add(new Line(P(a), P(b)));
+        public static Entity AddLine(double[] a, double[] b) => Add(new Line(new Point3d(a), new Point3d(b)));
         public static Entity AddLine(double x1, double y1, double x2, double y2) => AddLine(new[] { x1, y1 }, new[] { x2, y2 });
         /// <summary>A polyline through x, y pairs.</summary>
         public static Entity AddLightWeightPolyline(double[] xy)
@@ -49,8 +48,8 @@ namespace ToCAD
             return Add(pl);
         }
         public static Entity AddPolyline(double[] xy) => AddLightWeightPolyline(xy);
-        public static Entity AddCircle(double[] center, double radius) => Add(new Circle(P(center), Vector3d.ZAxis, radius));
-        public static Entity AddArc(double[] center, double radius, double startAngle, double endAngle) => Add(new Arc(P(center), radius, startAngle, endAngle));
+        public static Entity AddCircle(double[] center, double radius) => Add(new Circle(new Point3d(center), Vector3d.ZAxis, radius));
+        public static Entity AddArc(double[] center, double radius, double startAngle, double endAngle) => Add(new Arc(new Point3d(center), radius, startAngle, endAngle));
         public static TextStyle AddTextStyle(string name) => TextStyle.Add(name);
         /// <summary>Makes the style current for new texts; an unknown name fails.</summary>
         public static void ActiveTextStyle(string name) => D.Textstyle = D.TextStyles[name];
@@ -80,8 +79,6 @@ namespace ToCAD
         public string Name { get => rec.Name; set => rec.Name = value; }
         public int Color { get => rec.Color.ColorIndex; set => rec.Color = Entity.ToColor(value); }
         public bool LayerOn { get => !rec.IsOff; set => rec.IsOff = !value; }
-        public bool Freeze { get => rec.IsFrozen; set => rec.IsFrozen = value; }
-        public bool Lock { get => rec.IsLocked; set => rec.IsLocked = value; }
         public override string ToString() => Name;
     }
 
@@ -129,8 +126,7 @@ namespace ToCAD
 
     public static class Utility
     {
-        private static double[] A(Point3d p) => new[] { p.X, p.Y, p.Z };
-        public static double[] GetPoint(string prompt) => Input.Point(Input.Next(prompt), out var p) ? A(p) : null;
+        public static double[] GetPoint(string prompt) => Input.Point(Input.Next(prompt), out var p) ? p.ToArray() : null;
         public static double[] GetPoint(object basePoint, string prompt) => GetPoint(prompt);
         /// <summary>The angle of the line from a to b, 0 to 2π.</summary>
         public static double AngleFromXAxis(double[] a, double[] b) => new Vector2d(b[0] - a[0], b[1] - a[1]).Angle;
@@ -139,7 +135,6 @@ namespace ToCAD
             object x = Input.Next(prompt);
             return Input.Number(x, out double d) ? (int)d : -1;
         }
-        public static double GetReal(string prompt) => Input.Number(Input.Next(prompt), out double d) ? d : -1;
         /// <summary>The reply; without spaces allowed, up to its first space.</summary>
         public static string GetString(bool hasSpaces, string prompt)
         {
@@ -188,8 +183,6 @@ namespace ToCAD
         internal Db.Entity Ent { get; }
 
         private T As<T>() where T : class => Ent as T ?? throw new InvalidOperationException($"{ObjectName} has no such property");
-        private static double[] A(Point3d p) => new[] { p.X, p.Y, p.Z };
-        private static Point3d P(double[] p) => new Point3d(p[0], p[1], p.Length > 2 ? p[2] : 0);
 
         internal static Autodesk.AutoCAD.Colors.Color ToColor(int c) => c >= 0x1000000
             ? Autodesk.AutoCAD.Colors.Color.FromRgb((byte)(c >> 16), (byte)(c >> 8), (byte)c) : Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, (short)c);
@@ -205,9 +198,9 @@ namespace ToCAD
         }
         public bool Visible { get => Ent.Visible; set => Ent.Visible = value; }
 
-        public double[] StartPoint { get => A(As<Curve>().StartPoint); set => As<Curve>().StartPoint = P(value); }
-        public double[] EndPoint { get => A(As<Curve>().EndPoint); set => As<Curve>().EndPoint = P(value); }
-        public double[] Center => A(Ent is Arc a ? a.Center : As<Circle>().Center);
+        public double[] StartPoint { get => As<Curve>().StartPoint.ToArray(); set => As<Curve>().StartPoint = new Point3d(value); }
+        public double[] EndPoint { get => As<Curve>().EndPoint.ToArray(); set => As<Curve>().EndPoint = new Point3d(value); }
+        public double[] Center => (Ent is Arc a ? a.Center : As<Circle>().Center).ToArray();
         public double Radius => Ent is Arc a ? a.Radius : As<Circle>().Radius;
         public double ArcLength => As<Arc>().Length;
         public double Length => As<Curve>().Length;
@@ -240,8 +233,8 @@ namespace ToCAD
         }
         public double[] InsertionPoint
         {
-            get => A(Ent is MText m ? m.Location : Ent is BlockReference b ? b.Position : As<DBText>().Position);
-            set { if (Ent is MText m) m.Location = P(value); else if (Ent is BlockReference b) b.Position = P(value); else As<DBText>().Position = P(value); }
+            get => (Ent is MText m ? m.Location : Ent is BlockReference b ? b.Position : As<DBText>().Position).ToArray();
+            set { if (Ent is MText m) m.Location = new Point3d(value); else if (Ent is BlockReference b) b.Position = new Point3d(value); else As<DBText>().Position = new Point3d(value); }
         }
         public double Height
         {
@@ -261,7 +254,7 @@ namespace ToCAD
         public double ScaleFactor { get => As<DBText>().WidthFactor; set => As<DBText>().WidthFactor = value; }
         public int HorizontalAlignment { get => (int)As<DBText>().HorizontalMode; set => As<DBText>().HorizontalMode = (TextHorizontalMode)value; }
         public int VerticalAlignment { get => (int)As<DBText>().VerticalMode; set => As<DBText>().VerticalMode = (TextVerticalMode)value; }
-        public double[] TextAlignmentPoint { get => A(As<DBText>().AlignmentPoint); set => As<DBText>().AlignmentPoint = P(value); }
+        public double[] TextAlignmentPoint { get => As<DBText>().AlignmentPoint.ToArray(); set => As<DBText>().AlignmentPoint = new Point3d(value); }
         /// <summary>The horizontal and vertical modes as one value; the base line counts as bottom for Left/Center/Right.</summary>
         public acAlignment Alignment
         {
@@ -284,9 +277,8 @@ namespace ToCAD
         }
         public string TagString { get => Ent is AttributeReference r ? r.Tag : As<AttributeDefinition>().Tag; set { if (Ent is AttributeReference r) r.Tag = value; else As<AttributeDefinition>().Tag = value; } }
         public string Name => As<BlockReference>().Name;
-        public double XScaleFactor => As<BlockReference>().ScaleFactors.X;
 
-        public double[] TextPosition { get => A(As<Dimension>().TextPosition); set => As<Dimension>().TextPosition = P(value); }
+        public double[] TextPosition { get => As<Dimension>().TextPosition.ToArray(); set => As<Dimension>().TextPosition = new Point3d(value); }
         public string TextOverride { get => As<Dimension>().DimensionText; set => As<Dimension>().DimensionText = value; }
         // A block reference answers with its scale, as the scale pickers read it.
         public double LinearScaleFactor { get => Ent is BlockReference b ? b.ScaleFactors.X : As<Dimension>().Dimlfac; set => As<Dimension>().Dimlfac = value; }
@@ -298,13 +290,13 @@ namespace ToCAD
             var e = Ent.GeometricExtents;
             return new[] { e.MinPoint.X, e.MinPoint.Y, e.MaxPoint.X, e.MaxPoint.Y };
         }
-        public void Rotate(double[] basePoint, double angle) => Ent.TransformBy(Matrix3d.Rotation(angle, Vector3d.ZAxis, P(basePoint)));
-        public void Move(double[] from, double[] to) => Ent.TransformBy(Matrix3d.Displacement(P(to) - P(from)));
+        public void Rotate(double[] basePoint, double angle) => Ent.TransformBy(Matrix3d.Rotation(angle, Vector3d.ZAxis, new Point3d(basePoint)));
+        public void Move(double[] from, double[] to) => Ent.TransformBy(Matrix3d.Displacement(new Point3d(to) - new Point3d(from)));
         public void Delete() => Ent.Erase();
 
         /// <summary>The values of the application's extended data, without their codes.</summary>
         public List<object> GetXData(string app) =>
-            Ent.GetXDataForApplication(app)?.AsArray().Skip(1).Select(v => v.Value is Point3d p ? A(p) : v.Value).ToList() ?? new List<object>();
+            Ent.GetXDataForApplication(app)?.AsArray().Skip(1).Select(v => v.Value is Point3d p ? p.ToArray() : v.Value).ToList() ?? new List<object>();
         /// <summary>Sets the application's extended data from code, value pairs.</summary>
         public void SetXData(string app, object[] codesAndValues)
         {
