@@ -176,9 +176,9 @@ namespace Publics
                     DataPath = Application.StartupPath + @"\Doc\StandardSheet\砌体结构";
                     return;
                 }
-                if (Directory.Exists(szPath + @"\" + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计"))
+                if (Directory.Exists(szPath + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计"))
                 {
-                    DataPath = szPath + @"\" + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计";
+                    DataPath = szPath + parts[parts.Length - 2] + @"\中国建筑标准设计研究院\砌体结构设计";
                 }
                 else
                 {

@@ -80,20 +80,8 @@ namespace EControls
         /// An empty section as the form designer creates it: its content is an empty holder,
         /// PanelHeight high, that AddControl replaces; it starts open.
         /// </summary>
-        public PanelTerm()
+        public PanelTerm() : this(null, new Panel { Height = 0 }, "", true)
         {
-            button = new Button();
-            button.FlatStyle = FlatStyle.Popup;
-            button.Width = this.Width;
-            button.Height = 25;
-            button.MouseClick += new MouseEventHandler(button_Click);
-            control = new Panel();
-            control.Width = this.Width;
-            control.Height = 0;
-            control.Top = button.Bottom + 1;
-            this.Controls.Add(button);
-            this.Controls.Add(control);
-            this.Height = control.Height + button.Height + 1;
         }
 
         /// <summary>

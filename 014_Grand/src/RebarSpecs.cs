@@ -12,25 +12,6 @@ namespace Grand
         internal const string Grade = "[A-Ea-e\u0082-\u0085]";
         internal const string Dia = @"\d{1,2}(?:\.\d)?";
 
-        internal static Match Match(ref string txt, string pattern, bool del)
-        {
-            if (string.IsNullOrEmpty(txt))
-            {
-                return null;
-            }
-            Match m = Regex.Match(txt, pattern);
-            if (!m.Success)
-            {
-                return null;
-            }
-            // Like the other Extract methods, the consumed text becomes a newline.
-            if (del)
-            {
-                txt = txt.Substring(0, m.Index) + "\n" + txt.Substring(m.Index + m.Length);
-            }
-            return m;
-        }
-
         internal static JB Jb(Group g, JB other)
         {
             return g.Success && g.Value != "" ? (JB)g.Value : other;
@@ -54,14 +35,14 @@ namespace Grand
 
         internal static void Write(IWriteObject f, JB jb, ZJ zj)
         {
-            f.WriteByte(jb.V);
+            jb.Write(f);
             zj.Write(f);
         }
 
         internal static void Read(IReadObject f, out JB jb, out ZJ zj)
         {
             jb = new JB();
-            jb.V = (byte)f.ReadByte();
+            jb.Read(f);
             zj = new ZJ();
             zj.Read(f);
         }
@@ -85,7 +66,7 @@ namespace Grand
 
         public static JB_ZJ_JJ? Extract(ref string txt, bool del = false)
         {
-            Match m = Spec.Match(ref txt, Exp, del);
+            Match m = Grand.Text.GetMatch(ref txt, Exp, del);
             if (m == null)
             {
                 return null;
@@ -154,7 +135,7 @@ namespace Grand
 
         public static JB_2ZJ_JJ? Extract(ref string txt, bool del = false)
         {
-            Match m = Spec.Match(ref txt, Exp, del);
+            Match m = Grand.Text.GetMatch(ref txt, Exp, del);
             if (m == null)
             {
                 return null;
@@ -228,7 +209,7 @@ namespace Grand
         public static SL_JB_ZJ_JJ? Create(ref string txt, string sep)
         {
             string s = Regex.Escape(string.IsNullOrEmpty(sep) ? "@" : sep);
-            Match m = Spec.Match(ref txt, @"(?<S>\d+)?(?<A>" + Spec.Grade + ")(?<B>" + Spec.Dia + @")(\s*" + s + @"\s*(?<D>\d+))?", true);
+            Match m = Grand.Text.GetMatch(ref txt, @"(?<S>\d+)?(?<A>" + Spec.Grade + ")(?<B>" + Spec.Dia + @")(\s*" + s + @"\s*(?<D>\d+))?", true);
             if (m == null)
             {
                 return null;
@@ -353,7 +334,7 @@ namespace Grand
         public static SL_2JB_2ZJ_JJ? Create(ref string txt, string sep = "@")
         {
             string s = Regex.Escape(string.IsNullOrEmpty(sep) ? "@" : sep);
-            Match m = Spec.Match(ref txt, @"(?<S>\d+)?\s*(?<A>" + Spec.Grade + ")(?<B>" + Spec.Dia + ")(/(?<A2>" + Spec.Grade + ")?(?<C>" + Spec.Dia + @"))?(\s*" + s + @"\s*(?<D>\d+))?", true);
+            Match m = Grand.Text.GetMatch(ref txt, @"(?<S>\d+)?\s*(?<A>" + Spec.Grade + ")(?<B>" + Spec.Dia + ")(/(?<A2>" + Spec.Grade + ")?(?<C>" + Spec.Dia + @"))?(\s*" + s + @"\s*(?<D>\d+))?", true);
             if (m == null)
             {
                 return null;

@@ -20,8 +20,6 @@ namespace Grand
         public Point2d StartPoint;
         public Point2d EndPoint;
 
-        public static double TOL = 1e-10;
-
         public SegmentLine2d(Point2d sp, Point2d ep)
         {
             StartPoint = sp;
@@ -54,7 +52,7 @@ namespace Grand
             Vector2d v = Vector();
             double t = v * (pt - StartPoint);
             double l = v.LengthSqrd();
-            return t >= -TOL * l - TOL && t <= l + TOL * l + TOL;
+            return t >= -Line2d.TOL * l - Line2d.TOL && t <= l + Line2d.TOL * l + Line2d.TOL;
         }
 
         private Point2d[] Keep(Point2d[] pts)

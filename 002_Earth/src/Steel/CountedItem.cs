@@ -211,12 +211,12 @@ namespace Earth.Steel
             return new CountedItem(sl, jb, zj);
         }
 
-        public PartPairAlt AltPair
+        public JB_ZJ AltPair
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                return new PartPairAlt(FirstPart, SecondPart);
+                return new JB_ZJ(FirstPart, SecondPart);
             }
         }
 
