@@ -42,11 +42,7 @@ namespace Tests.BasePlate
         /// <summary>The twin main window EForm (no licence check of its own), with the drawing of the entities opened from its catalogue.</summary>
         public static Doc InEForm(out EForm main, params Entity[] es)
         {
-            main = new EForm();
-            // On loading it opens the file its command line names, here the test host's first
-            // argument, and says it could not.
-            WhenShown<Form>(f => { }, "提示");
-            main.Show();
+            main = Ui.Form();
             main.project.AddDrawing("图1", es);
             var catalog = (FileCatalog)typeof(EForm).GetField("FileCatalog", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main);
             catalog.Open(new TreeNode { Tag = main.project.DrawingS[0] });
@@ -77,33 +73,12 @@ namespace Tests.BasePlate
             Raise(Draw, handler, new MouseEventArgs(b, clicks, p.X, p.Y, 0));
         }
 
-        /// <summary>Pumps messages until the condition holds (or 10 s pass).</summary>
-        public static void Until(Func<bool> done, string what = "")
-        {
-            var end = DateTime.Now.AddSeconds(10);
-            while (!done())
-            {
-                if (DateTime.Now > end) throw new TimeoutException(what);
-                Canvas.Pump();
-            }
-        }
+        public void Prompt() => Ui.Prompt(Draw);
 
-        /// <summary>Waits for the command thread to install a prompt tool.</summary>
-        public void Prompt() => Until(() => Draw.tool != null && Draw.tool.GetType() != typeof(ToolBase), "no prompt");
-
-        /// <summary>Waits for the command thread to end.</summary>
-        public void Idle() => Until(() =>
-        {
-            var t = (System.Threading.Thread)typeof(SnowDraw).GetField("Command_Thread", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Draw);
-            return t == null || !t.IsAlive;
-        }, "command still running");
+        public void Idle() => Ui.Idle(Draw);
 
         /// <summary>A click answering a prompt.</summary>
-        public void Click(double x, double y)
-        {
-            Prompt();
-            Pick(x, y);
-        }
+        public void Click(double x, double y) => Ui.Click(Draw, x, y);
 
         /// <summary>A click with whatever tool is in place.</summary>
         public void Pick(double x, double y) => Pick(Screen(x, y));
@@ -162,15 +137,7 @@ namespace Tests.BasePlate
         /// <summary>The tag is the number n, or a pair whose second part is n.</summary>
         public static Func<object, bool> Tag(int n) => o => Equals(o, n) || o is object[] a && Equals(a[1], n);
 
-        /// <summary>Types the text key by key, then Enter.</summary>
-        public void Type(string text)
-        {
-            Prompt();
-            foreach (char c in text)
-                Raise(Draw, "OnKeyDown", new KeyEventArgs(c == '.' ? Keys.OemPeriod : c == '-' ? Keys.OemMinus : (Keys)char.ToUpperInvariant(c)));
-            Raise(Draw, "OnKeyDown", new KeyEventArgs(Keys.Enter));
-            Canvas.Pump();
-        }
+        public void Type(string text) => Ui.Type(Draw, text);
 
         /// <summary>Characters as the window receives them (WM_CHAR), as into an open text box.</summary>
         public void Chars(string text)

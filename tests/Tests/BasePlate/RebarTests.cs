@@ -16,7 +16,7 @@ namespace Tests.BasePlate
     {
         static FreeDrawControl Panel(Control c)
         {
-            return c as FreeDrawControl ?? c.Controls.Cast<Control>().Select(Panel).FirstOrDefault(x => x != null);
+            return Tests.DataTables.ModalReplies.All(c).OfType<FreeDrawControl>().FirstOrDefault();
         }
 
         static FreeDrawSetup Setup(EForm f)

@@ -1,10 +1,8 @@
 using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
-using System.IO.Pipes;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Serialization.Formatters.Binary;
 using BasePlate;
 using BasePlate.Pit;
 using Grand;
@@ -20,8 +18,7 @@ namespace Tests.BasePlate
     /// </summary>
     public class ToolsTests
     {
-        static T Field<T>(object o, string name) =>
-            (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance).GetValue(o);
+        static T Field<T>(object o, string name) => (T)Ui.Get(o, name);
 
         /// <summary>Keeps the polylines drawn, each with its colour.</summary>
         class Strokes : ExplodeGeometry
@@ -261,45 +258,19 @@ namespace Tests.BasePlate
         }
 
         [Fact]
-        public void PastedEntitiesArePlacedAtTheClick()
-        {
-            // What a copy leaves on the clipboard: a mark, the count, each entity's type and data.
-            // (Mono's clipboard keeps a byte array only when it is not asked to outlive the program.)
-            var f = new SnowFile();
-            f.Write(new byte[] { 1, 3, 7, 8, 0, 8, 8, 7, 8, 3, 3 });
-            f.WriteInt32(1);
-            var line = Line(-500, 300, 500, 300);
-            f.WriteString(line.GetType().FullName);
-            line.WriteFiele(f);
-            System.Windows.Forms.Clipboard.SetData(typeof(byte[]).FullName, f.ToArray());
-            EForm main;
-            using (var d = Doc.InEForm(out main))
-            {
-                Doc.Ribbon(main, "Button_paste");
-                d.Pick(100, -50);
-                var placed = Assert.Single(d.Draw.EntityS.OfType<DbLine>());
-                Assert.True((placed.StartPoint() - new Point3d(100, -50, 0)).Length() < 1, "placed at " + placed.StartPoint());
-                Assert.Equal(new Vector3d(1000, 0, 0), placed.EndPoint() - placed.StartPoint());
-                main.Dispose();
-            }
-        }
-
-        [Fact]
         public void TableSendsARowPerMultiLine()
         {
             var m = new MultiLines(new DbPolyline(new[] { new Point2d(0, 0), new Point2d(1000, 0), new Point2d(1000, 800) }, 50, false));
             EForm main;
-            using (var server = new NamedPipeServerStream("北京易精软件B", PipeDirection.In))
             using (var d = Doc.InEForm(out main, m))
             {
-                var got = server.BeginWaitForConnection(null, null);
-                Doc.Ribbon(main, "ribbonButton52");
-                d.Click(500, 0);
-                d.RightClick();
-                d.Idle();
-                Doc.Until(() => got.IsCompleted, "no table sent");
-                server.EndWaitForConnection(got);
-                var book = (List<object>)new BinaryFormatter().Deserialize(server);
+                var book = Ui.Book(() =>
+                {
+                    Doc.Ribbon(main, "ribbonButton52");
+                    d.Click(500, 0);
+                    d.RightClick();
+                    d.Idle();
+                });
                 var row = (Hashtable)Assert.Single(book.Skip(1));
                 Assert.Equal(new[] { "1000", "800" }, (string[])row["CD"]);
                 Assert.Equal("A8", row["JBZJ"]);

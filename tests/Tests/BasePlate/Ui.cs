@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.IO.Pipes;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using Grand;
 using Snow;
@@ -203,6 +205,19 @@ namespace Tests.BasePlate
         public static List<T> All<T>(SnowDraw d)
         {
             return d.EntityS.OfType<T>().ToList();
+        }
+
+        /// <summary>The rows the schedule program's pipe receives while run runs.</summary>
+        public static List<object> Book(Action run)
+        {
+            using (var server = new NamedPipeServerStream("北京易精软件B", PipeDirection.In))
+            {
+                var ar = server.BeginWaitForConnection(null, null);
+                run();
+                Until(() => ar.IsCompleted);
+                server.EndWaitForConnection(ar);
+                return (List<object>)new BinaryFormatter().Deserialize(server);
+            }
         }
     }
 }

@@ -1,9 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.IO.Pipes;
 using System.Linq;
-using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using BasePlate;
 using EControls;
@@ -31,16 +29,8 @@ namespace Tests.BasePlate
 
             public Bench()
             {
-                Form = new EForm();
-                // The test host's first argument is taken for a project file: its error box is closed.
-                OnDialog(f => f.Close());
-                Form.Show();
-                Pump(100);
-                var tree = (TreeView)((FileCatalog)Get(Form, "FileCatalog")).Controls[0];
-                tree.ContextMenuStrip.Items[0].PerformClick();
-                Call(tree, "OnNodeMouseDoubleClick", new TreeNodeMouseClickEventArgs(tree.Nodes[tree.Nodes.Count - 1], MouseButtons.Left, 2, 0, 0));
-                Pump(50);
-                D = ((DrawForm)((EFormMDI)Get(Form, "eFormMDI1")).CurrentForm).Current_SnowDraw;
+                Form = Ui.Form();
+                D = ShellTests.NewDrawing(Form);
                 // 10 units a pixel about (1500, 0) (moved half a pixel on odd sizes), so clicks land on whole tens.
                 var c = D.ClientRectangle;
                 double x = 1500 + c.Width % 2 * 5, y = c.Height % 2 * 5, w = (10 * c.Width - 100) / 2.0, h = (10 * c.Height - 100) / 2.0;
@@ -75,15 +65,7 @@ namespace Tests.BasePlate
                 return D.EntityS.OfType<WallGrap>().Last();
             }
 
-            public void Click(double x, double y, MouseButtons b = MouseButtons.Left)
-            {
-                Prompt();
-                var p = D.FormPoint(new Point3d(x, y, 0));
-                Call(D, "OnMouseMove", new MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0));
-                Call(D, "OnMouseDown", new MouseEventArgs(b, 1, p.X, p.Y, 0));
-                Call(D, "OnMouseUp", new MouseEventArgs(b, 1, p.X, p.Y, 0));
-                Pump();
-            }
+            public void Click(double x, double y, MouseButtons b = MouseButtons.Left) => Ui.Click(D, x, y, b);
 
             /// <summary>Ends a selection with the right button, or a point prompt with Escape; waits for the tool to end.</summary>
             public void Done()
@@ -94,23 +76,14 @@ namespace Tests.BasePlate
 
             public void Escape()
             {
-                Prompt();
-                Call(D, "OnKeyDown", new KeyEventArgs(Keys.Escape));
+                Ui.Prompt(D);
+                Key(D, Keys.Escape);
                 Idle();
-            }
-
-            void Prompt()
-            {
-                Until(() => D.tool != null && D.tool.GetType() != typeof(ToolBase));
             }
 
             void Idle()
             {
-                Until(() =>
-                {
-                    var t = (System.Threading.Thread)Get(D, "Command_Thread");
-                    return t == null || !t.IsAlive;
-                });
+                Ui.Idle(D);
                 Pump();
             }
 
@@ -120,41 +93,7 @@ namespace Tests.BasePlate
             }
         }
 
-        /// <summary>The next modal window the program shows is handed to answer.</summary>
-        static void OnDialog(Action<Form> answer)
-        {
-            var t = new Timer { Interval = 100 };
-            t.Tick += (s, e) =>
-            {
-                var f = Application.OpenForms.Cast<Form>().LastOrDefault(x => x.Modal);
-                if (f == null) return;
-                t.Dispose();
-                answer(f);
-            };
-            t.Start();
-        }
-
-        static IEnumerable<T> Find<T>(Control c)
-        {
-            foreach (Control x in c.Controls)
-            {
-                if (x is T) yield return (T)(object)x;
-                foreach (var y in Find<T>(x)) yield return y;
-            }
-        }
-
-        /// <summary>The rows the schedule program's pipe receives while run runs.</summary>
-        static List<object> Book(Action run)
-        {
-            using (var server = new NamedPipeServerStream("北京易精软件B", PipeDirection.In))
-            {
-                var ar = server.BeginWaitForConnection(null, null);
-                run();
-                Until(() => ar.IsCompleted);
-                server.EndWaitForConnection(ar);
-                return (List<object>)new BinaryFormatter().Deserialize(server);
-            }
-        }
+        static IEnumerable<T> Find<T>(Control c) => Tests.DataTables.ModalReplies.All(c).OfType<T>();
 
         static void Bar(SteelLine s, double x1, double y1, double x2, double y2, int sl, string spec)
         {

@@ -44,7 +44,7 @@ namespace Tests.DataTables
             }
         }
 
-        static IEnumerable<Control> All(Control c)
+        internal static IEnumerable<Control> All(Control c)
         {
             foreach (Control k in c.Controls)
             {

@@ -110,21 +110,15 @@ namespace Tests.EvvaNor
             {
                 MB_Setup.Xstysj = true;
                 int seen = -1;
-                Timer t = new Timer { Interval = 100 };
-                t.Tick += (s, e) =>
+                Tests.BasePlate.Ui.OnDialog(f =>
                 {
-                    SetupForm f = Application.OpenForms.OfType<SetupForm>().FirstOrDefault();
-                    if (f == null) return;
-                    t.Stop();
                     DataTables.Ui.Field<TextBox>(f, "txt_BT").Text = "二层模板";
                     DataTables.Ui.Field<TextBox>(f, "txt_YMZ").Text = "25";
                     DataTables.Ui.Field<CheckBox>(f, "chk_SysTime").Checked = false;
                     seen = MB_Setup.PWidth;
                     f.Close();
-                };
-                t.Start();
+                });
                 w.Button("打印设置").PerformClick();
-                t.Dispose();
 
                 // The time option hides the grid's last two columns at once.
                 Assert.False(w.Form.Grid.Columns["Column_5"].Visible || w.Form.Grid.Columns["Column_6"].Visible);

@@ -22,8 +22,7 @@ namespace Tests.Publics
         [Fact]
         public void BuildingTableIsReadAsKeyValueLines()
         {
-            string dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
-            Directory.CreateDirectory(dir);
+            string dir = Tests.DataTables.Ui.TempDir();
             EssInfo.gjbPath = Path.Combine(dir, "Building");
             // The file name is a hidden string: the protector stand-in's placeholder for it.
             File.WriteAllText(EssInfo.gjbPath + "#464", "1#楼》住宅\n\n无值\n2#楼》车库\n");
@@ -55,17 +54,11 @@ namespace Tests.Publics
 
         private static string Answer(bool ok, string typed)
         {
-            var timer = new Timer { Interval = 50 };
-            timer.Tick += (s, e) =>
+            Tests.BasePlate.Ui.OnDialog(box =>
             {
-                var box = Application.OpenForms.OfType<InputBox1>().FirstOrDefault();
-                if (box == null) return;
-                timer.Stop();
-                T Field<T>(string name) => (T)typeof(InputBox1).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box);
-                Field<TextBox>("Input1").Text = typed;
-                Field<Button>(ok ? "OK_Button" : "Cancel_Button").PerformClick();
-            };
-            timer.Start();
+                ((TextBox)Tests.BasePlate.Ui.Get(box, "Input1")).Text = typed;
+                ((Button)Tests.BasePlate.Ui.Get(box, ok ? "OK_Button" : "Cancel_Button")).PerformClick();
+            });
             return InputBox1.ShowInputBox(10, 20, "编号", "输入编号", "A1");
         }
 

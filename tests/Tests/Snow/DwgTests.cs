@@ -117,9 +117,7 @@ EOF
 
         static string Temp(string name, string text = null)
         {
-            string dir = Path.Combine(Path.GetTempPath(), "snow-dxf-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            string path = Path.Combine(dir, name);
+            string path = Path.Combine(Tests.DataTables.Ui.TempDir(), name);
             if (text != null) File.WriteAllText(path, text);
             return path;
         }
@@ -233,7 +231,6 @@ EOF
             Assert.Equal(WW.Cad.Model.DxfVersion.Dxf21, CadReader.Read(copy).Header.AcadVersion);
         }
 
-        static System.Collections.Generic.IEnumerable<Control> All(Control c)
-            => c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(All(x)));
+        static System.Collections.Generic.IEnumerable<Control> All(Control c) => Tests.DataTables.ModalReplies.All(c);
     }
 }
