@@ -114,7 +114,7 @@ namespace FilesList
                 TN.Text = d.Name;
                 // A top node's Name is its folder name relative to the data folder. ExpandNode and
                 // TableToNode look nodes up by this key.
-                TN.Name = d.FullName.Replace(this.gjbPath, ""); //构件完整文件名
+                TN.Name = d.Name; //构件完整文件名
                 TN.ToolTipText = d.Name;
                 TN.ImageIndex = 0;
                 TN.SelectedImageIndex = 1; //填项目有发散状图标    
@@ -502,7 +502,7 @@ namespace FilesList
                 {
                     if (Directory.Exists(iSrc)) //判断是不是目录
                     {
-                        desfile = desdir + "\\" + iSrc.Substring(iSrc.LastIndexOf("\\") + 1);
+                        desfile = desdir + "\\" + Path.GetFileName(iSrc);
                         if (!Directory.Exists(desfile))
                         {
                             Directory.CreateDirectory(desfile);
@@ -512,7 +512,7 @@ namespace FilesList
                     }
                     else
                     {
-                        srcfile = iSrc.Substring(iSrc.LastIndexOf("\\") + 1);
+                        srcfile = Path.GetFileName(iSrc);
                         desfile = desdir + "\\" + srcfile;
 
                         if (File.Exists(desfile))
@@ -865,7 +865,7 @@ namespace FilesList
                 i++;
                 TreeNode Node = new TreeNode();
                 Node.Text = d.Name;
-                Node.Name = d.FullName.Replace(this.gjbPath, "");
+                Node.Name = (tn.Name + "\\" + d.Name).Replace(this.gjbPath, "");
                 Node.ToolTipText = d.Name;
                 // Child folders get the icon pair level*2+2: 2/3 under a building, 4/5 under a
                 // section.
@@ -887,7 +887,7 @@ namespace FilesList
                     TreeNode Node = new TreeNode();
                     // Text drops the four characters of ".emb".
                     Node.Text = f.Name.Substring(0, f.Name.Length - 4);
-                    Node.Name = f.FullName.Replace(this.gjbPath, "");
+                    Node.Name = (tn.Name + "\\" + f.Name).Replace(this.gjbPath, "");
                     Node.ToolTipText = Node.Text;
                     Node.Expand();
                     Node.ImageIndex = 6;

@@ -67,6 +67,7 @@ namespace Tests.EvvaNor
         {
             Assert.Equal(new[] { "基础", "柱" }, Node("1号楼\\一区").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
             Assert.Equal("1号楼》一区》基础", form.Tree.label_lbmc.Text);
+            Assert.Same(Node("1号楼\\一区\\基础"), form.Tree.SelectedNode);
             Assert.Equal("基础梁", form.Grid[0, 0].Value);
 
             form.Grid[1, 0].Value = "5";
@@ -99,6 +100,12 @@ namespace Tests.EvvaNor
             Menu("1号楼\\一区\\柱", "删除");
             Assert.False(File.Exists(Data + "/1号楼/一区/柱.emb"));
             Assert.Equal(new[] { "承台", "新增数据表1" }, Node("1号楼\\一区").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
+
+            // A building pasted beside itself gets its sections directly under its copy.
+            Menu("1号楼", "复制");
+            Menu("1号楼", "粘贴");
+            Assert.True(File.Exists(Data + "/1号楼-复件/一区/承台.emb"));
+            Assert.Equal(new[] { "一区", "新增区段1" }, Node("1号楼-复件").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
         }
 
         [Fact]
@@ -121,12 +128,11 @@ namespace Tests.EvvaNor
         [Fact]
         public void StatisticsAndTheExcelExportSumEachSheetTimesItsLayers()
         {
-            // A refresh saves the order first, and the tree read back from it is keyed by the
-            // folder names (Mono's first scan keys nodes by full paths).
-            Menu("1号楼", "刷新");
+            // The tree is read from the folders (no order file yet).
             Menu("1号楼", "统计");
             NumForm f = Application.OpenForms.OfType<NumForm>().Single();
             DataTable t = f.Records;
+            Assert.Equal("1号楼", t.Rows[0]["bw"]);
             // 基础: 4 x 9 m2 and 4 x 1.08 m3; 柱: 12 x 7.2 m2 and 12 x 0.9 m3 on 3 layers.
             DataRow basis = t.Rows.Cast<DataRow>().Single(r => r["bw"] + "" == "一区\\基础");
             Assert.Equal(new object[] { "36", "4.32", DBNull.Value }, new[] { basis["mbl"], basis["tl"], basis["bz"] });
