@@ -13,6 +13,10 @@ using SnapThreading;
 using FigureDragging;
 using TextEditing;
 using EditorActions;
+using ActionBatches;
+using UndoActions;
+using AddFigureActions;
+using RemoveFigureActions;
 
 namespace Forming
 {
@@ -249,6 +253,19 @@ namespace Forming
             }
             Entitys.Add(a);
             a.ownerDocument = this;
+            PushActions(new[] { a }, f => new RemoveFigureAction(f));
+        }
+
+        /// <summary>
+        /// Records one undo step: undoing it applies make's action to each figure, redoing its inverse.
+        /// </summary>
+		[MethodImpl(MethodImplOptions.NoInlining)]
+        void PushActions(IList<Figure> es, Func<Figure, UndoableAction> make)
+        {
+            var batch = new ActionBatch(View.Transform, es.Count);
+            for (int i = 0; i < es.Count; i++)
+                batch[i] = make(es[i]);
+            History.PushAction(batch);
         }
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -263,6 +280,7 @@ namespace Forming
             {
                 item.ownerDocument = this;
             }
+            PushActions(es, f => new RemoveFigureAction(f));
         }
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -1111,6 +1129,7 @@ namespace Forming
                     {
                         Entitys.Remove(es[i]);
                     }
+                    PushActions(es, f => new AddFigureAction(f));
                     if (finishDeleteEntity != null)
                     {
                         finishDeleteEntity(es);

@@ -213,6 +213,27 @@ namespace Tests.FormingCanvas
         }
 
         [Fact]
+        public void UndoTakesBackADrawnLineAndRestoresADeletedOne()
+        {
+            using (var c = new Host())
+            {
+                c.Run("Line");
+                c.Answer(50, 100);
+                c.Answer(250, 100);
+                c.Answer(0, 0, MouseButtons.Right);
+                var line = c.All.Single();
+                c.Revoke();
+                Assert.Empty(c.All);
+                c.Redo();
+                c.Click(150, 100);
+                c.Run("Delete");
+                Assert.Empty(c.All);
+                c.Revoke();
+                Assert.Equal(new[] { line }, c.All);
+            }
+        }
+
+        [Fact]
         public void WheelZoomsAboutTheCursorMiddleDragPansAndShowAllFits()
         {
             using (var c = new Host())
