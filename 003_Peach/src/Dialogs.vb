@@ -145,16 +145,17 @@ Public Class MBDialog
 End Class
 
 ''' <summary>
-''' A wall's vertical bars ("ds" code 2): the spec in the form RegexString.Num1 reads. With
-''' canMatch, 匹配 (DialogResult.No) stores it too and asks to give it to every wall line.
+''' A wall's vertical bars ("ds" code 2): the spec in the form RegexString.Num1 reads. Unless
+''' noMatch (the properties palette), 匹配 (DialogResult.No) stores it too and asks to give it
+''' to every wall line.
 ''' </summary>
 Public Class 墙立筋编辑
     Inherits TextDialog
     Public ReadOnly Match_Button As New Button With {.Text = "匹配"}
-    Public Sub New(ByVal l As Line, ByVal rb As ResultBuffer, ByVal canMatch As Boolean)
+    Public Sub New(ByVal l As Line, ByVal rb As ResultBuffer, ByVal noMatch As Boolean)
         MyBase.New("墙立筋", "立筋", l, "ds", 2)
         Match_Button.Location = New Point(72, OK_Button.Top)
-        Match_Button.Visible = canMatch
+        Match_Button.Visible = Not noMatch
         Controls.Add(Match_Button)
         AddHandler Match_Button.Click, Sub() If Save() = "" Then DialogResult = DialogResult.No
     End Sub

@@ -144,6 +144,20 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub ZX_on_a_wall_line_matches_its_vertical_bars_to_every_wall_line()
+        Cad.Start(Input.Pick(500, 0))
+        Dim a = Cad.Add(New Line(P(0, 0), P(1000, 0)), "ZX", 2)
+        Cad.Tag(a, "ds", 2, {"C12@200"})
+        Dim b = Cad.Add(New Line(P(0, 500), P(1000, 500)), "ds", 2, {"C10@200"})
+        Cad.OnWindow(Sub(f)
+                         f.Controls.OfType(Of System.Windows.Forms.TextBox).First.Text = "C14@150"
+                         CType(f, Peach.墙立筋编辑).Match_Button.PerformClick()
+                     End Sub)
+        Cad.Run("ZX")
+        Assert.Equal("C14@150", b.GetXDataForApplication("ds").AsArray(2).Value)
+    End Sub
+
+    <Fact>
     Public Sub ECTEXT_turns_each_note_line_into_a_text_without_its_number()
         Cad.Start(Input.All)
         Cad.Add(New MText With {.Contents = "1.第一行\P2.第二行", .Location = P(0, 3000), .TextHeight = 250})

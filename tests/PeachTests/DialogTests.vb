@@ -40,16 +40,13 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub Properties_on_a_wall_line_stores_the_vertical_bars_and_match_gives_them_to_all()
+    Public Sub Properties_on_a_wall_line_stores_the_vertical_bars()
         Cad.Start()
         Dim a = Cad.Add(New Line(P(0, 0), P(1000, 0)), "ds", 2, {"C12@200"})
-        Dim b = Cad.Add(New Line(P(0, 500), P(1000, 500)), "ds", 2, {"C10@200"})
         Pick(500, 0)
         Cad.OnWindow(Sub(f) Fill(f, "C14@150"))
         Cad.Run("properties")
         Assert.Equal("C14@150", a.GetXDataForApplication("ds").AsArray(2).Value)
-        Peach.墙立筋编辑.匹配立筋(a.XData.AsArray)
-        Assert.Equal("C14@150", b.GetXDataForApplication("ds").AsArray(2).Value)
     End Sub
 
     <Fact>
