@@ -243,6 +243,15 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub ECP_copies_a_text_that_ECATTDEF_made()
+        Cad.Start(Input.All)
+        Cad.Add(New AttributeDefinition With {.Tag = "NAME", .TextString = "墙1", .Position = P(0, 0), .Height = 250})
+        Cad.Run("ECATTDEF")
+        Host.Document.Editor.SetImpliedSelection({Cad.All(Of DBText).Single.ObjectId})
+        Assert.True(Cad.Run("ECP"))
+    End Sub
+
+    <Fact>
     Public Sub EGOUJANTJ_counts_the_texts_of_each_key_with_the_prefix()
         Cad.Start("KL", Input.All, P(0, 0))
         Cad.Add(Text("KL1", 0, 0)) : Cad.Add(Text("KL1", 0, 300)) : Cad.Add(Text("KL2", 0, 600)) : Cad.Add(Text("L3", 0, 900))

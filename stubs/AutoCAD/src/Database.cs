@@ -760,7 +760,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Origin { get; set; }
         public ObjectId AppendEntity(Entity e)
         {
-            var id = (Database ?? HostApplicationServices.WorkingDatabase).Register(e);
+            var db = Database ?? HostApplicationServices.WorkingDatabase;
+            var id = db.Register(e);
+            // A new text takes the drawing's current text style, as in AutoCAD.
+            if (e is DBText t && t.TextStyleId.IsNull) t.TextStyleId = db.Textstyle;
             e.OwnerId = ObjectId;
             ids.Add(id);
             return id;
@@ -779,7 +782,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             Blocks.Add(ModelSpaceRecord = new BlockTableRecord { Name = BlockTableRecord.ModelSpace });
             Blocks.Add(new BlockTableRecord { Name = BlockTableRecord.PaperSpace });
             Layers.Add(new LayerTableRecord { Name = "0" });
-            TextStyles.Add(new TextStyleTableRecord { Name = "Standard" });
+            Textstyle = TextStyles.Add(new TextStyleTableRecord { Name = "Standard" });
             TransactionManager = new TransactionManager(this);
         }
         public Database(bool buildDefaultDrawing, bool noDocument) : this() { }

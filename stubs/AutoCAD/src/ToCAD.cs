@@ -32,7 +32,6 @@ namespace ToCAD
         internal static Entity Add(Db.Entity e)
         {
             e.SetDatabaseDefaults();
-            if (e is DBText t) t.TextStyleId = D.Textstyle;
             D.ModelSpaceRecord.AppendEntity(e);
             return new Entity(e);
         }
