@@ -1829,6 +1829,7 @@ namespace Snow
             double zW = size.Width / W;
             double zH = size.Height / H;
             double b;
+            var state = g.Save();
             if (zoom)
             {
                 // With zoom set, X and Y are scaled separately, so the drawing stretches to fill
@@ -1863,6 +1864,7 @@ namespace Snow
                 p.SetColor(e.Color);
                 e.Draw(p);
             }
+            g.Restore(state);
         }
 
         /// <summary>

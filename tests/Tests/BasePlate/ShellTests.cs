@@ -192,7 +192,7 @@ namespace Tests.BasePlate
             // The PDF printer .ci/run sets up (Debian's cups-pdf) stands in for the device.
             Environment.SetEnvironmentVariable("PRINTER", "PDF");
             var pdfs = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF");
-            var before = Directory.Exists(pdfs) ? Directory.GetFiles(pdfs).Length : 0;
+            var start = DateTime.UtcNow;
             using (var f = Ui.Form())
             {
                 var d = NewDrawing(f);
@@ -204,8 +204,8 @@ namespace Tests.BasePlate
                     {
                         var doc = (System.Drawing.Printing.PrintDocument)Ui.Get(p, "printDocument1");
                         doc.PrintPage += (s, e) => pages++;
-                        ((ToolStripComboBox)Ui.Get(p, "toolStripSplitButton2")).SelectedIndex = 1;
-                        Ui.Until(() => pages >= 2, "preview pages");
+                        ((ToolStripComboBox)Ui.Get(p, "toolStripSplitButton2")).SelectedIndex = 2;
+                        Ui.Until(() => pages >= 3, "preview pages");
                         ((ToolStripButton)Ui.Get(p, "toolStripButton4")).PerformClick();
                     }
                     finally
@@ -218,9 +218,21 @@ namespace Tests.BasePlate
                 Ui.Click(d, 350, 200);
                 Ui.Idle(d);
                 Assert.Null(Ui.Thrown);
-                Assert.True(pages >= 4);
+                Assert.True(pages >= 6);
             }
-            Ui.Until(() => Directory.Exists(pdfs) && Directory.GetFiles(pdfs).Length > before, "printed file");
+            string pdf = null;
+            Ui.Until(() => Directory.Exists(pdfs) && (pdf = Directory.GetFiles(pdfs).FirstOrDefault(p => File.GetLastWriteTimeUtc(p) > start && File.ReadAllText(p).TrimEnd().EndsWith("%%EOF"))) != null, "printed file");
+            // Each of the three pages shows its third of the line.
+            var png = Temp("");
+            Run("pdftoppm", "-r 30 -png \"" + pdf + "\" " + png);
+            var printed = Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(png) + "*");
+            Assert.Equal(3, printed.Length);
+            foreach (var page in printed)
+            {
+                using (var b = new System.Drawing.Bitmap(page))
+                    Assert.Contains(Enumerable.Range(0, b.Width * b.Height), i => b.GetPixel(i % b.Width, i / b.Width).GetBrightness() < 0.9);
+                File.Delete(page);
+            }
         }
 
         [Fact]
