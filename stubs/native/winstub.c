@@ -190,11 +190,32 @@ int wglDeleteContext(void *hglrc)
     return 1;
 }
 
+/*
+ * A static field of Mono's WinForms X11 driver (XplatUIX11), read through Mono's embedding API in
+ * this process; 0 before WinForms has started.
+ */
+#define MONO(name) ((void *(*)())dlsym(RTLD_DEFAULT, name))
+
+static void *x11_driver(const char *field)
+{
+    void *image, *cls, *value = 0;
+    if (MONO("mono_image_loaded") && (image = MONO("mono_image_loaded")("System.Windows.Forms"))
+        && (cls = MONO("mono_class_from_name")(image, "System.Windows.Forms", "XplatUIX11")))
+        MONO("mono_field_static_get_value")(MONO("mono_class_vtable")(MONO("mono_domain_get")(), cls),
+            MONO("mono_class_get_field_from_name")(cls, field), &value);
+    return value;
+}
+
 int SwapBuffers(void *hdc)
 {
     struct xdc *dc = as_xdc(hdc);
+    void *winforms = x11_driver("DisplayHandle");
     if (!dc || !dpy)
         return 0;
+    /* What WinForms drew on its own display connection (a paint's background, filled before
+       OnPaint draws the frame) reaches the window first, so the frame lands on top, as on Windows. */
+    if (winforms)
+        XI("XSync")(winforms, 0);
     /* A single-buffered visual ignores the swap: finishing pushes what was drawn to the window. */
     XI("glFinish")();
     XI("glXSwapBuffers")(dpy, dc->win);
@@ -213,20 +234,12 @@ void *LoadLibrary(const char *name)
 
 /*
  * user32 GetAsyncKeyState: read from the key state table that Mono's WinForms message loop keeps
- * from X key events (XplatUIX11.Keyboard.key_state_table, by virtual key, 0x80 = down), reached
- * through Mono's embedding API in this process. 0 before WinForms has started.
+ * from X key events (XplatUIX11.Keyboard.key_state_table, by virtual key, 0x80 = down). 0 before
+ * WinForms has started.
  */
-#define MONO(name) ((void *(*)())dlsym(RTLD_DEFAULT, name))
-
 short GetAsyncKeyState(int vkey)
 {
-    void *image, *cls, *keyboard = 0, *table = 0;
-    if (vkey < 0 || vkey > 255 || !MONO("mono_image_loaded")
-        || !(image = MONO("mono_image_loaded")("System.Windows.Forms"))
-        || !(cls = MONO("mono_class_from_name")(image, "System.Windows.Forms", "XplatUIX11")))
-        return 0;
-    MONO("mono_field_static_get_value")(MONO("mono_class_vtable")(MONO("mono_domain_get")(), cls),
-        MONO("mono_class_get_field_from_name")(cls, "Keyboard"), &keyboard);
+    void *keyboard = vkey < 0 || vkey > 255 ? 0 : x11_driver("Keyboard"), *table = 0;
     if (keyboard)
         MONO("mono_field_get_value")(keyboard, MONO("mono_class_get_field_from_name")(
             MONO("mono_object_get_class")(keyboard), "key_state_table"), &table);

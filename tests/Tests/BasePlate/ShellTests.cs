@@ -265,7 +265,7 @@ namespace Tests.BasePlate
             }
         }
 
-        static string Run(string file, string args)
+        internal static string Run(string file, string args)
         {
             var p = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(file, args) { UseShellExecute = false, RedirectStandardOutput = true });
             var o = p.StandardOutput.ReadToEnd();

@@ -128,9 +128,16 @@ namespace Tests.BasePlate
             using (var d = new Doc(pit))
             {
                 int shown = -1;
-                Doc.WhenShown<Show3DForm>(f => shown = f.View.Count());
+                string brightest = null;
+                Doc.WhenShown<Show3DForm>(f =>
+                {
+                    shown = f.View.Count();
+                    brightest = ShellTests.Run("import", "-window " + f.View.Handle + " -format %[fx:maxima] info:");
+                });
                 d.DoubleClick(0, -1000);
                 Assert.Equal(1, shown);
+                // The pit is on the window as it opens (and has been painted), not only after a redraw.
+                Assert.NotEqual("0", brightest ?? "0");
             }
         }
 
