@@ -55,6 +55,18 @@ namespace DataTables
             HeadTextSplit();
             ComputeTotalPage();
             SetPageRange();
+            // Mono prints on a PostScript graphics where libgdiplus converts lines and a string's
+            // clip from the page unit (Display, 1/100 inch) to points, but takes a string's place
+            // as points already: a string drawn in a rectangle lands 100/72 too far out and is
+            // clipped away. In points everything agrees, and scaling by 0.72 turns the drawing's
+            // 1/100 inch into points (its text to the size Mono's preview shows).
+            doc.PrintPage += (s, e) =>
+            {
+                if (Type.GetType("Mono.Runtime") == null || doc.PrintController.IsPreview) return;
+                e.Graphics.PageUnit = GraphicsUnit.Point;
+                e.Graphics.ResetTransform();
+                e.Graphics.ScaleTransform(0.72f, 0.72f);
+            };
             doc.PrintPage += dgvPrinter_PrintPage;
             return doc;
         }
