@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using System.Web.Script.Serialization;
 using System.Text.RegularExpressions;
@@ -19,8 +20,8 @@ namespace DataTables
         private void 重置_Click(object sender, System.EventArgs e)
         {
             TableSetup.SetValue();
-            // The list holds 13 empty entries.
-            GlobalSetup.ColumnNames = new List<string>() { "", "", "", "", "", "", "", "", "", "", "", "", "" };
+            // One empty entry a grid column, so SetValve numbers the order boxes.
+            GlobalSetup.ColumnNames = Enumerable.Repeat("", dataGrid.ColumnCount).ToList();
             SetValve();
             // The save and column-width handlers are called directly with null arguments, so the
             // defaults are stored and the widths restored at once.

@@ -449,13 +449,15 @@ namespace DataTables
                 {
                     GlobalSetup.ColumnNames.Add(t2.Rows[i]["列名"] + "");
                 }
+                // The grid's other columns follow in their order, so the list has every column.
+                foreach (DataGridViewColumn c in dataGrid.Columns)
+                    if (!GlobalSetup.ColumnNames.Contains(c.Name)) GlobalSetup.ColumnNames.Add(c.Name);
 
                 for (int i = 0; i < dataGrid.ColumnCount; i++)
                 {//修改列索引
                     // DisplayIndex is assigned from 0 upward, so each move only shifts columns
-                    // that have not been placed yet, and the final order matches Lb_lmpl. An
-                    // unknown name, or a list shorter than ColumnCount, throws into the catch
-                    // below.
+                    // that have not been placed yet, and the final order matches Lb_lmpl. A name
+                    // the grid lacks throws into the catch below.
                     dataGrid.Columns[GlobalSetup.ColumnNames[i]].DisplayIndex = i;
                 }
             }
