@@ -9,8 +9,8 @@ namespace EvvaNor
 {
     /// <summary>
     /// The program's main window: the template tree on the left; the open template's name, layer
-    /// count and grid on the right; a tool strip with the commands. The print settings and the
-    /// list settings saved by earlier runs are read first.
+    /// count and grid on the right; a tool strip with the commands. The print settings saved by
+    /// earlier runs are read first.
     /// </summary>
     public class MainForm : Form
     {
@@ -24,7 +24,6 @@ namespace EvvaNor
         public MainForm()
         {
             MB_Setup.XmlDeserialize(Application.StartupPath + Global.SysConfig.Path_RPConfig);
-            TableSetup.XmlDeserialize(EssInfo.dqszPath + "tableSetup.xml");
             Text = "EvvaNor";
             Size = new Size(1100, 700);
             StartPosition = FormStartPosition.CenterScreen;
@@ -38,7 +37,8 @@ namespace EvvaNor
             Grid.CellValueChanged += (s, e) => save.Enabled = TableSetup.bool_save;
             Grid.RowsAdded += (s, e) => save.Enabled = TableSetup.bool_save;
             Grid.RowsRemoved += (s, e) => save.Enabled = TableSetup.bool_save;
-            layers.TextChanged += (s, e) => save.Enabled = TableSetup.bool_save = true;
+            // Only an open template (the tree enables the grid for one) has layers to save.
+            layers.TextChanged += (s, e) => { if (Grid.Enabled) save.Enabled = TableSetup.bool_save = true; };
             save.Click += (s, e) =>
             {
                 Tree.SaveDataGridTable(Grid, Grid, "");
@@ -52,14 +52,12 @@ namespace EvvaNor
             Bar.Items.Add(save);
             Bar.Items.Add("楼梯计算", null, (s, e) => new StairsForm { dgv = Grid }.Show(this));
             Bar.Items.Add("打印设置", null, (s, e) => new SetupForm { dgv1 = Grid }.ShowDialog(this));
-            Bar.Items.Add("料表设置", null, (s, e) => new TableSetupForm(Grid, new DataGridView()) { lbmc = name.Text }.Show(this));
             Bar.Items.Add("导出Excel", null, (s, e) =>
             {
                 // As the tree's menu does for the same command.
                 try { Tree.ToExcel(); }
                 catch (Exception ex) { MessageBox.Show(ex.Message, "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk); }
             });
-            Bar.Items.Add("打印", null, (s, e) => new Print_Cover { dgv3 = Grid }.Preview());
 
             Panel head = new Panel { Dock = DockStyle.Top, Height = 32 };
             head.Controls.Add(name);

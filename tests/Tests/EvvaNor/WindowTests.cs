@@ -19,6 +19,9 @@ namespace Tests.EvvaNor
             {
                 Assert.Equal(new[] { "1号楼", "2号楼" }, w.Form.Tree.Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
                 Assert.False(w.Form.Grid.Enabled);
+                // With no template open, the layer count has nothing to save.
+                w.Form.Tree.textBox_xtcs.Text = "2";
+                Assert.False(w.Button("保存").Enabled);
 
                 // The label names the template to reopen; its leading separator stands for the one
                 // the template folder's hidden name ends with.
@@ -197,23 +200,6 @@ namespace Tests.EvvaNor
                 f.Close();
                 File.Delete(file);
                 Directory.Delete(folder);
-            }
-        }
-
-        [Fact]
-        public void TheToolbarOpensTheListSettingsAndPrintsTheTemplate()
-        {
-            using (Window w = new Window())
-            {
-                w.Form.Grid.Rows.Add("梁", 2, "1", "2", "", "");
-                using (Tests.DataTables.ModalReplies replies = new Tests.DataTables.ModalReplies())
-                {
-                    w.Button("打印").PerformClick();
-                    Assert.Single(replies.Captions);
-                }
-                w.Button("料表设置").PerformClick();
-                Application.DoEvents();
-                Assert.Same(w.Form.Grid, DataTables.Ui.Field<DataGridView>(w.Open<TableSetupForm>(), "dataGrid"));
             }
         }
     }
