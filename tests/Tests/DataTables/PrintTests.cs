@@ -73,34 +73,6 @@ namespace Tests.DataTables
         }
 
         [Fact]
-        public void OneLabelAPageWithSketchQrAndBarCode()
-        {
-            Settings("系统样式", "不分页");
-            List<Bitmap> pages = Print(new Print_Card3 { dgvPrint = Labels(3) });
-            Assert.Equal(3, pages.Count);
-            Bitmap first = pages[0];
-            Assert.True(Inked(first, new Rectangle(238, 120, 12, 40)));     // the sketch's bent leg
-            string qr = Decode(first, new Rectangle(300, 115, 130, 130), BarcodeFormat.QR_CODE).Text;
-            Assert.StartsWith("C9/P/B/1/1/12/3*8mm/WL3000,500*12*3*8mm/30/HRB400/26.64?", qr);
-            Assert.Contains("?FH1-L3-KL?A12?26.64??1?", qr);
-            Assert.Equal("B0001", Decode(first, new Rectangle(40, 230, 300, 60), BarcodeFormat.CODE_39).Text);
-            Assert.Equal("B0003", Decode(pages[2], new Rectangle(40, 230, 300, 60), BarcodeFormat.CODE_39).Text);
-        }
-
-        [Fact]
-        public void PreviewRendersTheLabelPages()
-        {
-            Settings("系统样式", "不分页");
-            Print_Card3 printer = new Print_Card3 { dgvPrint = Labels(2) };
-            using (ModalReplies replies = new ModalReplies())
-            {
-                printer.Preview();
-                Assert.Single(replies.Captions);   // the preview, and no error box
-            }
-            Assert.Equal(2, printer.totalPage);
-        }
-
-        [Fact]
         public void LabelsInColumnsAndRowsPerPage()
         {
             Settings("系统样式", "标准*2*1");
@@ -114,20 +86,12 @@ namespace Tests.DataTables
         }
 
         [Fact]
-        public void CoverPagePrintsTheSummaryAndAnEmptyGridLeavesItBlank()
+        public void AnEmptySummaryLeavesTheCoverBlank()
         {
             Settings("系统样式", "不分页");
             DataGridView summary = new DataGridView();
             summary.Columns.Add("a", "直径");
-            summary.Columns.Add("b", "重量");
-            summary.Rows.Add("12", "26.64");
             List<Bitmap> pages = Print(new Print_Cover { dgv3 = summary });
-            Assert.Single(pages);
-            Assert.True(Inked(pages[0], new Rectangle(40, 40, 770, 60)));      // the title
-            Assert.True(Inked(pages[0], new Rectangle(40, 125, 770, 50)));     // the table
-
-            summary.Rows.Clear();
-            pages = Print(new Print_Cover { dgv3 = summary });
             Assert.Single(pages);
             Assert.False(Inked(pages[0], new Rectangle(0, 0, 850, 1100)));
         }

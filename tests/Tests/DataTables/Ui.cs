@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -70,6 +72,48 @@ namespace Tests.DataTables
         public static object Call(object o, string name, params object[] args)
         {
             return o.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(o, args);
+        }
+
+        /// <summary>
+        /// The PDF the default queue (cups-pdf's PDF, writing to ~/PDF) made of a job printed since
+        /// start, found by its time and a text it holds, as other jobs may print too.
+        /// </summary>
+        public static string Printed(DateTime start, string text)
+        {
+            string dir = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF");
+            DateTime end = DateTime.Now.AddSeconds(60);
+            while (true)
+            {
+                string pdf = (Directory.Exists(dir) ? Directory.GetFiles(dir, "*.pdf") : new string[0])
+                    .FirstOrDefault(f => File.GetLastWriteTime(f) > start.AddSeconds(-1) && PdfText(f).Contains(text));
+                if (pdf != null) return pdf;
+                if (DateTime.Now > end) throw new TimeoutException("no PDF holding " + text);
+                System.Threading.Thread.Sleep(500);
+            }
+        }
+
+        public static string PdfText(string pdf)
+        {
+            return Run("pdftotext", "\"" + pdf + "\" -");
+        }
+
+        /// <summary>The PDF's first page at 300 dpi.</summary>
+        public static Bitmap PdfPage(string pdf)
+        {
+            string png = Path.Combine(TempDir(), "page");
+            Run("pdftoppm", "-r 300 -png -singlefile -f 1 -l 1 \"" + pdf + "\" \"" + png + "\"");
+            return new Bitmap(png + ".png");
+        }
+
+        static string Run(string program, string args)
+        {
+            ProcessStartInfo start = new ProcessStartInfo(program, args) { UseShellExecute = false, RedirectStandardOutput = true, StandardOutputEncoding = System.Text.Encoding.UTF8 };
+            using (Process p = Process.Start(start))
+            {
+                string output = p.StandardOutput.ReadToEnd();
+                p.WaitForExit();
+                return output;
+            }
         }
 
         public static string TempDir()
