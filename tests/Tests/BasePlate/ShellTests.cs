@@ -267,7 +267,7 @@ namespace Tests.BasePlate
 
         internal static string Run(string file, string args)
         {
-            var p = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(file, args) { UseShellExecute = false, RedirectStandardOutput = true });
+            var p = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(file, args) { UseShellExecute = false, RedirectStandardOutput = true, StandardOutputEncoding = System.Text.Encoding.UTF8 });
             var o = p.StandardOutput.ReadToEnd();
             p.WaitForExit();
             return o.Trim();

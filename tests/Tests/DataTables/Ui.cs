@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.Drawing;
 using System.IO;
 using System.Linq;
@@ -94,26 +93,15 @@ namespace Tests.DataTables
 
         public static string PdfText(string pdf)
         {
-            return Run("pdftotext", "\"" + pdf + "\" -");
+            return Tests.BasePlate.ShellTests.Run("pdftotext", "\"" + pdf + "\" -");
         }
 
         /// <summary>The PDF's first page at 300 dpi.</summary>
         public static Bitmap PdfPage(string pdf)
         {
             string png = Path.Combine(TempDir(), "page");
-            Run("pdftoppm", "-r 300 -png -singlefile -f 1 -l 1 \"" + pdf + "\" \"" + png + "\"");
+            Tests.BasePlate.ShellTests.Run("pdftoppm", "-r 300 -png -singlefile -f 1 -l 1 \"" + pdf + "\" \"" + png + "\"");
             return new Bitmap(png + ".png");
-        }
-
-        static string Run(string program, string args)
-        {
-            ProcessStartInfo start = new ProcessStartInfo(program, args) { UseShellExecute = false, RedirectStandardOutput = true, StandardOutputEncoding = System.Text.Encoding.UTF8 };
-            using (Process p = Process.Start(start))
-            {
-                string output = p.StandardOutput.ReadToEnd();
-                p.WaitForExit();
-                return output;
-            }
         }
 
         public static string TempDir()
