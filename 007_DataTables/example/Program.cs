@@ -25,7 +25,7 @@ namespace DataTablesExample
     {
         public const string Lbmc = "示例工程》1号楼》基础";
         public readonly DataGridView List = new DataGridView { Dock = DockStyle.Fill };
-        public readonly DataGridView Summary = new DataGridView { Dock = DockStyle.Bottom, Height = 130, AllowUserToAddRows = false, ReadOnly = true };
+        public readonly DataGridView Summary = new DataGridView { Dock = DockStyle.Bottom, Height = 130, ReadOnly = true };
         public readonly ToolStrip Bar = new ToolStrip();
         public readonly ToolStripTextBox Stock = new ToolStripTextBox { Text = "9000", Width = 80, ToolTipText = "6000/9000: 两种定尺" };
 

@@ -196,6 +196,15 @@ namespace Tests.DataTables
             Click("打印封面");
             Assert.Equal(new[] { "钢筋配料单", "级别直径", "总根数", "重量(kg)", "C12", "14", "55.76", "C16", "8", "36.66", "C8", "20", "12.64" },
                 Ui.PdfText(Ui.Printed(start, "钢筋配料单")).Split().Where(s => s != ""));
+
+            // A list of one diameter: its summary has one row, which the cover prints too.
+            foreach (DataGridViewRow r in form.List.Rows)
+                if (!r.IsNewRow) r.Cells["jibiezhijing"].Value = "C20";
+            Settings().Close();
+            start = DateTime.Now;
+            Click("打印封面");
+            Assert.Equal(new[] { "钢筋配料单", "级别直径", "总根数", "重量(kg)", "C20", "42", "105.06" },
+                Ui.PdfText(Ui.Printed(start, "C20")).Split().Where(s => s != ""));
         }
     }
 }
