@@ -301,7 +301,10 @@ namespace Snow
                 pr2 = t.GetPoint("指定下一点", new DrawPolyline2DJig(ptPre, Pts.ToArray()));
                 // Cancel discards the whole polyline; any other non-point status finishes it.
                 if (pr2.Status == PromptStatus.Cancel)
+                {
+                    t.EndRecord();
                     return;
+                }
                 if (pr2.Status != PromptStatus.OK)
                     break;
                 else
@@ -319,10 +322,10 @@ namespace Snow
                 Pts.RemoveAt(Pts.Count - 1);
                 AcPolyline2D ap = new AcPolyline2D(Pts, 1, false);
                 t.AddEntity(ap, true);
-
-
-                t.EndRecord();
             }
+
+
+            t.EndRecord();
 
         }
         internal static void _DrawPolyline2D2(Editor t)

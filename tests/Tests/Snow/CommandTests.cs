@@ -53,6 +53,17 @@ namespace Tests.Snow
                 var pl = Assert.Single(c.EntityS.OfType<AcPolyline2D>());
                 Assert.Equal(3, pl.Count);
                 Near(new Point2d(100, 100), pl[2]);
+
+                // Cancelled after its start point, it leaves no undo record open to take in the
+                // host's later edits: undo still removes the polyline, not the host's line.
+                c.Command("PLine");
+                c.Click(0, 50);
+                c.Escape();
+                c.Idle();
+                var host = new AcLine2D(new Point2d(0, 0), new Point2d(50, 50));
+                c.AddEntity(host);
+                c.PushRecord();
+                Assert.Equal(new Entity[] { host }, c.EntityS);
             }
         }
 
