@@ -502,6 +502,8 @@ namespace Snow
             if (obs.Length > 2) commandVoid = (CommandVoid)obs[2];
             _cmd(edt);
             if (commandVoid != null) commandVoid(edt);//执行下个后续操作
+            // A command that is cancelled or ends early may leave its undo record open; it is closed here.
+            edt.EndRecord();
             edt.ClearSeleEntityS();//清空选择集
             SnowDraw Doc = edt.Doc;
             Doc.StartFindPoint = null;

@@ -99,6 +99,16 @@ namespace Tests.Snow
                 c.Idle();
                 var ci = Assert.Single(c.EntityS.OfType<AcCircle2D>());
                 Assert.Equal(50, ci.Radius, 6);
+
+                // Cancelled at the radius, it closes its undo record all the same.
+                c.Command("Circle");
+                c.Click(100, 0);
+                c.Escape();
+                c.Idle();
+                var host = new AcLine2D(new Point2d(0, 0), new Point2d(50, 50));
+                c.AddEntity(host);
+                c.PushRecord();
+                Assert.Equal(new Entity[] { host }, c.EntityS);
             }
         }
 
