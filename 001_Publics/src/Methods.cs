@@ -49,7 +49,7 @@ namespace Publics
         }
 
         /// <summary>
-        /// The column types of the numbering tables (Acad.5): the type tokens 0x01000003 (text),
+        /// The column types of the numbering tables (Acad.LengthsAndBeamNumbers): the type tokens 0x01000003 (text),
         /// 0x01000070 (number) and 0x0100000A (count) as BuildEntityTable reads its columns back.
         /// </summary>
         protected static RuntimeTypeHandle lxreZNALvRicoMMOVhm(int token)
