@@ -208,13 +208,13 @@ namespace Publics
         [MethodImpl(MethodImplOptions.NoInlining)]
         private double AngleBetween(double first, double second)
         {
-            double num1;
+            double turn;
             // The turn is folded into 0 to π, where π means straight on. With first 0 and second
             // π/2 the raw value is 3π/2, which wraps to -π/2 and gives π/2, a right-angle corner.
-            num1 = AbsoluteValue(3.141592653589793 - first + second);
-            if (num1 > 3.141592653589793)
-                num1 -= 6.283185307179586;
-            return AbsoluteValue(num1);
+            turn = AbsoluteValue(3.141592653589793 - first + second);
+            if (turn > 3.141592653589793)
+                turn -= 6.283185307179586;
+            return AbsoluteValue(turn);
         }
     }
 }

@@ -158,42 +158,42 @@ namespace Publics
 		{
 			List<double> list = new List<double>();
 			double[] array = new double[3];
-			double[] array3 = null;
-			double[] array2;
+			double[] vertices = null;
+			double[] coordinates;
 			// For a closed polyline the first x,y pair is appended, so the closing segment is
 			// measured and labelled too.
 			if (entity.Closed)
 			{
-				array2 = entity.Coordinates;
-				array3 = new double[array2.Length + 2];
-				array2.CopyTo(array3, 0);
-				array3[array2.Length] = array2[0];
-				array3[array2.Length + 1] = array2[1];
+				coordinates = entity.Coordinates;
+				vertices = new double[coordinates.Length + 2];
+				coordinates.CopyTo(vertices, 0);
+				vertices[coordinates.Length] = coordinates[0];
+				vertices[coordinates.Length + 1] = coordinates[1];
 			}
 			else
 			{
-				array3 = entity.Coordinates;
+				vertices = entity.Coordinates;
 			}
 			// Coordinates are read as flat x,y pairs, and each step needs the next pair, so the
 			// loop stops before the last one.
-			for (int num = 0; num < array3.Length - 3; num += 2)
+			for (int num = 0; num < vertices.Length - 3; num += 2)
 			{
-				double dx = Math.Abs(array3[num + 2] - array3[num]);
-				double dy = Math.Abs(array3[num + 3] - array3[num + 1]);
+				double dx = Math.Abs(vertices[num + 2] - vertices[num]);
+				double dy = Math.Abs(vertices[num + 3] - vertices[num + 1]);
 				// For example, dx 3000, dy 4000 and bl 2 give 5000 / 1000 * 2 = 10.
 				double segmentLength = Math.Round(Math.Sqrt(dx * dx + dy * dy) / 1000.0 * bl, 3);
 				list.Add(segmentLength);
 				string text = segmentLength.ToString();
-				double[] array6 = new double[3];
-				array6[0] = array3[num];
-				array6[1] = array3[num + 1];
-				double[] array7 = new double[3];
-				array7[0] = array3[num + 2];
-				array7[1] = array3[num + 3];
-				double value = ToCAD.Utility.AngleFromXAxis(array6, array7);
+				double[] startPoint = new double[3];
+				startPoint[0] = vertices[num];
+				startPoint[1] = vertices[num + 1];
+				double[] endPoint = new double[3];
+				endPoint[0] = vertices[num + 2];
+				endPoint[1] = vertices[num + 3];
+				double value = ToCAD.Utility.AngleFromXAxis(startPoint, endPoint);
 				int length = text.Length;
-				array[0] = (array6[0] + array7[0]) / 2.0;
-				array[1] = (array6[1] + array7[1]) / 2.0;
+				array[0] = (startPoint[0] + endPoint[0]) / 2.0;
+				array[1] = (startPoint[1] + endPoint[1]) / 2.0;
 				// Segments at an angle between 2.9 and 3.4 radians get their label offset to the
 				// other side of the line, at 1.2 font heights instead of 0.25.
 				if (value > 2.9 && value < 3.4)

@@ -175,7 +175,7 @@ namespace Publics
                 try
                 {
                     // Dimension lines get a new text placed at their midpoint. Dimension texts are
-                    // resized in place through BuildProfile.
+                    // resized in place through LabelSegmentLengths.
                     bool flag = AreStringsEqual(GetObjectName(GetSelectionItem(selec, i)), "标注线");
                     if (flag)
                     {
@@ -191,7 +191,7 @@ namespace Publics
                     else if (AreStringsEqual(GetObjectName(GetSelectionItem(selec, i)), "标注文本"))
                     {
                         this.polyLineEntity = (ToCAD.Entity)GetSelectionItem(selec, i);
-                        this.BuildProfile(this.polyLineEntity, bzzg);
+                        this.LabelSegmentLengths(this.polyLineEntity, bzzg);
                     }
                 }
                 catch (Exception ex)

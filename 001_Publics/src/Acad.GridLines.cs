@@ -37,8 +37,8 @@ namespace Publics {
 							// whichever end it was drawn from. Between 1.5 and 1.6 radians counts
 							// as vertical, so its X is kept; every other line, slanted ones
 							// included, gives its Y.
-							double simno9=Convert.ToDouble(GetAngle(PolylineEntity))>Math.PI?Convert.ToDouble(GetAngle(PolylineEntity))-Math.PI:Convert.ToDouble(GetAngle(PolylineEntity));
-							if(simno9>1.5 && simno9<1.6){
+							double lineAngle=Convert.ToDouble(GetAngle(PolylineEntity))>Math.PI?Convert.ToDouble(GetAngle(PolylineEntity))-Math.PI:Convert.ToDouble(GetAngle(PolylineEntity));
+							if(lineAngle>1.5 && lineAngle<1.6){
 								yxzb.Add(((double[])GetStartPoint(PolylineEntity))[0]);
 							}else{
 								zyzb.Add(((double[])GetStartPoint(PolylineEntity))[1]);
@@ -155,8 +155,8 @@ namespace Publics {
 							 }
 						 }else if((string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDbLine"){
 								PolylineEntity=(Entity)GetSelectionItem(kseldd,i);
-								double simno9=Convert.ToDouble(GetAngle(PolylineEntity))>Math.PI?Convert.ToDouble(GetAngle(PolylineEntity))-Math.PI:Convert.ToDouble(GetAngle(PolylineEntity));
-								if(simno9>1.5 && simno9<1.6){
+								double lineAngle=Convert.ToDouble(GetAngle(PolylineEntity))>Math.PI?Convert.ToDouble(GetAngle(PolylineEntity))-Math.PI:Convert.ToDouble(GetAngle(PolylineEntity));
+								if(lineAngle>1.5 && lineAngle<1.6){
 									yxzb.Add(((double[])GetStartPoint(PolylineEntity))[0]);
 								}else{       
 									zyzb.Add(((double[])GetStartPoint(PolylineEntity))[1]);

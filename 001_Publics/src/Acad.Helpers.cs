@@ -168,18 +168,18 @@ namespace Publics
         private double[] OffsetPointByAngle(double[] P, double ang, double Len1, double Len2)
         {
             // Only X and Y are set; the Z slot stays 0 whatever P[2] holds.
-            double[] numArray3 = new double[3];
+            double[] result = new double[3];
             // Exact quarter turns (π/2 and 3π/2) are handled first. For example, ang = π/2 gives
             // (P[0] - Len1, P[1] - Len2) and ang = 3π/2 gives (P[0] + Len1, P[1] + Len2).
             if (ang == 1.5707963267948966)
             {
-                numArray3[0] = P[0] - Len1;
-                numArray3[1] = P[1] - Len2;
+                result[0] = P[0] - Len1;
+                result[1] = P[1] - Len2;
             }
             else if (ang == 4.71238898038469)
             {
-                numArray3[0] = P[0] + Len1;
-                numArray3[1] = P[1] + Len2;
+                result[0] = P[0] + Len1;
+                result[1] = P[1] + Len2;
             }
             else
             {
@@ -192,19 +192,19 @@ namespace Publics
                 // Worked case: ang = 0 gives (P[0] - Len2, P[1] + Len1).
                 if (ang < 1.5707963267948966)
                 {
-                    numArray3[0] = P[0] - Len1 * Sine(ang) - Len2 * Cosine(ang);
-                    numArray3[1] = P[1] + Len1 * Cosine(ang) - Len2 * Sine(ang);
+                    result[0] = P[0] - Len1 * Sine(ang) - Len2 * Cosine(ang);
+                    result[1] = P[1] + Len1 * Cosine(ang) - Len2 * Sine(ang);
                 }
                 else
                 {
                     // For angles in (π/2, π), this uses the supplement, so sine and cosine are
                     // taken of an angle in (0, π/2].
                     ang = Math.PI - ang;
-                    numArray3[0] = P[0] + Len1 * Sine(ang) - Len2 * Cosine(ang);
-                    numArray3[1] = P[1] + Len1 * Cosine(ang) + Len2 * Sine(ang);
+                    result[0] = P[0] + Len1 * Sine(ang) - Len2 * Cosine(ang);
+                    result[1] = P[1] + Len1 * Cosine(ang) + Len2 * Sine(ang);
                 }
             }
-            return numArray3;
+            return result;
         }
 
         public Acad()

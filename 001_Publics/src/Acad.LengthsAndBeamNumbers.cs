@@ -83,9 +83,9 @@ namespace Publics
                             double[] prompt2 = ToCAD.Utility.GetPoint(prompt1, "");
                             // Only x and y are used, so z is ignored. For example, (0,0) to (3,4)
                             // gives 5 before RoundToMultiple is applied.
-                            double num2 = Math.Abs((double)(prompt1[0] - prompt2[0]));
-                            double num3 = Math.Abs((double)(prompt1[1] - prompt2[1]));
-                            double number = RoundToMultiple((double)Math.Sqrt((double)((num2 * num2) + (num3 * num3))), 5);
+                            double dx = Math.Abs((double)(prompt1[0] - prompt2[0]));
+                            double dy = Math.Abs((double)(prompt1[1] - prompt2[1]));
+                            double number = RoundToMultiple((double)Math.Sqrt((double)((dx * dx) + (dy * dy))), 5);
                             list.Add(number.ToString());
                             this.DrawLabelBetweenPoints(Convert.ToString(number), prompt1, prompt2, bzzg);
                             this.PolylineEntity = ToCAD.Document.AddLine(prompt1, prompt2);
@@ -116,11 +116,11 @@ namespace Publics
                             double[] prompt2 = ToCAD.Utility.GetPoint(pt, LookupStrings.ResourceStrings.pADXAEF8bD(7646));
                             BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7668));
                             //计算坐标的数据
-                            double num5 = Math.Abs((double)(pt[0] - prompt2[0]));
-                            double num6 = Math.Abs((double)(pt[1] - prompt2[1]));
-                            double num7 = RoundToMultiple((double)Math.Sqrt((double)((num5 * num5) + (num6 * num6))), 5);
-                            list.Add(num7.ToString());
-                            this.DrawLabelBetweenPoints(Convert.ToString(num7), pt, prompt2, bzzg);
+                            double dx = Math.Abs((double)(pt[0] - prompt2[0]));
+                            double dy = Math.Abs((double)(pt[1] - prompt2[1]));
+                            double number = RoundToMultiple((double)Math.Sqrt((double)((dx * dx) + (dy * dy))), 5);
+                            list.Add(number.ToString());
+                            this.DrawLabelBetweenPoints(Convert.ToString(number), pt, prompt2, bzzg);
 
                             // Each new segment starts at the last clicked point, which chains the
                             // segments together.

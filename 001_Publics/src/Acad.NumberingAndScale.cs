@@ -209,9 +209,9 @@ namespace Publics
             {
                 char[] sArray = new char[1];
                 sArray[0] = ';';
-                string[] scale_1 = (string[])SplitString(GetTextString(e), sArray);
+                string[] parts = (string[])SplitString(GetTextString(e), sArray);
                 // Only the last ';'-separated segment is parsed. For "a;b;25" that is "25".
-                s_scale = ParseLeadingInt(scale_1[scale_1.Length - 1]);
+                s_scale = ParseLeadingInt(parts[parts.Length - 1]);
             }
             return s_scale;
         }

@@ -157,7 +157,7 @@ namespace Publics
         {
             string str;
             string str2;
-            string str3;
+            string pattern;
             Match match;
             str2 = "";
             str = PickText(info, GlobalSetup.SegmentCount);
@@ -167,10 +167,10 @@ namespace Publics
                 return str2;
             }
             str = ComposeFileName(str, GlobalSetup.LevelOneMark, GlobalSetup.LevelTwoMark, GlobalSetup.LevelThreeMark, GlobalSetup.LevelFourMark);
-            str3 = homeCustomization.WZhPJGS;
-            if (Regex.IsMatch(str, str3))
+            pattern = homeCustomization.WZhPJGS;
+            if (Regex.IsMatch(str, pattern))
             {
-                match = Regex.Match(str, str3);
+                match = Regex.Match(str, pattern);
                 str2 = string.Concat(match.Groups[""].Value, match.Groups[""].Value, "", match.Groups[""].Value);
             }
             // Prompts when the text does not match the pattern or the extracted parts are all

@@ -8,7 +8,7 @@ namespace Publics
 	public partial class Acad : Methods
 	{
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-		private void BuildProfile(Entity e, float d)
+		private void LabelSegmentLengths(Entity e, float d)
 		{
 			double[] ee, centreRisId, pointDepart, pointFin, point;
 			double normeU, normeV, longueur, angle;

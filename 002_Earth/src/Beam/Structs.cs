@@ -236,20 +236,20 @@ namespace Earth.Beam
                 return null;
             ushort num = (ushort)((groups["isN"].Value.ToLower() == "") ? 1 : 0);
             num = (ushort)(num << 1);
-            ushort num2 = (ushort)Text.Val(groups["sl"].Value);
+            ushort count = (ushort)Text.Val(groups["sl"].Value);
             // Bit 14 is set only when the count is zero; IsCounted and Slot read it back.
-            num = (ushort)(num | ((num2 != 0) ? 0 : 1));
-            if (num2 == 0)
+            num = (ushort)(num | ((count != 0) ? 0 : 1));
+            if (count == 0)
             {
-                num2 = (ushort)Text.Val(groups["sl"].Value);
+                count = (ushort)Text.Val(groups["sl"].Value);
             }
             // The count keeps only 14 bits, so 16385 is stored as 1; the two top bits are reserved
             // for the flags.
-            num2 = (ushort)(num2 & 0x3FFF);
+            count = (ushort)(count & 0x3FFF);
             // Packed layout: bit 15 set when no N prefix was given, bit 14 set when the count
             // parsed as zero, bits 0–13 the count. For example, no N and count 12 gives (2 << 14)
             // | 12 = 0x800C.
-            num = (ushort)(num << 14 | num2);
+            num = (ushort)(num << 14 | count);
             var yaoJin = new SlotCode();
             yaoJin.Kind = (JB)groups["type"].Value;
             yaoJin.Area = (ZJ)groups["dia"].Value;
