@@ -131,7 +131,7 @@ namespace Publics {
 							 string expres=LookupStrings.ResourceStrings.GetString(11506);
 							 Match macs;
 							if(RegexIsMatch(dmLabel1val,expres)){
-							 macs=(Match)Regex.Match(dmLabel1val,expres);
+							 macs=Regex.Match(dmLabel1val,expres);
 							 dmLabel1val=macs.Groups[LookupStrings.ResourceStrings.GetString(11670)].Value+macs.Groups[LookupStrings.ResourceStrings.GetString(11676)].Value+
 							 LookupStrings.ResourceStrings.GetString(11682)+macs.Groups[LookupStrings.ResourceStrings.GetString(11688)].Value;
 							
@@ -147,7 +147,7 @@ namespace Publics {
 								try{
 									dmLabel1val=GetHashtableValue(has_zdybh,dmLabel1val).ToString();
 								}catch{                      
-									dmLabel1val=PromptInputString((string)ConcatStrings("请输入[",wzmpj,"]<标注该台床1-5控制器分布范围值-逗号分隔>"),((string)wzmpj));
+									dmLabel1val=PromptInputString((string)ConcatStrings("请输入[",wzmpj,"]<标注该台床1-5控制器分布范围值-逗号分隔>"),wzmpj);
 								}//try
 								string[] changpinxian=SplitCoordinatePair(dmLabel1val);
 								yx=changpinxian[0];

@@ -83,9 +83,9 @@ namespace Publics
                             double[] prompt2 = ToCAD.Utility.GetPoint(prompt1, "");
                             // Only x and y are used, so z is ignored. For example, (0,0) to (3,4)
                             // gives 5 before RoundToMultiple is applied.
-                            double dx = Math.Abs((double)(prompt1[0] - prompt2[0]));
-                            double dy = Math.Abs((double)(prompt1[1] - prompt2[1]));
-                            double number = RoundToMultiple((double)Math.Sqrt((double)((dx * dx) + (dy * dy))), 5);
+                            double dx = Math.Abs(prompt1[0] - prompt2[0]);
+                            double dy = Math.Abs(prompt1[1] - prompt2[1]);
+                            double number = RoundToMultiple(Math.Sqrt((dx * dx) + (dy * dy)), 5);
                             list.Add(number.ToString());
                             this.DrawLabelBetweenPoints(Convert.ToString(number), prompt1, prompt2, bzzg);
                             this.PolylineEntity = ToCAD.Document.AddLine(prompt1, prompt2);
@@ -116,9 +116,9 @@ namespace Publics
                             double[] prompt2 = ToCAD.Utility.GetPoint(pt, LookupStrings.ResourceStrings.pADXAEF8bD(7646));
                             BoFang(LookupStrings.ResourceStrings.pADXAEF8bD(7668));
                             //计算坐标的数据
-                            double dx = Math.Abs((double)(pt[0] - prompt2[0]));
-                            double dy = Math.Abs((double)(pt[1] - prompt2[1]));
-                            double number = RoundToMultiple((double)Math.Sqrt((double)((dx * dx) + (dy * dy))), 5);
+                            double dx = Math.Abs(pt[0] - prompt2[0]);
+                            double dy = Math.Abs(pt[1] - prompt2[1]);
+                            double number = RoundToMultiple(Math.Sqrt((dx * dx) + (dy * dy)), 5);
                             list.Add(number.ToString());
                             this.DrawLabelBetweenPoints(Convert.ToString(number), pt, prompt2, bzzg);
 

@@ -41,7 +41,7 @@ namespace Publics
             int NN = SS.Count;
             for (int tr = 0; tr < NN; tr++)
             {
-                currentEntity = (Entity)SS[tr];
+                currentEntity = SS[tr];
                 razmer = currentEntity.TextString.Trim();
                 // The first marker is tested first, so a text holding both markers counts only as
                 // a value label.
@@ -167,7 +167,7 @@ namespace Publics
                 {
                     if (AreStringsEqual(GetObjectName(SS[j]), LookupStrings.ResourceStrings.pADXAEF8bD(15944)))
                     {
-                        currentEntity = (Entity)SS[j];
+                        currentEntity = SS[j];
                         rat = currentEntity.TextString.Trim();
                         // The texts are joined with nothing between them before their numbers are
                         // summed.
@@ -175,7 +175,7 @@ namespace Publics
                     }
                     else if (AreStringsEqual(GetObjectName(SS[j]), LookupStrings.ResourceStrings.pADXAEF8bD(15964)))
                     {
-                        shape = (Entity)SS[j];
+                        shape = SS[j];
                         // Only shapes with an area strictly between 500 and 3000 are counted.
                         // Shapes of exactly 500 or 3000 are left out.
                         if (GetArea(shape) < 3000d && GetArea(shape) > 500d)

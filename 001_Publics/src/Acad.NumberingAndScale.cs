@@ -27,7 +27,7 @@ namespace Publics
             TryPlay(LookupStrings.ResourceStrings.pADXAEF8bD(8560));
             ToCAD.SelectionSet num_node = (ToCAD.SelectionSet)LookupValue(LookupStrings.ResourceStrings.pADXAEF8bD(8580), "");
             // A cancelled or empty pick ends here before anything is drawn.
-            if (null == (object)num_node) return;
+            if (null == num_node) return;
             // The input is split on '+'. The first part is the match text, the optional second
             // part is the start number and the optional third part is passed to AddText.
             string _string = PromptInputString(LookupStrings.ResourceStrings.pADXAEF8bD(8592), LookupStrings.ResourceStrings.pADXAEF8bD(8684));

@@ -47,7 +47,7 @@ namespace Publics
                 object name = GetObjectName(ss[i]);
                 if (AreStringsEqual(name, LookupStrings.ResourceStrings.pADXAEF8bD(14608)))
                 {
-                    enty = (Entity)ss[i];
+                    enty = ss[i];
                     Str = (string)GetTextOverride(enty);
                     // The override text is used only when it is non-empty and matches the pattern;
                     // otherwise the measured value is rounded and stored.
@@ -65,7 +65,7 @@ namespace Publics
                 }
                 else if (AreStringsEqual(name, LookupStrings.ResourceStrings.pADXAEF8bD(14672)))
                 {
-                    enty = (Entity)ss[i];
+                    enty = ss[i];
                     Str = (string)GetTextOverride(enty);
                     if (IsNotEqualText(Str, "") && Regex.IsMatch(Str, LookupStrings.ResourceStrings.pADXAEF8bD(14716)))
                     {
@@ -81,7 +81,7 @@ namespace Publics
                 }
                 else if (AreStringsEqual(name, LookupStrings.ResourceStrings.pADXAEF8bD(14736)))
                 {
-                    currentEntity = (Entity)ss[i];
+                    currentEntity = ss[i];
                     Str = (string)TrimString(GetTextString(currentEntity));
                     dr[0] = ParseLeadingInt(Str);
                     p = (double[])GetInsertionPoint(currentEntity);
@@ -90,7 +90,7 @@ namespace Publics
                 }
                 else if (AreStringsEqual(name, LookupStrings.ResourceStrings.pADXAEF8bD(14756)))
                 {
-                    enty = (Entity)ss[i];
+                    enty = ss[i];
                     // Only the part after the last ';' is parsed. Text without ';' is parsed
                     // whole.
                     a = ((string)GetTextString(enty)).Split(';');
@@ -154,7 +154,7 @@ namespace Publics
                 // Any failure on one object skips it silently and the loop continues.
                 try
                 {
-                    currentEntity = (Entity)ss[i];
+                    currentEntity = ss[i];
                     er = (string)TrimString(GetTextString(currentEntity));
                     s = ComposeFileName(er, GlobalSetup.LevelOneMark, GlobalSetup.LevelTwoMark, GlobalSetup.LevelThreeMark, GlobalSetup.LevelFourMark);
                     pattern = LookupStrings.ResourceStrings.pADXAEF8bD(14870);

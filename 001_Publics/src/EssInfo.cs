@@ -114,7 +114,7 @@ namespace Publics
                     // With no file, every field keeps its static-constructor default.
                     return;
                 }
-                EStream stream = (EStream)EStream.OpenFile(path);
+                EStream stream = EStream.OpenFile(path);
                 // The leading byte written by SaveEssInfo is read and discarded.
                 stream.ReadByte();
                 IsFlagged = stream.ReadBool();

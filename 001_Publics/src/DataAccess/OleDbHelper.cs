@@ -49,7 +49,7 @@ namespace DataAccess
             OleDbConnection oleDbConnection = this.CreateConnection();
             oleDbConnection.Open();
             OleDbCommand oleDbCommand = new OleDbCommand(sql, oleDbConnection);
-            oleDbDataReader = (OleDbDataReader)oleDbCommand.ExecuteReader(CommandBehavior.CloseConnection);
+            oleDbDataReader = oleDbCommand.ExecuteReader(CommandBehavior.CloseConnection);
             result = oleDbDataReader;
             return result;
         }
@@ -61,7 +61,7 @@ namespace DataAccess
             OleDbDataAdapter oleDbDataAdapter = new OleDbDataAdapter(sql, oleDbConnection);
 
             oleDbDataAdapter.Fill(dataSet);
-            DataTable result = (DataTable)dataSet.Tables[0];
+            DataTable result = dataSet.Tables[0];
             return result;
         }
 

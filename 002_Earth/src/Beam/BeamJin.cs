@@ -31,7 +31,7 @@ namespace Earth.Beam
 
 				if (mt.Groups[1].Value!="") {
 					// The prefix is upper-cased; without one, Bracket stays '\0'.
-					t.Bracket = char.ToUpper((char)(mt.Groups[1].Value[0]));
+					t.Bracket = char.ToUpper(mt.Groups[1].Value[0]);
 				}
 				t.Data = mt.Groups[2].Value;
 				// Group 9 is the B or Z before the last matched bar item.

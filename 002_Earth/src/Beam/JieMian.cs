@@ -36,7 +36,7 @@ namespace Earth.Beam
 
 		public int Width {
 			get {
-				return (int)m_width;
+				return m_width;
 			}
 			set {
 				m_width = (ushort)value;
