@@ -111,12 +111,10 @@ namespace Publics
 
 		public double MB_DrawPolyLine_GetArea(double[] pt, float lineW)
 		{
-			double value;
 			this.polyLineEntity = (Entity)AddPolyline(pt);
 			SetConstantWidth(this.polyLineEntity, lineW);
 			// For example, an area of 2,500,000 gives 2.5.
-			value = RoundValue(GetArea(this.polyLineEntity) / 1000000.0, 3);
-			return value;
+			return RoundValue(GetArea(this.polyLineEntity) / 1000000.0, 3);
 		}
 
 		public double[] MB_DrawPolyLine_GetAreaLength(double[] pt, float lineW)

@@ -90,8 +90,7 @@ namespace Publics
         {
             string strV = LookupStrings.ResourceStrings.GetString(17882);
             Match match = (Match)RegexMatch(s, strV);
-            float ret = ParseFloat(GetCaptureValue(GetGroupByIndex(GetMatchGroups(match), 2)));
-            return ret;
+            return ParseFloat(GetCaptureValue(GetGroupByIndex(GetMatchGroups(match), 2)));
         }
 
         /// <summary>

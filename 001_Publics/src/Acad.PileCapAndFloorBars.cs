@@ -13,7 +13,6 @@ namespace Publics
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public string[] shiquchengtaishuju()
         {
-            string[] arrayData = null;//返回的数据
             SelectionSet ssget = null; int i; int n;
             string stemp = null; //当前读取的钢筋文字
             Entity ent1 = null;
@@ -71,8 +70,7 @@ namespace Publics
             }
             Wtbjc[4] = zs.ToString();
 
-            arrayData = Wtbjc;
-            return (arrayData);
+            return Wtbjc;
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -80,7 +78,6 @@ namespace Publics
         {
             int i, n;
             int zs = 0; //合计
-            string[] arrayData = null;//返回的数据
 
             string[] Wtbjc = { "", "", "", "", "", "", "", "", "" };
             SelectionSet ssget = null;
@@ -142,8 +139,7 @@ namespace Publics
             }
             Wtbjc[8] = zs.ToString();
 
-            arrayData = Wtbjc;
-            return (arrayData);
+            return Wtbjc;
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

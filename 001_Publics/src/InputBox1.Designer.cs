@@ -125,7 +125,6 @@ namespace Publics
 		// To show this input box with Ok and Cancel buttons.
 		public static string ShowInputBox(int Left, int Top, string Title, string Prompt, string DefaultResponse)
 		{
-			string functionReturnValue = null;
             var ofrm = new InputBox1();
             if ((Title.Trim() != string.Empty))
             {
@@ -143,13 +142,11 @@ namespace Publics
             ofrm.Left = Left;
             ofrm.Top = Top;
             ofrm.ShowDialog();
-            functionReturnValue = Conversions.ToString(ofrm.Input1.Text);
-            return functionReturnValue;
+            return Conversions.ToString(ofrm.Input1.Text);
 		}
 
 		public static string ShowInputBox(FormStartPosition Position, string Title, string Prompt, string DefaultResponse)
 		{
-			string functionReturnValue = null;
             var ofrm = new InputBox1();
             ofrm.StartPosition = Position;
             if ((Title.Trim() != string.Empty))
@@ -165,8 +162,7 @@ namespace Publics
                 ofrm.Input1.Text = DefaultResponse;
             }
             ofrm.ShowDialog();
-            functionReturnValue = Conversions.ToString(ofrm.Input1.Text);
-            return functionReturnValue;
+            return Conversions.ToString(ofrm.Input1.Text);
 		}
 
 		public static string ShowInputBox()

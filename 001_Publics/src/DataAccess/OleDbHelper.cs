@@ -11,9 +11,7 @@ namespace DataAccess
 
         public OleDbConnection CreateConnection()
         {
-            OleDbConnection oleDbConnection;
-            oleDbConnection = new OleDbConnection((string)this.sb);
-            return oleDbConnection;
+            return new OleDbConnection((string)this.sb);
         }
 
         public int RunNonQuery(string sql)
@@ -23,10 +21,8 @@ namespace DataAccess
             try
             {
                 oleDbConnection.Open();
-                int num = 0;
                 OleDbCommand oleDbCommand = new OleDbCommand(sql, oleDbConnection);
-                num = oleDbCommand.ExecuteNonQuery();
-                result = num;
+                result = oleDbCommand.ExecuteNonQuery();
             }
             catch (Exception ex)
             {
@@ -44,14 +40,10 @@ namespace DataAccess
 
         public OleDbDataReader QueryReader(string sql)
         {
-            OleDbDataReader result;
-            OleDbDataReader oleDbDataReader = null;
             OleDbConnection oleDbConnection = this.CreateConnection();
             oleDbConnection.Open();
             OleDbCommand oleDbCommand = new OleDbCommand(sql, oleDbConnection);
-            oleDbDataReader = oleDbCommand.ExecuteReader(CommandBehavior.CloseConnection);
-            result = oleDbDataReader;
-            return result;
+            return oleDbCommand.ExecuteReader(CommandBehavior.CloseConnection);
         }
 
         public DataTable QueryTable(string sql)
@@ -61,21 +53,18 @@ namespace DataAccess
             OleDbDataAdapter oleDbDataAdapter = new OleDbDataAdapter(sql, oleDbConnection);
 
             oleDbDataAdapter.Fill(dataSet);
-            DataTable result = dataSet.Tables[0];
-            return result;
+            return dataSet.Tables[0];
         }
 
         public object QueryScalar(string sql)
         {
             OleDbConnection oleDbConnection = this.CreateConnection();
             object result;
-            object obj = null;
             try
             {
                 oleDbConnection.Open();
                 OleDbCommand oleDbCommand = new OleDbCommand(sql, oleDbConnection);
-                obj = oleDbCommand.ExecuteScalar();
-                result = obj;
+                result = oleDbCommand.ExecuteScalar();
             }
             catch (Exception ex)
             {

@@ -188,8 +188,7 @@ namespace Earth.Arith
 			var _b = nb * b;
 			var v = new Vector2<T>(_a, _b);
 			//求出这个向量与x轴的夹角
-			var arc = v.Angle();
-			return arc;
+			return v.Angle();
 		}
 
 		/// <summary>
@@ -208,8 +207,7 @@ namespace Earth.Arith
 		public override int GetHashCode()
 		{
 			// XOR gives (x,y) and (y,x) the same hash, and (a,a) always hashes to 0.
-			int hashCode = this.X.GetHashCode() ^ this.Y.GetHashCode();
-			return hashCode;
+			return this.X.GetHashCode() ^ this.Y.GetHashCode();
 		}
 
 		public override string ToString()
