@@ -1,3 +1,4 @@
+using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
@@ -105,7 +106,7 @@ namespace Publics
                             bendWeight += 0.5f;
                         else if (dev >= 1.178 && dev < 1.571)
                             bendWeight += 2f;
-                        angles[idx] = RoundToMultiple(angle / 3.141592653589793 * 180d, 5);
+                        angles[idx] = RoundToMultiple(angle / Math.PI * 180d, 5);
                         idx++;
                     }
                 }
@@ -211,8 +212,8 @@ namespace Publics
             double turn;
             // The turn is folded into 0 to π, where π means straight on. With first 0 and second
             // π/2 the raw value is 3π/2, which wraps to -π/2 and gives π/2, a right-angle corner.
-            turn = AbsoluteValue(3.141592653589793 - first + second);
-            if (turn > 3.141592653589793)
+            turn = AbsoluteValue(Math.PI - first + second);
+            if (turn > Math.PI)
                 turn -= 6.283185307179586;
             return AbsoluteValue(turn);
         }

@@ -108,7 +108,7 @@ namespace Publics
                 // Angles just above π/2 up to 3π/2 are turned by π, which flips the side the
                 // offset goes to.
                 if (angRotExtKruga - 0.01 > 1.5707963267948966 && angRotExtKruga <= 4.71238898038469)
-                    angRotIntKruga -= 3.141592653589793;
+                    angRotIntKruga -= Math.PI;
                 angRotIntKruga += 1.5707963267948966;
 
                 aRadius[0] = radiusExtKruga + Math.Cos(angRotIntKruga) * erorTable;

@@ -206,7 +206,7 @@ namespace Publics
 				if (value > 2.9 && value < 3.4)
 				{
 					// Turning these labels back by pi keeps them from being drawn upside down.
-					value -= 3.141592653589793;
+					value -= Math.PI;
 				}
 				this.currentEntity.Rotate(array, value);
 			}

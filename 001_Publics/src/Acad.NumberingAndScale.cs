@@ -102,7 +102,7 @@ namespace Publics
                 bool Biancx = AngA - 0.01 > 1.5707963267948966 && AngA <= 4.71238898038469;
                 if (Biancx)
                 {
-                    AngA -= 3.141592653589793;
+                    AngA -= Math.PI;
                 }
                 AngA += 1.5707963267948966;
                 // The label sits 1.3 text heights off the insertion point, perpendicular to the
