@@ -131,8 +131,7 @@ namespace BasePlate {
 			Bound2d b = new Bound2d(pt1, pt2);
 			// Boxes narrower or shorter than 50 give null, and FF4 then adds nothing.
 			if(b.Width < 50 || b.Height < 50) return null;
-			RingSleeve ring = new RingSleeve(b.End, new Point2d(b.X1, b.Y2), b.Start, new Point2d(b.X2, b.Y1));
-			return ring;
+			return new RingSleeve(b.End, new Point2d(b.X1, b.Y2), b.Start, new Point2d(b.X2, b.Y1));
 		}
 		//得到展现时，应该绘制的矩形，z返回圆弧半径
 		Point2d[] GetPoints(ref double z) {
@@ -171,8 +170,7 @@ namespace BasePlate {
 		int Length(int i) {
 			//取长度
 			Vector2d pt = (i == 3 ? mPoint[0] : mPoint[i + 1]) - mPoint[i];
-			int val = (int)Math.Round(pt.Length());
-			return val;
+			return (int)Math.Round(pt.Length());
 		}
 		string GetLength(int i) {
 			// A zero override means the measured length is shown.

@@ -60,8 +60,7 @@ namespace BasePlate
 			SteelLine steelLine = Wall.PickSteelLine(t, pt);
 			// A pick inside a wall can find no bar line; then nothing is changed, but the empty
 			// record still opens and closes.
-			bool flag = steelLine == null;
-			if (!flag)
+			if (steelLine != null)
 			{
 				SteelLine steelLine2 = (SteelLine)steelLine.Copy();
 				steelLine2.FanXiang();
@@ -69,8 +68,7 @@ namespace BasePlate
 				{
 					steelLine2
 				}, 0));
-				bool flag2 = snowPromptPointResult.Status != PromptStatus.OK;
-				if (!flag2)
+				if (snowPromptPointResult.Status == PromptStatus.OK)
 				{
 					steelLine2.Transform(Matrax3d.CreateTranslated(snowPromptPointResult.Value - pt));
 					SL_2JB_2ZJ jBZJ;
@@ -94,8 +92,7 @@ namespace BasePlate
 			{
 				steelLine
 			}, 0));
-			bool flag = snowPromptPointResult.Status != PromptStatus.OK;
-			if (!flag)
+			if (snowPromptPointResult.Status == PromptStatus.OK)
 			{
 				steelLine.Transform(Matrax3d.CreateTranslated(snowPromptPointResult.Value - pt));
 				SL_2JB_2ZJ jBZJ;
@@ -119,8 +116,7 @@ namespace BasePlate
 		{
 			j1 = j.JBZJ;
 			j2 = j.JBZJ;
-			bool flag = j.JBZJ.SL > 1u;
-			if (flag)
+			if (j.JBZJ.SL > 1u)
 			{
 				int num = (int)j.JBZJ.SL / 2;
 				int num2 = (int)j.JBZJ.SL - num;

@@ -19,13 +19,11 @@ namespace BasePlate
 		public static void DrawRotatedDim(this Geometry g, int typeid, Point2d p1, Point2d p2, Point2d p3, bool isang90)
 		{
 			DimType snowDimType = null;
-			int num = typeid;
-			if (num == 1)
+			if (typeid == 1)
 			{
 				snowDimType = ThisPlate.DimType_1;
 			}
-			bool flag = snowDimType == null;
-			if (!flag)
+			if (snowDimType != null)
 			{
 				// isang90 rotates the dimension by π/2 radians, otherwise by 0.
 				Geometry.DrawRotatedDim(g, snowDimType, p1, p2, p3, (string)null, isang90 ? 1.5707963267948966 : 0.0);
@@ -38,8 +36,7 @@ namespace BasePlate
 			Editor editor = (Editor)dc;
 			editor.ClearSeleEntityS();
 			PromptPointResult snowPromptPointResult = editor.GetPoint(eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69604));
-			bool flag = snowPromptPointResult.Status != PromptStatus.OK;
-			if (!flag)
+			if (snowPromptPointResult.Status == PromptStatus.OK)
 			{
 				// Inserts empty text at height 200; it is committed before the record closes.
 				AcText acText = new AcText("", snowPromptPointResult.Value, 200.0);
@@ -59,8 +56,7 @@ namespace BasePlate
 		{
 			string text = (id == 0) ? Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) : Environment.GetFolderPath(Environment.SpecialFolder.Personal);
 			string text2 = (id == 0) ? eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69630) : eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69618);
-			bool flag = isto;
-			if (flag)
+			if (isto)
 			{
 				ThisPlate.ReplaceA(ref txt, text2, text);
 			}
@@ -75,13 +71,11 @@ namespace BasePlate
 		{
 			// Ordinal, case-sensitive prefix test; a path not starting with the folder is left
 			// unchanged.
-			bool flag = txt.Length < dir.Length;
-			if (!flag)
+			if (txt.Length >= dir.Length)
 			{
 				for (int i = 0; i < dir.Length; i++)
 				{
-					bool flag2 = dir[i] != txt[i];
-					if (flag2)
+					if (dir[i] != txt[i])
 					{
 						return;
 					}
@@ -93,13 +87,11 @@ namespace BasePlate
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		private static void ReplaceB(ref string txt, string Rep, string dir)
 		{
-			bool flag = txt.Length < Rep.Length;
-			if (!flag)
+			if (txt.Length >= Rep.Length)
 			{
 				for (int i = 0; i < Rep.Length; i++)
 				{
-					bool flag2 = txt[i] != Rep[i];
-					if (flag2)
+					if (txt[i] != Rep[i])
 					{
 						return;
 					}

@@ -109,8 +109,7 @@ namespace Grand
         public int Intersect(Boundf box)
         {
             var tt = new Arc2d(new Point2d(Center.X, Center.Y), SAngle, EAngle, Radius);
-            var rt = tt.Intersect(new Bound2d(new Point2d(box.X1, box.Y1), new Point2d(box.X2, box.Y2)));
-            return rt;
+            return tt.Intersect(new Bound2d(new Point2d(box.X1, box.Y1), new Point2d(box.X2, box.Y2)));
         }
 
         public Pointf[] Intersections(Pointf sp, Vectorf v)

@@ -691,8 +691,7 @@ namespace Grand
 
         public Pointf ReadPointf()
         {
-            Pointf pt = new Pointf(ReadFloat(), ReadFloat());
-            return pt;
+            return new Pointf(ReadFloat(), ReadFloat());
         }
 
         /// <summary>
