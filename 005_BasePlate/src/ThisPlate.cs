@@ -26,7 +26,7 @@ namespace BasePlate
 			if (snowDimType != null)
 			{
 				// isang90 rotates the dimension by π/2 radians, otherwise by 0.
-				Geometry.DrawRotatedDim(g, snowDimType, p1, p2, p3, (string)null, isang90 ? 1.5707963267948966 : 0.0);
+				Geometry.DrawRotatedDim(g, snowDimType, p1, p2, p3, (string)null, isang90 ? ThisPlate.HUDU_90 : 0.0);
 			}
 		}
 
