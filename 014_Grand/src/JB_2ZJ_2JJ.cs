@@ -141,7 +141,7 @@ namespace Grand
                 {
                     value = 511;
                 }
-                mValue = (uint)((mValue & (~(int)511)) | value);
+                mValue = (uint)((mValue & (~511)) | value);
             }
         }
         /// <summary>
