@@ -114,17 +114,17 @@ namespace BasePlate
                                 // Key is "TypeName:Tab.Panel.Text". A duplicate gets the first
                                 // free counter appended, e.g. "RibbonButton:Home.File.Open" taken,
                                 // so "…Open2", or "…Open3" if that is also taken.
-                                string str2 = item.GetType().Name + ":" + tab.Text + "." + p.Text + "." + item.Text;
-                                int num2 = 1;
-                                while (items.ContainsKey(str2))
+                                string key = item.GetType().Name + ":" + tab.Text + "." + p.Text + "." + item.Text;
+                                int index = 1;
+                                while (items.ContainsKey(key))
                                 {
-                                    num2++;
-                                    if (!items.ContainsKey(str2 + num2))
+                                    index++;
+                                    if (!items.ContainsKey(key + index))
                                     {
-                                        str2 += num2;
+                                        key += index;
                                     }
                                 }
-                                items.Add(str2, item);
+                                items.Add(key, item);
                             }
                         }
                     }

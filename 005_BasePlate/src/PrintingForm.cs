@@ -156,7 +156,7 @@ namespace BasePlate
 		{
 			// Splits the drawing extents into one strip per printed page, 1 to 6 pages; CS is the
 			// index of the page being drawn.
-			int num = this.toolStripSplitButton2.SelectedIndex + 1;
+			int pages = this.toolStripSplitButton2.SelectedIndex + 1;
 			Point2d pt = this.minPt;
 			Point2d pt2 = this.maxPt;
 			// Orientation entries 0 and 3 split along X from left to right; the others split along
@@ -164,19 +164,19 @@ namespace BasePlate
 			// With Y from 0 to 300, page 0 covers 200 to 300.
 			if (this.toolStripButton2.SelectedIndex == 0 || this.toolStripButton2.SelectedIndex == 3)
 			{
-				double num2 = (this.maxPt.X - this.minPt.X) / (double)num;
-				pt.X = this.minPt.X + num2 * (double)this.CS;
-				pt2.X = pt.X + num2;
+				double stripWidth = (this.maxPt.X - this.minPt.X) / (double)pages;
+				pt.X = this.minPt.X + stripWidth * (double)this.CS;
+				pt2.X = pt.X + stripWidth;
 			}
 			else
 			{
-				double num3 = (this.maxPt.Y - this.minPt.Y) / (double)num;
-				pt.Y = this.maxPt.Y - num3 * (double)(this.CS + 1);
-				pt2.Y = pt.Y + num3;
+				double stripHeight = (this.maxPt.Y - this.minPt.Y) / (double)pages;
+				pt.Y = this.maxPt.Y - stripHeight * (double)(this.CS + 1);
+				pt2.Y = pt.Y + stripHeight;
 			}
 			this.SD.PrintingEntity(e.Graphics, this.ES, pt, pt2, e.MarginBounds, this.toolStripSplitButton1.SelectedIndex == 1, this.ColorMode);
 			this.CS++;
-			if (this.CS < num)
+			if (this.CS < pages)
 			{
 				e.HasMorePages = true;
 				return;
@@ -246,12 +246,12 @@ namespace BasePlate
 			{
 				// The offset is taken from the last mouse point, which is then updated, so each
 				// move pans by its own delta and the page follows the drag.
-				int num = this.MPoint.X - e.X;
-				int num2 = this.MPoint.Y - e.Y;
+				int dx = this.MPoint.X - e.X;
+				int dy = this.MPoint.Y - e.Y;
 				Point point = (Point)this._Position.GetValue(this.printPreviewControl1);
 				this._SetPositionMethod.Invoke(this.printPreviewControl1, new object[]
 				{
-					new Point(point.X + num, point.Y + num2)
+					new Point(point.X + dx, point.Y + dy)
 				});
 				this.MPoint = e.Location;
 			}

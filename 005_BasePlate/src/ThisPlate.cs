@@ -54,15 +54,15 @@ namespace BasePlate
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		internal static void ReplacePath(ref string txt, int id, bool isto)
 		{
-			string text = (id == 0) ? Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) : Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-			string text2 = (id == 0) ? eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69630) : eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69618);
+			string folder = (id == 0) ? Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory) : Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+			string placeholder = (id == 0) ? eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69630) : eTx3cVImML9DIa6P9h.etN7ru9NaY2PIZ7XEE.ejmAsiCMZ(69618);
 			if (isto)
 			{
-				ThisPlate.ReplaceA(ref txt, text2, text);
+				ThisPlate.ReplaceA(ref txt, placeholder, folder);
 			}
 			else
 			{
-				ThisPlate.ReplaceB(ref txt, text2, text);
+				ThisPlate.ReplaceB(ref txt, placeholder, folder);
 			}
 		}
 
