@@ -16,12 +16,12 @@ namespace EvvaNor
 				return;
 			}
 
-			TreeNode node = (TreeNode)GetSelectedNode(this);
+			TreeNode node = GetSelectedNode(this);
 			// With nothing selected, a root item is added first and the new selection is used.
 			if (node == null)
 			{
 				Adds(null, StringTable.StringTable.f1E52Jtgp3(3276));
-				node = (TreeNode)GetSelectedNode(this);
+				node = GetSelectedNode(this);
 			}
 
 			int level = GetNodeLevel(node);
@@ -29,11 +29,11 @@ namespace EvvaNor
 			{
 				// Climb to the root so the item is added at the top level.
 				if (level == 3)
-					node = (TreeNode)GetNodeParent(GetNodeParent(GetNodeParent(node)));
+					node = GetNodeParent(GetNodeParent(GetNodeParent(node)));
 				else if (level == 2)
-					node = (TreeNode)GetNodeParent(GetNodeParent(node));
+					node = GetNodeParent(GetNodeParent(node));
 				else if (level == 1)
-					node = (TreeNode)GetNodeParent(node);
+					node = GetNodeParent(node);
 			}
 			else
 			{
@@ -42,21 +42,21 @@ namespace EvvaNor
 				if (level == 0)
 				{
 					Adds(node, StringTable.StringTable.f1E52Jtgp3(3300));
-					node = (TreeNode)GetSelectedNode(this);
+					node = GetSelectedNode(this);
 					level = GetNodeLevel(node);
 				}
 
 				if (StringEquals(itemText, StringTable.StringTable.f1E52Jtgp3(3312)))
 				{
 					if (level == 3)
-						node = (TreeNode)GetNodeParent(GetNodeParent(node));
+						node = GetNodeParent(GetNodeParent(node));
 					else if (level == 2)
-						node = (TreeNode)GetNodeParent(node);
+						node = GetNodeParent(node);
 				}
 				else if (StringEquals(itemText, StringTable.StringTable.f1E52Jtgp3(3324)))
 				{
 					if (level == 3)
-						node = (TreeNode)GetNodeParent(node);
+						node = GetNodeParent(node);
 				}
 			}
 
@@ -91,9 +91,9 @@ namespace EvvaNor
 				return;
 
 			if (level == 1)
-				SelectedNode = (TreeNode)GetNodeParent(SelectedNode);
+				SelectedNode = GetNodeParent(SelectedNode);
 			AppendNodeNames(this, SelectedNode);
-			path = (string)ConcatThreeStrings(path, currentPath, StringTable.StringTable.f1E52Jtgp3(3376));
+			path = ConcatThreeStrings(path, currentPath, StringTable.StringTable.f1E52Jtgp3(3376));
 			depth = 2;
 			BuildTreeNodes(SelectedNode, itemText, path, depth);
 		}
@@ -111,19 +111,19 @@ namespace EvvaNor
 			}
 
 			if (StringContains(GetNodeName(node), StringTable.StringTable.f1E52Jtgp3(3148)))
-				node = (TreeNode)GetNodeParent(node);
+				node = GetNodeParent(node);
 			AppendNodeNames(this, node);
 
 			// Relies on the caller having cleared currentPath, since AppendNodeNames appends to
 			// it. The count is the first free file number, so it names the new node and its file.
-			int count = CountMatchingItems((string)ConcatThreeStrings(rootPath, currentPath, StringTable.StringTable.f1E52Jtgp3(3160)));
+			int count = CountMatchingItems(ConcatThreeStrings(rootPath, currentPath, StringTable.StringTable.f1E52Jtgp3(3160)));
 			object[] nameParts = new object[5];
 			nameParts[0] = rootPath;
 			nameParts[1] = currentPath;
 			nameParts[2] = StringTable.StringTable.f1E52Jtgp3(3176);
 			nameParts[3] = count;
 			nameParts[4] = StringTable.StringTable.f1E52Jtgp3(3192);
-			string nodeName = (string)ConcatArray(nameParts);
+			string nodeName = ConcatArray(nameParts);
 
 			if (GetGridRowCount(TemplateGrid) > 1)
 				ClearGridRows(GetGridRows(TemplateGrid));
@@ -151,9 +151,9 @@ namespace EvvaNor
 			// Cleared first because AppendNodeNames appends to the previous path.
 			currentPath = "";
 			AppendNodeNames(this, node);
-			PathParts[0] = (string)ConcatOne(GetNodeLevel(node));
-			PathParts[1] = (string)ConcatStrings(rootPath, currentPath);
-			PathParts[2] = (string)GetNodeText(node);
+			PathParts[0] = ConcatOne(GetNodeLevel(node));
+			PathParts[1] = ConcatStrings(rootPath, currentPath);
+			PathParts[2] = GetNodeText(node);
 			PathParts[3] = FileExists(ConcatThreeStrings(rootPath, currentPath, StringTable.StringTable.f1E52Jtgp3(3382))) ? StringTable.StringTable.f1E52Jtgp3(3394) : "";
 
 			// Unlike PromptAndAddNode, pending edits are saved here without asking.
@@ -175,7 +175,7 @@ namespace EvvaNor
 			do
 			{
 				index++;
-				candidate = (string)ConcatTwo(basePath, index);
+				candidate = ConcatTwo(basePath, index);
 			}
 			while (DirectoryExists(candidate));
 			return index;
@@ -192,7 +192,7 @@ namespace EvvaNor
 			do
 			{
 				index++;
-				candidate = (string)ConcatThree(basePath, index, StringTable.StringTable.f1E52Jtgp3(3252));
+				candidate = ConcatThree(basePath, index, StringTable.StringTable.f1E52Jtgp3(3252));
 			}
 			while (FileExists(candidate));
 			return index;

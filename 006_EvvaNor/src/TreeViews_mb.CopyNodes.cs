@@ -22,30 +22,30 @@ namespace EvvaNor
 					return;
 				}
 				if (StringContains(GetNodeName(parentNode), StringTable.StringTable.GetString(3434))) {
-					parentNode = (TreeNode)GetNodeParent(parentNode);
+					parentNode = GetNodeParent(parentNode);
 				}
 				AppendNodeNames(this, parentNode);
-				name = ResolveFilePath((string)ConcatThreeStrings(rootPath, currentPath, StringTable.StringTable.GetString(3446)), PathParts[2], PathParts[3]);
+				name = ResolveFilePath(ConcatThreeStrings(rootPath, currentPath, StringTable.StringTable.GetString(3446)), PathParts[2], PathParts[3]);
 				parts = new string[5];
 				parts[0] = rootPath;
 				parts[1] = currentPath;
 				parts[2] = StringTable.StringTable.GetString(3452);
 				parts[3] = name;
 				parts[4] = PathParts[3];
-				path = (string)ConcatStrings(parts);
+				path = ConcatStrings(parts);
 				CopyFile(ConcatStrings(PathParts[1], PathParts[3]), path);
 			} else {
 				AppendNodeNames(this, parentNode);
 				// Unequal depth puts the folder under the selected node. Equal depth trims
 				// currentPath back to its last separator, making a sibling.
 				if (depth != level) {
-					currentPath = (string)ConcatStrings(currentPath, StringTable.StringTable.GetString(3428));
+					currentPath = ConcatStrings(currentPath, StringTable.StringTable.GetString(3428));
 				} else {
 					separatorIndex = LastIndexOfText(currentPath, StringTable.StringTable.GetString(3422));
-					currentPath = (string)SubstringRange(currentPath, 0, separatorIndex + 1);
+					currentPath = SubstringRange(currentPath, 0, separatorIndex + 1);
 				}
-				name = NormalizePath((string)ConcatStrings(rootPath, currentPath), PathParts[2]);
-				path = (string)ConcatThreeStrings(rootPath, currentPath, name);
+				name = NormalizePath(ConcatStrings(rootPath, currentPath), PathParts[2]);
+				path = ConcatThreeStrings(rootPath, currentPath, name);
 				CopyTemplateFiles(PathParts[1], path, "");
 			}
 			node = new TreeNode();
@@ -60,7 +60,7 @@ namespace EvvaNor
 			SetImageIndex(node, imageGroup * 2);
 			SetSelectedImageIndex(node, imageGroup * 2 + 1);
 			if (StringNotEquals(PathParts[0], StringTable.StringTable.GetString(3458)) && StringEquals(PathParts[3], "")) {
-				parentNode = (TreeNode)GetNodeParent(parentNode);
+				parentNode = GetNodeParent(parentNode);
 			}
 			if (StringEquals(PathParts[0], StringTable.StringTable.GetString(3464))) {
 				AddNode(GetTreeNodes(this), node);
@@ -79,7 +79,7 @@ namespace EvvaNor
 			// The suffix is appended before the first check, so even a free name gets it once.
 			// Each clash appends it again.
 			do {
-				folderName = (string)ConcatStrings(folderName, StringTable.StringTable.GetString(3470));
+				folderName = ConcatStrings(folderName, StringTable.StringTable.GetString(3470));
 				exists = DirectoryExists(ConcatStrings(basePath, folderName));
 			} while (exists);
 			result = folderName;
@@ -91,7 +91,7 @@ namespace EvvaNor
 			string result; bool exists;
 			// Same rule as NormalizePath: at least one suffix, one more per existing file.
 			do {
-				fileName = (string)ConcatStrings(fileName, StringTable.StringTable.GetString(3480));
+				fileName = ConcatStrings(fileName, StringTable.StringTable.GetString(3480));
 				exists = FileExists(ConcatThreeStrings(basePath, fileName, extension));
 			} while (exists);
 			result = fileName;
@@ -109,13 +109,13 @@ namespace EvvaNor
 			directory = new DirectoryInfo(directoryPath);
 			// No subfolders and no matching files means nothing is added and the method returns
 			// false.
-			if (((DirectoryInfo[])GetSubDirectories(directory)).Length + ((FileInfo[])GetDirectoryFiles(directory, StringTable.StringTable.GetString(3490))).Length == 0) {
+			if ((GetSubDirectories(directory)).Length + (GetDirectoryFiles(directory, StringTable.StringTable.GetString(3490))).Length == 0) {
 				result = false;
 				return result;
 			}
 			level = GetNodeLevel(parentNode);
 			directoryIndex = -1;
-			subDirectories = (DirectoryInfo[])GetSubDirectories(directory);
+			subDirectories = GetSubDirectories(directory);
 			index = 0;
 			while (index < subDirectories.Length) {
 				subDirectory = subDirectories[index];
@@ -132,10 +132,10 @@ namespace EvvaNor
 				// Assumes parentNode had no children before this call, so the folder node just
 				// added sits at directoryIndex. Folders are added before files for the same
 				// reason.
-				AddDirectoryNodes((TreeNode)GetNodeAtIndex(GetNodes(parentNode), directoryIndex), (string)ConcatThreeStrings(directoryPath, StringTable.StringTable.GetString(3504), GetName(subDirectory)));
+				AddDirectoryNodes(GetNodeAtIndex(GetNodes(parentNode), directoryIndex), ConcatThreeStrings(directoryPath, StringTable.StringTable.GetString(3504), GetName(subDirectory)));
 				index++;
 			}
-			files = (FileInfo[])GetDirectoryFiles(directory, StringTable.StringTable.GetString(3510));
+			files = GetDirectoryFiles(directory, StringTable.StringTable.GetString(3510));
 			index = 0;
 			while (index < files.Length) {
 				file = files[index];

@@ -42,7 +42,7 @@ namespace EvvaNor
 
                 if (StringEquals(GetItemText(GetClickedItem(e)), "直接打开"))
                 {
-                    OpenNodeInExplorer((TreeNode)GetSelectedNode(this));
+                    OpenNodeInExplorer(GetSelectedNode(this));
                     return;
                 }
 
@@ -57,36 +57,36 @@ namespace EvvaNor
                 // routed to Adds, and Adds receives the full item text.
                 if (StringContains(GetItemText(GetClickedItem(e)), "添加TABLE语句"))
                 {
-                    Adds((TreeNode)GetSelectedNode(this), (string)GetItemText(GetClickedItem(e)));
+                    Adds(GetSelectedNode(this), GetItemText(GetClickedItem(e)));
                     return;
                 }
 
                 if (StringEquals(GetItemText(GetClickedItem(e)), "刷新文件"))
                 {
-                    LoadNodePaths((TreeNode)GetSelectedNode(this));
+                    LoadNodePaths(GetSelectedNode(this));
                     return;
                 }
 
                 // This item does nothing while PathParts[1] is empty.
                 if (StringEquals(GetItemText(GetClickedItem(e)), "新建文件") && StringNotEquals(PathParts[1], ""))
                 {
-                    BuildNodes((TreeNode)GetSelectedNode(this));
+                    BuildNodes(GetSelectedNode(this));
                     return;
                 }
 
                 if (StringEquals(GetItemText(GetClickedItem(e)), "删除文件"))
                 {
-                    DeleteNode((TreeNode)GetSelectedNode(this));
+                    DeleteNode(GetSelectedNode(this));
                     // The deleted node is gone, so currentPath is rebuilt from whichever node is
                     // now selected. The grid then shows that node's template, or is cleared and
                     // disabled when no matching .xml exists.
                     currentPath = "";
-                    AppendNodeNames(this, (TreeNode)GetSelectedNode(this));
+                    AppendNodeNames(this, GetSelectedNode(this));
                     SetControlText(label_lbmc, "");
 
                     if (FileExists(ConcatThreeStrings(rootPath, currentPath, ".xml")))
                     {
-                        mb = (DataTables.MB_Table)OpenTableView(TemplateGrid, TemplateGrid, ConcatStrings(rootPath, currentPath));
+                        mb = OpenTableView(TemplateGrid, TemplateGrid, ConcatStrings(rootPath, currentPath));
                         if (mb != null)
                         {
                             LoadTemplate(currentPath, mb);
@@ -131,12 +131,12 @@ namespace EvvaNor
             {
                 if (StringContains(GetNodeName(n), "."))
                 {
-                    n = (TreeNode)GetNodeParent(n);
+                    n = GetNodeParent(n);
                 }
 
                 currentPath = "";
                 AppendNodeNames(this, n);
-                path = (string)ConcatStrings(rootPath, currentPath);
+                path = ConcatStrings(rootPath, currentPath);
             }
 
             if (!StringEquals(path, "") && DirectoryExists(path))
@@ -205,7 +205,7 @@ namespace EvvaNor
                     CreateDirectory(TrimString(o));
                 }
 
-                files = (string[])GetFileSystemEntries(n);
+                files = GetFileSystemEntries(n);
 
                 for (i = 0; i < files.Length; i++)
                 {
@@ -216,7 +216,7 @@ namespace EvvaNor
                         // Takes the text after the last backslash. With no backslash, LastIndexOf
                         // gives -1, so the whole string is used.
                         path = (String)SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1);
-                        str_new = (string)ConcatThreeStrings(o, @"\", path);
+                        str_new = ConcatThreeStrings(o, @"\", path);
 
                         if (!FileExists(str_new))
                         {
@@ -234,7 +234,7 @@ namespace EvvaNor
                     }
                     else
                     {
-                        str_new = (string)ConcatThreeStrings(o, @"\", SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1));
+                        str_new = ConcatThreeStrings(o, @"\", SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1));
 
                         if (!DirectoryExists(str_new))
                         {
@@ -267,7 +267,7 @@ namespace EvvaNor
             TreeNode childNode;
             object[] objs;
 
-            lbid = CountUntilMissing((string)ConcatThreeStrings(f, "", mainpath));
+            lbid = CountUntilMissing(ConcatThreeStrings(f, "", mainpath));
 
             objs = new object[4];
             objs[0] = f;
@@ -275,7 +275,7 @@ namespace EvvaNor
             objs[2] = mainpath;
             objs[3] = lbid;
 
-            str_path = (string)ConcatArray(objs);
+            str_path = ConcatArray(objs);
             CreateDirectory(str_path);
 
             childNode = new TreeNode();

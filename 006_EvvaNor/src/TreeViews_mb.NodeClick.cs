@@ -42,7 +42,7 @@ namespace EvvaNor
                         }
                     }
                     CompareSplitPaths(previousPath, currentPath);
-                    MB_Table table = (MB_Table)OpenTableView(TemplateGrid, TemplateGrid, rootPath + currentPath);
+                    MB_Table table = OpenTableView(TemplateGrid, TemplateGrid, rootPath + currentPath);
                     // When no table opens, the grid stays disabled until a later click loads one.
                     if (table == null)
                     {

@@ -138,7 +138,7 @@ namespace EvvaNor
 
                 currentPath = "";
                 AppendNodeNames(this, n.Nodes[i]);
-                DataTable drPrint = (DataTable)XmlToDataTable(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3808));
+                DataTable drPrint = XmlToDataTable(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3808));
                 if (drPrint.Rows.Count <= 0)
                 {
                     continue;
@@ -181,7 +181,7 @@ namespace EvvaNor
 
                 currentPath = "";
                 AppendNodeNames(this, n.Nodes[i]);
-                float[] values = (float[])XmlToNumber(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3858));
+                float[] values = XmlToNumber(TemplateGrid, rootPath + currentPath + StringTable.StringTable.f1E52Jtgp3(3858));
                 // The totals accumulate across calls and are not reset here. They use unrounded
                 // values, while the table gets values rounded to 3 decimals.
                 ScaleX += values[0];

@@ -72,7 +72,7 @@ namespace EvvaNor
             TreeNode DestinationNode = null; //node where you are dropping your dragged node
 
             Point p = ((TreeView)sender).PointToClient(new Point(e.X, e.Y)); //the destination node is where you release the mouse button
-            DestinationNode = (TreeNode)GetNodeAt(p); //get the destination node
+            DestinationNode = GetNodeAt(p); //get the destination node
 
             TreeNode NewNode = (TreeNode)NodeMoving.Clone();
             #endregion

@@ -71,7 +71,7 @@ namespace EvvaNor
             string selectedpath;
             selectedpath = label_lbmc.Text.Replace(StringTable.StringTable.GetString(1986), StringTable.StringTable.GetString(1992));
             MB_Table localtable1;
-            localtable1 = (MB_Table)OpenTableView(this.TemplateGrid, this.TemplateGrid, rootPath + selectedpath);
+            localtable1 = OpenTableView(this.TemplateGrid, this.TemplateGrid, rootPath + selectedpath);
             // If no table opens at the selected path, the label is reset and the grid is disabled
             // until a template loads.
             if (localtable1 == null)
