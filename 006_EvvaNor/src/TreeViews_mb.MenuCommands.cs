@@ -215,7 +215,7 @@ namespace EvvaNor
                     {
                         // Takes the text after the last backslash. With no backslash, LastIndexOf
                         // gives -1, so the whole string is used.
-                        path = (String)SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1);
+                        path = SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1);
                         str_new = ConcatThreeStrings(o, @"\", path);
 
                         if (!FileExists(str_new))
