@@ -181,46 +181,46 @@ namespace EvvaNor
         }
 
         /// <summary>
-        /// Recursively copies entries from n into o. Each existing file triggers its own Yes/No
-        /// prompt, and No keeps the existing file. Returns true only when this call finishes
-        /// without an exception. A failure in a subfolder is shown by that call and does not stop
-        /// this loop.
+        /// Recursively copies entries from sourceDir into targetDir. Each existing file triggers its
+        /// own Yes/No prompt, and No keeps the existing file. Returns true only when this call
+        /// finishes without an exception. A failure in a subfolder is shown by that call and does
+        /// not stop this loop.
         /// </summary>
         [MethodImplAttribute(MethodImplOptions.NoInlining)]
-        bool CopyTemplateFiles(String n = "", String o = "", String af = "")
+        bool CopyTemplateFiles(String sourceDir = "", String targetDir = "", String af = "")
         {
             bool mk = false;
             int i;
             string[] files;
-            string path = "", str_new = "", dhb = "";
+            string path = "", str_new = "", entry = "";
             DialogResult MsgBoxResult;
             try
             {
-                if (DirectoryExists(o))
+                if (DirectoryExists(targetDir))
                 {
-                    CreateDirectory(TrimString(ConcatStrings(o, af)));
+                    CreateDirectory(TrimString(ConcatStrings(targetDir, af)));
                 }
                 else
                 {
-                    CreateDirectory(TrimString(o));
+                    CreateDirectory(TrimString(targetDir));
                 }
 
-                files = GetFileSystemEntries(n);
+                files = GetFileSystemEntries(sourceDir);
 
                 for (i = 0; i < files.Length; i++)
                 {
-                    dhb = files[i];
+                    entry = files[i];
 
-                    if (!DirectoryExists(dhb))
+                    if (!DirectoryExists(entry))
                     {
                         // Takes the text after the last backslash. With no backslash, LastIndexOf
                         // gives -1, so the whole string is used.
-                        path = SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1);
-                        str_new = ConcatThreeStrings(o, @"\", path);
+                        path = SubstringFrom(entry, entry.LastIndexOf(@"\") + 1);
+                        str_new = ConcatThreeStrings(targetDir, @"\", path);
 
                         if (!FileExists(str_new))
                         {
-                            CopyFile(dhb, str_new);
+                            CopyFile(entry, str_new);
                         }
                         else
                         {
@@ -228,13 +228,13 @@ namespace EvvaNor
                                 MessageBoxButtons.YesNo, MessageBoxIcon.Question);
                             if (MsgBoxResult == DialogResult.Yes)
                             {
-                                CopyFileOverwrite(dhb, str_new, true);
+                                CopyFileOverwrite(entry, str_new, true);
                             }
                         }
                     }
                     else
                     {
-                        str_new = ConcatThreeStrings(o, @"\", SubstringFrom(dhb, dhb.LastIndexOf(@"\") + 1));
+                        str_new = ConcatThreeStrings(targetDir, @"\", SubstringFrom(entry, entry.LastIndexOf(@"\") + 1));
 
                         if (!DirectoryExists(str_new))
                         {
@@ -242,7 +242,7 @@ namespace EvvaNor
                         }
 
                         // Nested calls pass an empty af, so only the top call can add a suffix.
-                        CopyTemplateFiles(dhb, str_new, "");
+                        CopyTemplateFiles(entry, str_new, "");
                     }
                 }
                 mk = true;

@@ -7,10 +7,9 @@ namespace EvvaNor
 {
     public partial class TreeViews_mb : TreeView
     {
-        void CompareSplitPaths(string n, string o)
+        void CompareSplitPaths(string oldPath, string newPath)
         {
-            // The parameter n is split as the old path and o, further down, as the new path.
-            string[] oldParts = n.Split('\\');
+            string[] oldParts = oldPath.Split('\\');
             int[] oldIndex = new int[oldParts.Length];
             int level, i;
 
@@ -53,7 +52,7 @@ namespace EvvaNor
             {
             }
 
-            string[] newParts = o.Split('\\');
+            string[] newParts = newPath.Split('\\');
             int[] newIndex = new int[newParts.Length];
             for (level = 0; level < newParts.Length; level++)
             {
@@ -89,36 +88,36 @@ namespace EvvaNor
             }
         }
 
-        void AppendNodeNames(TreeView n, TreeNode o)
+        void AppendNodeNames(TreeView tree, TreeNode node)
         {
             // This recursion prepends each node's text on the way up, so root A, child B, node C
             // gives "A\B\C". The caller must clear currentPath first.
-            TreeNode dingjia = o.Parent;
-            if (dingjia != null)
+            TreeNode parent = node.Parent;
+            if (parent != null)
             {
-                currentPath = currentPath.Insert(0, "\\" + o.Text);
-                AppendNodeNames(n, dingjia);
+                currentPath = currentPath.Insert(0, "\\" + node.Text);
+                AppendNodeNames(tree, parent);
             }
             else
             {
-                currentPath = currentPath.Insert(0, o.Text);
+                currentPath = currentPath.Insert(0, node.Text);
             }
         }
 
-        void AppendNodeTexts(TreeView n, TreeNode o)
+        void AppendNodeTexts(TreeView tree, TreeNode node)
         {
             // Only the ancestors are prepended, each followed by a backslash. For node C under A\B
             // this prepends "A\B\".
-            TreeNode dingjia = o.Parent;
-            if (dingjia == null)
+            TreeNode parent = node.Parent;
+            if (parent == null)
             {
                 return;
             }
-            CachedNodeText = CachedNodeText.Insert(0, dingjia.Text + "\\");
-            AppendNodeTexts(n, dingjia);
+            CachedNodeText = CachedNodeText.Insert(0, parent.Text + "\\");
+            AppendNodeTexts(tree, parent);
         }
 
-        void BuildRowData(TreeNode n, string o, string[] a, int[] a1)
+        void BuildRowData(TreeNode n, string prefix, string[] heads, int[] widths)
         {
             int i; for (i = 0; i < n.Nodes.Count; i++)
             {
@@ -132,7 +131,7 @@ namespace EvvaNor
                 // leaves here, and their children are never visited.
                 if (!n.Nodes[i].Name.Contains(StringTable.StringTable.f1E52Jtgp3(3796)))
                 {
-                    BuildRowData(n.Nodes[i], o, a, a1);
+                    BuildRowData(n.Nodes[i], prefix, heads, widths);
                     continue;
                 }
 
@@ -149,22 +148,22 @@ namespace EvvaNor
                 ArrayList rowData = new ArrayList();
                 rowData.Add(StringTable.StringTable.f1E52Jtgp3(3820));
                 rowData.Add(drPrint);
-                rowData.Add(a);
-                rowData.Add(a1);
+                rowData.Add(heads);
+                rowData.Add(widths);
                 rowData.Add(30);
                 rowData.Add(DataTables.MB_Setup.Lb_bt);
-                rowData.Add(o);
-                // Removes the o prefix, leaving the path relative to o.
-                string dingjia = currentPath.Replace(o + StringTable.StringTable.f1E52Jtgp3(3828), "");
-                dingjia = dingjia.Replace(StringTable.StringTable.f1E52Jtgp3(3834), StringTable.StringTable.f1E52Jtgp3(3840));
-                rowData.Add(dingjia);
-                rowData.Add(dingjia);
+                rowData.Add(prefix);
+                // Removes the prefix, leaving the path relative to it.
+                string relativePath = currentPath.Replace(prefix + StringTable.StringTable.f1E52Jtgp3(3828), "");
+                relativePath = relativePath.Replace(StringTable.StringTable.f1E52Jtgp3(3834), StringTable.StringTable.f1E52Jtgp3(3840));
+                rowData.Add(relativePath);
+                rowData.Add(relativePath);
                 rowData.Add(DataTables.MB_Setup.Hxdy);
                 NodeList.Add(rowData);
             }
         }
 
-        void SumNodeValues(TreeNode n, string o)
+        void SumNodeValues(TreeNode n, string prefix)
         {
             int i; for (i = 0; i < n.Nodes.Count; i++)
             {
@@ -175,7 +174,7 @@ namespace EvvaNor
 
                 if (!n.Nodes[i].Name.Contains(StringTable.StringTable.f1E52Jtgp3(3846)))
                 {
-                    SumNodeValues(n.Nodes[i], o);
+                    SumNodeValues(n.Nodes[i], prefix);
                     continue;
                 }
 
@@ -189,7 +188,7 @@ namespace EvvaNor
                 ScaleFactor += values[2];
 
                 DataRow r1 = TemplateTable.NewRow();
-                r1[StringTable.StringTable.f1E52Jtgp3(3870)] = currentPath.Replace(o + StringTable.StringTable.f1E52Jtgp3(3878), "");
+                r1[StringTable.StringTable.f1E52Jtgp3(3870)] = currentPath.Replace(prefix + StringTable.StringTable.f1E52Jtgp3(3878), "");
                 r1[StringTable.StringTable.f1E52Jtgp3(3884)] = Math.Round(values[0], 3);
                 r1[StringTable.StringTable.f1E52Jtgp3(3894)] = Math.Round(values[1], 3);
                 r1[StringTable.StringTable.f1E52Jtgp3(3902)] = Math.Round(values[2], 3);
