@@ -574,10 +574,10 @@ namespace DataTables
                 //选择需要打开的sheet
                 ISheet sheet = myWorkbook.GetSheetAt(i);
                 // The header is row 2, matching the export layout: title, info, then header.
-                IRow row_1 = sheet.GetRow(2);
-                if (row_1 == null) continue;
+                IRow headerRow = sheet.GetRow(2);
+                if (headerRow == null) continue;
 
-                int max = row_1.LastCellNum;  //最大列数
+                int max = headerRow.LastCellNum;  //最大列数
                 int maxRow = sheet.LastRowNum; //获得内容总行数
                 // The sheet must have at least 11 header columns and a last row index of at least
                 // 4, which means two data rows. The sheet named "日月指数" is always skipped.
@@ -594,9 +594,9 @@ namespace DataTables
                 {
                     // Sheets without a header cell containing "uid:" are skipped, because the uid
                     // and the related keys come from that cell.
-                    if (row_1.GetCell(j).StringCellValue.Contains("uid:"))
+                    if (headerRow.GetCell(j).StringCellValue.Contains("uid:"))
                     {
-                        strMessage = row_1.GetCell(j).StringCellValue;
+                        strMessage = headerRow.GetCell(j).StringCellValue;
                         break;
                     }
                 }
@@ -616,7 +616,7 @@ namespace DataTables
                 {
                     for (int i1 = 0; i1 < max; i1++)
                     {
-                        if (row_1.GetCell(i1).StringCellValue.Contains(head[j]))
+                        if (headerRow.GetCell(i1).StringCellValue.Contains(head[j]))
                         {
                             columnIndex[j] = i1; //第j个表头对应的列数
                             break;
@@ -899,10 +899,10 @@ namespace DataTables
             {
                 //选择需要打开的sheet
                 ISheet sheet = myWorkbook.GetSheetAt(i);
-                IRow row_1 = sheet.GetRow(5);
-                if (row_1 == null) continue;
+                IRow headerRow = sheet.GetRow(5);
+                if (headerRow == null) continue;
 
-                int max = row_1.LastCellNum;  //最大列数
+                int max = headerRow.LastCellNum;  //最大列数
                 int maxRow = sheet.LastRowNum; //获得内容总行数
                 // A sheet is accepted only if header row 5 has at least 27 cells and the last row
                 // index is at least 10.
@@ -923,9 +923,9 @@ namespace DataTables
                 {
                     for (int i1 = 0; i1 < max; i1++)
                     {
-                        if ("" + row_1.GetCell(i1) != "")
+                        if ("" + headerRow.GetCell(i1) != "")
                         {
-                            if (row_1.GetCell(i1).StringCellValue.Contains(head[j]))
+                            if (headerRow.GetCell(i1).StringCellValue.Contains(head[j]))
                             {
                                 columnIndex[j] = i1; //第j个表头对应的列数
                                 break;
