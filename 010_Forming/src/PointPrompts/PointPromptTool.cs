@@ -13,19 +13,19 @@ namespace PointPrompts
         string prompt = "";
         PointResult result;
         DrawJig jig;
-        public PointPromptTool(PointResult a, string b, Pointf? start = null)
+        public PointPromptTool(PointResult result, string prompt, Pointf? start = null)
         {
-            prompt = b;
-            result = a;
+            this.prompt = prompt;
+            this.result = result;
             // With a start point, a rubber line is drawn from it to the cursor.
             if (start != null)
                 jig = new RubberLineJig(start.Value);
         }
 
-        public PointPromptTool(PointResult a, string b, DrawJig jig)
+        public PointPromptTool(PointResult result, string prompt, DrawJig jig)
         {
-            prompt = b;
-            result = a;
+            this.prompt = prompt;
+            this.result = result;
             if (jig != null)
                 this.jig = jig;
         }
