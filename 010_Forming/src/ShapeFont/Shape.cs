@@ -12,7 +12,7 @@ namespace ShapeFont
     {
         private delegate int ShapeCommand(ShapePlotter plotter, byte[] geometry, int offset);
 
-        private const float pi = ((float) 0.78539819f);
+        private const float octantAngle = 0.78539819f;
         private const float maxBulge = 127f;
 
         /// <summary>
@@ -343,12 +343,12 @@ namespace ShapeFont
                 sbyte ccmod = (sbyte)geometry[offset + 2];
                 // The sign bit selects clockwise travel, and the low three bits give the octant
                 // count. For example, 0xC3 gives start octant 4 and a count of −3. A zero count
-                // becomes 8, a full turn of 8 × pi = 6.283…
+                // becomes 8, a full turn of 8 × octantAngle = 6.283…
                 int cmod = ccmod < 0 ? -(ccmod & 7) : (ccmod & 7);
                 if (cmod == 0)
                     cmod = 8;
 
-                plotter.DrawArc(radius, oct * pi, cmod * pi);
+                plotter.DrawArc(radius, oct * octantAngle, cmod * octantAngle);
             }
             return 3;
         }
@@ -368,17 +368,17 @@ namespace ShapeFont
 
                 if (ccmod >= 0)
                 {
-                    start = pi * oct + r1;
+                    start = octantAngle * oct + r1;
                     // The counterclockwise sweep is wrapped into non-negative values by adding a
                     // full turn. The clockwise branch below wraps it into non-positive values.
-                    sweep = r2 == 0 ? pi * cmod - r1 : (cmod - 1) * pi - r1 + r2;
+                    sweep = r2 == 0 ? octantAngle * cmod - r1 : (cmod - 1) * octantAngle - r1 + r2;
                     if (sweep < 0)
                         sweep += 6.283185f;
                 }
                 else
                 {
-                    start = pi * oct - r1;
-                    sweep = r2 == 0 ? pi * cmod + r1 : (cmod + 1) * pi + r1 - r2;
+                    start = octantAngle * oct - r1;
+                    sweep = r2 == 0 ? octantAngle * cmod + r1 : (cmod + 1) * octantAngle + r1 - r2;
                     if (sweep > 0)
                         sweep -= 6.283185f;
                 }
