@@ -75,43 +75,39 @@ namespace EvvaNor
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		private string NormalizePath(string basePath, string folderName) {
-			string result; bool exists;
+			bool exists;
 			// The suffix is appended before the first check, so even a free name gets it once.
 			// Each clash appends it again.
 			do {
 				folderName = ConcatStrings(folderName, StringTable.StringTable.GetString(3470));
 				exists = DirectoryExists(ConcatStrings(basePath, folderName));
 			} while (exists);
-			result = folderName;
-			return result;
+			return folderName;
 		}
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		private string ResolveFilePath(string basePath, string fileName, string extension) {
-			string result; bool exists;
+			bool exists;
 			// Same rule as NormalizePath: at least one suffix, one more per existing file.
 			do {
 				fileName = ConcatStrings(fileName, StringTable.StringTable.GetString(3480));
 				exists = FileExists(ConcatThreeStrings(basePath, fileName, extension));
 			} while (exists);
-			result = fileName;
-			return result;
+			return fileName;
 		}
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		private bool AddDirectoryNodes(TreeNode parentNode, string directoryPath) {
 			DirectoryInfo directory; int level, directoryIndex; DirectoryInfo subDirectory; TreeNode directoryNode; FileInfo file; TreeNode fileNode;
-			bool result; DirectoryInfo[] subDirectories; int index; FileInfo[] files;
+			DirectoryInfo[] subDirectories; int index; FileInfo[] files;
 			if (!DirectoryExists(directoryPath)) {
-				result = false;
-				return result;
+				return false;
 			}
 			directory = new DirectoryInfo(directoryPath);
 			// No subfolders and no matching files means nothing is added and the method returns
 			// false.
 			if ((GetSubDirectories(directory)).Length + (GetDirectoryFiles(directory, StringTable.StringTable.GetString(3490))).Length == 0) {
-				result = false;
-				return result;
+				return false;
 			}
 			level = GetNodeLevel(parentNode);
 			directoryIndex = -1;
@@ -153,8 +149,7 @@ namespace EvvaNor
 				}
 				index++;
 			}
-			result = true;
-			return result;
+			return true;
 		}
 	}
 }

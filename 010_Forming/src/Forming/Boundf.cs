@@ -252,8 +252,7 @@ namespace Forming
         public int Intersect(Arcf arc)
         {
             // The result codes are whatever Arcf.Intersect returns.
-            var flag = arc.Intersect(this);
-            return flag;
+            return arc.Intersect(this);
         }
         /// <summary>矩形和由中心点和半径长描述的圆的相交判定</summary>
         /// <param name="pt"></param>
