@@ -142,8 +142,8 @@ namespace EvvaNor
         {
             double hdj = hd;
             // Folds angles above π to 2π minus the angle, e.g. 4.712 gives 1.571.
-            if (hd > 3.141592653589793)
-                hdj = Math.Abs(hdj - 6.283185307179586);
+            if (hd > Math.PI)
+                hdj = Math.Abs(hdj - 2 * Math.PI);
             return hdj;
         }
 
@@ -1094,30 +1094,30 @@ namespace EvvaNor
             // Exact equality with π/2 and 3π/2 only catches angles computed to exactly these
             // doubles. Any other near-vertical angle goes through the trigonometric branches
             // below.
-            if (r == 1.5707963267948966)
+            if (r == Math.PI / 2)
             {
                 array[0] = point1[0] - up_l;
                 array[1] = point1[1] - left_l;
             }
-            else if (r == 4.71238898038469)
+            else if (r == 3 * Math.PI / 2)
             {
                 array[0] = point1[0] + up_l;
                 array[1] = point1[1] + left_l;
             }
             else
             {
-                if (r >= 3.141592653589793)
+                if (r >= Math.PI)
                 {
-                    r -= 3.141592653589793;
+                    r -= Math.PI;
                 }
-                if (r < 1.5707963267948966)
+                if (r < Math.PI / 2)
                 {
                     array[0] = point1[0] - up_l * Math.Sin(r) - left_l * Math.Cos(r);
                     array[1] = point1[1] + up_l * Math.Cos(r) - left_l * Math.Sin(r);
                 }
                 else
                 {
-                    r = 3.141592653589793 - r;
+                    r = Math.PI - r;
                     array[0] = point1[0] + up_l * Math.Sin(r) - left_l * Math.Cos(r);
                     array[1] = point1[1] + up_l * Math.Cos(r) + left_l * Math.Sin(r);
                 }
