@@ -49,11 +49,8 @@ namespace DataTables
         /// <returns>排列后顺序</returns>
         protected List<model> _排序(List<model> list)
         {
-            List<model> _02_list = list;
             // Returns a new list, and the caller's list is not reordered.
-            var t = _02_list.OrderByDescending(d2 => d2.Name);
-            list = t.ToList();
-            return list;
+            return list.OrderByDescending(d2 => d2.Name).ToList();
         }
         /// <summary>
         /// 计2 算两个短材料

@@ -77,8 +77,7 @@ namespace Forming {
 				int g = (int)((c >> 16) & 0xff);
 				int b = (int)((c >> 8) & 0xff);
 				int a = (int)(c & 0xff);
-				Color cr = Color.FromArgb(r, g, b, a);
-				return cr;
+				return Color.FromArgb(r, g, b, a);
 			}
 			set { c = (uint)value.ToArgb(); }
 		}
