@@ -5,7 +5,7 @@ Public Class ExtensionApp
     Implements IExtensionApplication
 
     Public Sub Initialize() Implements IExtensionApplication.Initialize
-        Class1.SetWindowIcon()
+        PluginEvents.SetWindowIcon()
     End Sub
 
     ''' <summary>

@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Colors
 
-Public Class Class1
+Public Class PluginEvents
 
     Public Shared IS3263 As Boolean
     Public Shared theOverrule As DrawRuleLine
@@ -46,11 +46,11 @@ Public Class Class1
             ' Regen makes entities already on screen redraw through the new draw overrules.
             Application.DocumentManager.MdiActiveDocument.Editor.Regen()
         End If
-        AddHandler Application.DocumentManager.DocumentLockModeChanged, AddressOf Class1.DocumentLockModeChanged
-        AddHandler Application.BeginDoubleClick, AddressOf Class1.ApplicationBeginDoubleClick
+        AddHandler Application.DocumentManager.DocumentLockModeChanged, AddressOf PluginEvents.DocumentLockModeChanged
+        AddHandler Application.BeginDoubleClick, AddressOf PluginEvents.ApplicationBeginDoubleClick
         ' SelectionAdded belongs to one editor, so this covers only the document active now;
         ' DocumentActivated attaches it for the others.
-        AddHandler Application.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf Class1.ed_SelectionAdded
+        AddHandler Application.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf PluginEvents.ed_SelectionAdded
         AddHandler Application.DocumentManager.DocumentActivated, AddressOf DocumentActivated
         Register_XData()
     End Sub
@@ -62,10 +62,10 @@ Public Class Class1
         End If
 #Disable Warning
         If Not IsAddEvent(Application.DocumentManager, "DocumentLockModeChanged") Then
-            AddHandler Application.DocumentManager.DocumentLockModeChanged, AddressOf Class1.DocumentLockModeChanged
+            AddHandler Application.DocumentManager.DocumentLockModeChanged, AddressOf PluginEvents.DocumentLockModeChanged
         End If
         If Not IsAddEvent(Application.DocumentManager.MdiActiveDocument.Editor, "SelectionAdded") Then
-            AddHandler Application.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf Class1.ed_SelectionAdded
+            AddHandler Application.DocumentManager.MdiActiveDocument.Editor.SelectionAdded, AddressOf PluginEvents.ed_SelectionAdded
         End If
 #Enable Warning
         Register_XData()
@@ -78,7 +78,7 @@ Public Class Class1
     Private Shared Function IsAddEvent(obj As Object, n As String) As Boolean
         Dim f = obj.[GetType]().GetField(n, System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
         Dim d = TryCast(f?.GetValue(obj), [Delegate])
-        Return d IsNot Nothing AndAlso d.GetInvocationList().Any(Function(h) h.Method.DeclaringType Is GetType(Class1))
+        Return d IsNot Nothing AndAlso d.GetInvocationList().Any(Function(h) h.Method.DeclaringType Is GetType(PluginEvents))
     End Function
     Private Shared Function IsAddEvent(obj As System.Type, n As String) As Boolean
         For Each me1 As System.Reflection.EventInfo In obj.GetEvents()

@@ -1,7 +1,7 @@
 Imports AutoCAD
 Imports Autodesk.AutoCAD.EditorInput
 
-''' <summary>The commands of CadTool, Class1 and 011, each run by name on a drawing made for it.</summary>
+''' <summary>The commands of CadTool, PluginEvents and 011, each run by name on a drawing made for it.</summary>
 Public Class CommandTests
     Private Shared Function Text(s As String, x As Double, y As Double) As DBText
         Return New DBText With {.TextString = s, .Position = P(x, y), .Height = 250, .TextStyleName = "Standard"}
