@@ -560,7 +560,7 @@ Partial Public Class CadTooL
                             Case 1
                                 If TypeOf E Is BlockReference Then
                                     Dim E2 = CType(E, BlockReference)
-                                    Dim wF1 As New Form1(E2, AcTrans)
+                                    Dim wF1 As New 墙体属性(E2, AcTrans)
                                     If wF1.ShowDialog = DialogResult.OK Then
                                         AcTrans.Commit()
                                     End If
@@ -580,7 +580,7 @@ Partial Public Class CadTooL
                                     End If
                                 ElseIf TypeOf E Is BlockReference Then
                                     Dim E2 = CType(E, BlockReference)
-                                    Dim WF9 As New Form1(E2, AcTrans, X)
+                                    Dim WF9 As New 墙体属性(E2, AcTrans, X)
                                     If WF9.ShowDialog = DialogResult.OK Then
                                         AcTrans.Commit()
                                     End If

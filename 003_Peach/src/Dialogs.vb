@@ -57,7 +57,7 @@ Public Class DataDialog
 End Class
 
 ''' <summary>The attributes of a wall block ("L" code 2, or "ZX" code 1 or 2), one field a tag.</summary>
-Public Class Form1
+Public Class 墙体属性
     Inherits DataDialog
     Private ReadOnly Atts As New List(Of AttributeReference)
     Public Sub New(ByVal br As BlockReference, ByVal tr As Transaction, Optional ByVal rb As ResultBuffer = Nothing)

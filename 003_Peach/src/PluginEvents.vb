@@ -186,7 +186,7 @@ Public Class PluginEvents
                 End If
 
 
-            ' Block references tagged "L" with code 2 go to Form1. It is given the transaction, so
+            ' Block references tagged "L" with code 2 go to 墙体属性. It is given the transaction, so
             ' its edits land only if OK leads to Commit.
             Case "prop"
                 If Not 属性块 = ObjectId.Null Then
@@ -200,7 +200,7 @@ Public Class PluginEvents
                                 If Not tes Is Nothing Then
                                     If tes(1).Value = 2 Then
                                         e.Veto()
-                                        Dim wall As New Form1(blk, tr, tes)
+                                        Dim wall As New 墙体属性(blk, tr, tes)
 
                                         ' ShowModalDialog parents the form to the AutoCAD window.
                                         If Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(wall) = Windows.Forms.DialogResult.OK Then
