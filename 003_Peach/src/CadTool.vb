@@ -587,11 +587,11 @@ Partial Public Class CadTooL
                                 End If
                             Case 11
                                 If TypeOf E Is Line Then
-                                    If New Dialog2(CType(E, Line), X).ShowDialog = DialogResult.OK Then
+                                    If New BarLineDialog(CType(E, Line), X).ShowDialog = DialogResult.OK Then
                                         AcTrans.Commit()
                                     End If
                                 ElseIf TypeOf E Is Polyline Then
-                                    Dim WF666 As New Dialog3(CType(E, Polyline), X)
+                                    Dim WF666 As New SlabDialog(CType(E, Polyline), X)
                                     If WF666.ShowDialog = DialogResult.OK Then
 
                                         AcTrans.Commit()
@@ -601,7 +601,7 @@ Partial Public Class CadTooL
                                 If TypeOf E Is Line Then
                                     Dim e3 = CType(E, Line)
                                     Dim wf As New GuJinDau(X)
-                                    Dim D1 As New Dialog1(wf)
+                                    Dim D1 As New StirrupDialog(wf)
                                     If D1.ShowDialog = DialogResult.OK Then
                                         ' The new XData replaces the line's XData only when
                                         ' wf.isNull is False.

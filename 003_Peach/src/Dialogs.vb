@@ -83,7 +83,7 @@ Public Class 墙体属性
 End Class
 
 ''' <summary>A stirrup ("ds" code 12): spec and number of legs.</summary>
-Public Class Dialog1
+Public Class StirrupDialog
     Inherits DataDialog
     Private ReadOnly Data As GuJinDau
     Public Sub New(ByVal g As GuJinDau)
@@ -121,7 +121,7 @@ Public Class TextDialog
 End Class
 
 ''' <summary>A line tagged "ds" code 11: its text.</summary>
-Public Class Dialog2
+Public Class BarLineDialog
     Inherits TextDialog
     Public Sub New(ByVal l As Line, ByVal rb As ResultBuffer)
         MyBase.New("钢筋线", "文字", l, "ds", 11)
@@ -129,7 +129,7 @@ Public Class Dialog2
 End Class
 
 ''' <summary>A polyline tagged "c" code 11: its name.</summary>
-Public Class Dialog3
+Public Class SlabDialog
     Inherits TextDialog
     Public Sub New(ByVal pl As Polyline, ByVal rb As ResultBuffer)
         MyBase.New("板", "名称", pl, "c", 11)

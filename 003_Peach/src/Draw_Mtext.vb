@@ -78,7 +78,7 @@ Public Class GjingP
     End Sub
 End Class
 
-''' <summary>Stirrup data of a line tagged "ds" code 12: spec and leg count, edited in Dialog1.</summary>
+''' <summary>Stirrup data of a line tagged "ds" code 12: spec and leg count, edited in StirrupDialog.</summary>
 Public Class GuJinDau
     Public Spec As String = ""
     Public Legs As Integer = 2

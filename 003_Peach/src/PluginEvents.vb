@@ -146,7 +146,7 @@ Public Class PluginEvents
                                     Case 11
                                         e.Veto()
                                         Command("propertiesclose")
-                                        Dim f As New Dialog2(oline, x)
+                                        Dim f As New BarLineDialog(oline, x)
 
                                         If f.ShowDialog = DialogResult.OK Then
                                             tr.Commit()
@@ -156,7 +156,7 @@ Public Class PluginEvents
                                         e.Veto()
                                         Command("propertiesclose")
                                         Dim ada As New GuJinDau(x)
-                                        Dim df As New Dialog1(ada)
+                                        Dim df As New StirrupDialog(ada)
 
 
 
@@ -235,7 +235,7 @@ Public Class PluginEvents
                                 If x(1).Value = 11 Then
                                     e.Veto()
                                     Command("propertiesclose")
-                                    Dim f As New Dialog3(oblock, x)
+                                    Dim f As New SlabDialog(oblock, x)
                                     If f.ShowDialog = DialogResult.OK Then
                                         tr.Commit()
                                     End If
