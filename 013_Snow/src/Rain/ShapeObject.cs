@@ -257,7 +257,7 @@ internal class UnifontFormat : ShapesFormat
        ushort vb = binaryReader_0.ReadUInt16();
        ushort title_length = binaryReader_0.ReadUInt16();
        long start = binaryReader_0.BaseStream.Position;
-       string vstr = method_0();
+       string vstr = ReadNullTerminatedString();
        long start1 = binaryReader_0.BaseStream.Position;
        shxFile.SetDescription(vstr);
        // The title block's length covers the description string, so the rest is its length minus
@@ -275,7 +275,7 @@ internal class UnifontFormat : ShapesFormat
            glpyht_code = binaryReader_0.ReadUInt16();
            ushort u = binaryReader_0.ReadUInt16();
            long start2 = binaryReader_0.BaseStream.Position;
-           string v = method_0();
+           string v = ReadNullTerminatedString();
            long start22 = binaryReader_0.BaseStream.Position - start2;
            // Each record's length u includes its name string. The remainder after the name is the
            // shape bytes.

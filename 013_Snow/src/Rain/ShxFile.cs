@@ -22,7 +22,7 @@ namespace Rain
         }
 
         /// <summary>Reads a 0-terminated string.</summary>
-        protected string method_0()
+        protected string ReadNullTerminatedString()
         {
             var bs = new List<byte>();
             for (byte b; (b = binaryReader_0.ReadByte()) != 0;)
