@@ -252,18 +252,18 @@ internal class UnifontFormat : ShapesFormat
 
    internal override void Read()
    {
-       ushort glpyhs_count = binaryReader_0.ReadUInt16();
+       ushort glpyhs_count = binaryReader.ReadUInt16();
        ushort glpyht_code = 0;
-       ushort vb = binaryReader_0.ReadUInt16();
-       ushort title_length = binaryReader_0.ReadUInt16();
-       long start = binaryReader_0.BaseStream.Position;
+       ushort vb = binaryReader.ReadUInt16();
+       ushort title_length = binaryReader.ReadUInt16();
+       long start = binaryReader.BaseStream.Position;
        string vstr = ReadNullTerminatedString();
-       long start1 = binaryReader_0.BaseStream.Position;
+       long start1 = binaryReader.BaseStream.Position;
        shxFile.SetDescription(vstr);
        // The title block's length covers the description string, so the rest is its length minus
        // the bytes the string used. Fewer than five remaining bytes make the index reads below
        // throw.
-       byte[] bs = binaryReader_0.ReadBytes(title_length - (int)(start1 - start));
+       byte[] bs = binaryReader.ReadBytes(title_length - (int)(start1 - start));
        shxFile.SetAbove(bs[0]);
        shxFile.SetBelow(bs[1]);
        shxFile.SetMode(bs[2]);
@@ -272,14 +272,14 @@ internal class UnifontFormat : ShapesFormat
        // The header counts as the first entry, so glyph records run from 1.
        for (int i = 1; i < glpyhs_count; i++)
        {
-           glpyht_code = binaryReader_0.ReadUInt16();
-           ushort u = binaryReader_0.ReadUInt16();
-           long start2 = binaryReader_0.BaseStream.Position;
+           glpyht_code = binaryReader.ReadUInt16();
+           ushort u = binaryReader.ReadUInt16();
+           long start2 = binaryReader.BaseStream.Position;
            string v = ReadNullTerminatedString();
-           long start22 = binaryReader_0.BaseStream.Position - start2;
+           long start22 = binaryReader.BaseStream.Position - start2;
            // Each record's length u includes its name string. The remainder after the name is the
            // shape bytes.
-           bs = binaryReader_0.ReadBytes(u - (int)start22);
+           bs = binaryReader.ReadBytes(u - (int)start22);
            shxFile.AddShape(new ShxShape(shxFile, glpyht_code, Convert.ToChar(glpyht_code), v, bs));
        }
    }

@@ -10,13 +10,13 @@ namespace Rain
     /// </summary>
     internal abstract class ShapesFormat
     {
-        protected BinaryReader binaryReader_0;
+        protected BinaryReader binaryReader;
         protected Encoding encoding;
         protected ShxFile shxFile;
 
         internal ShapesFormat(BinaryReader r, Encoding encoding, ShxFile shxfile)
         {
-            binaryReader_0 = r;
+            binaryReader = r;
             this.encoding = encoding;
             shxFile = shxfile;
         }
@@ -25,7 +25,7 @@ namespace Rain
         protected string ReadNullTerminatedString()
         {
             var bs = new List<byte>();
-            for (byte b; (b = binaryReader_0.ReadByte()) != 0;)
+            for (byte b; (b = binaryReader.ReadByte()) != 0;)
                 bs.Add(b);
             return encoding.GetString(bs.ToArray());
         }
@@ -61,17 +61,17 @@ namespace Rain
 
         internal override void Read()
         {
-            binaryReader_0.ReadUInt16();
-            binaryReader_0.ReadUInt16();
-            int count = binaryReader_0.ReadUInt16();
+            binaryReader.ReadUInt16();
+            binaryReader.ReadUInt16();
+            int count = binaryReader.ReadUInt16();
             var index = new ushort[count, 2];
             for (int i = 0; i < count; i++)
             {
-                index[i, 0] = binaryReader_0.ReadUInt16();
-                index[i, 1] = binaryReader_0.ReadUInt16();
+                index[i, 0] = binaryReader.ReadUInt16();
+                index[i, 1] = binaryReader.ReadUInt16();
             }
             for (int i = 0; i < count; i++)
-                AddRecord(index[i, 0], (char)index[i, 0], binaryReader_0.ReadBytes(index[i, 1]));
+                AddRecord(index[i, 0], (char)index[i, 0], binaryReader.ReadBytes(index[i, 1]));
         }
     }
 
@@ -83,20 +83,20 @@ namespace Rain
 
         internal override void Read()
         {
-            binaryReader_0.ReadUInt16();
-            int count = binaryReader_0.ReadUInt16();
-            int ranges = binaryReader_0.ReadUInt16();
-            binaryReader_0.ReadBytes(ranges * 4);
+            binaryReader.ReadUInt16();
+            int count = binaryReader.ReadUInt16();
+            int ranges = binaryReader.ReadUInt16();
+            binaryReader.ReadBytes(ranges * 4);
             var index = new List<uint[]>();
             for (int i = 0; i < count; i++)
-                index.Add(new uint[] { binaryReader_0.ReadUInt16(), binaryReader_0.ReadUInt16(), binaryReader_0.ReadUInt32() });
+                index.Add(new uint[] { binaryReader.ReadUInt16(), binaryReader.ReadUInt16(), binaryReader.ReadUInt32() });
             foreach (var e in index)
             {
                 if (e[1] == 0) continue;
-                binaryReader_0.BaseStream.Position = e[2];
+                binaryReader.BaseStream.Position = e[2];
                 ushort code = (ushort)e[0];
                 char ch = code < 256 ? (char)code : encoding.GetChars(new[] { (byte)(code >> 8), (byte)code })[0];
-                AddRecord(code, ch, binaryReader_0.ReadBytes((int)e[1]));
+                AddRecord(code, ch, binaryReader.ReadBytes((int)e[1]));
             }
         }
     }
