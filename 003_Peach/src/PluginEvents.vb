@@ -120,7 +120,7 @@ Public Class PluginEvents
                             ' If the selected object is not a Line, the assignment throws. The
                             ' Catch below swallows it and the selection id is still cleared.
                             Dim oline As Line = tr.GetObject(属性块, OpenMode.ForRead)
-                            Dim x = CType(oline, Line).GetXDataForApplication("ds")
+                            Dim x = oline.GetXDataForApplication("ds")
                             If Not x Is Nothing Then
                                 ' Item 0 of an XData buffer is the application name, so item 1
                                 ' holds the type code. Codes 2, 11 and 12 select the dialog.
