@@ -75,18 +75,18 @@ namespace Snow
         {
             SnowFile file = new SnowFile();
             this.WriteFiele(file);
-            Entity obj2 = (Entity) Activator.CreateInstance(base.GetType());
+            Entity copy = (Entity) Activator.CreateInstance(base.GetType());
             // Rewind so the read starts at the first byte written.
             file.Position = 0L;
-            obj2.ReadFiele(file);
-            obj2.isSelected = false;
+            copy.ReadFiele(file);
+            copy.isSelected = false;
             file.Close();
             IDisposable disposable = file as IDisposable;
             if (disposable != null)
             {
                 disposable.Dispose();
             }
-            return obj2;
+            return copy;
         }
 
         public virtual void Draw(Geometry g)

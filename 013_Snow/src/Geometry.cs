@@ -1078,8 +1078,8 @@ namespace Snow
                 temp_point += temp_vec15;
             }
 
-            var num1 = normal.Y < 0 ? -1 : 1;
-            var angle = Math.Acos(normal.X) * num1;
+            var sign = normal.Y < 0 ? -1 : 1;
+            var angle = Math.Acos(normal.X) * sign;
 
             if (dm.TextColor.R != 0 || dm.TextColor.G != 0 || dm.TextColor.B != 0)
                 e.SetColor(dm.TextColor);

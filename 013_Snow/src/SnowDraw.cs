@@ -1455,16 +1455,16 @@ namespace Snow
         /// 从选择集中移除一个图元
         /// </summary>
         [Obsolete]
-        public void ClearSeleEntityS(Entity A_1)
+        public void ClearSeleEntityS(Entity entity)
         {
             SeleGrip = null;
-            A_1.isSelected = false;
-            SeleEntityS.Remove(A_1);
+            entity.isSelected = false;
+            SeleEntityS.Remove(entity);
             for (int i = 0; i < Grips.Count; i++)
-                if (A_1.Equals(Grips[i].entity))
+                if (entity.Equals(Grips[i].entity))
                 { int c = i; Grips.RemoveAt(c); i--; }
             for (int i = 0; i < GripPanels.Count; i++)
-                if (A_1.Equals(GripPanels[i].mEntity))
+                if (entity.Equals(GripPanels[i].mEntity))
                 { int c = i; GripPanels.RemoveAt(c); i--; }
         }
 
