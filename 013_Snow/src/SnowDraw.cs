@@ -1462,10 +1462,10 @@ namespace Snow
             SeleEntityS.Remove(entity);
             for (int i = 0; i < Grips.Count; i++)
                 if (entity.Equals(Grips[i].entity))
-                { int c = i; Grips.RemoveAt(c); i--; }
+                { Grips.RemoveAt(i); i--; }
             for (int i = 0; i < GripPanels.Count; i++)
                 if (entity.Equals(GripPanels[i].mEntity))
-                { int c = i; GripPanels.RemoveAt(c); i--; }
+                { GripPanels.RemoveAt(i); i--; }
         }
 
         /// <summary>
