@@ -45,7 +45,7 @@ namespace Snow.DWG
         /// </summary>
         private static string CName(string n)
         {
-            string baseName = GetText_1(n);
+            string baseName = BeforeLastDot(n);
             string name = baseName + "(转换).dwg";
             if (!File.Exists(name))
             {
@@ -68,7 +68,7 @@ namespace Snow.DWG
         /// Cuts at the last dot anywhere in the path, for example "plan.v2.dwg" gives "plan.v2";
         /// with no dot the text comes back whole.
         /// </summary>
-        private static string GetText_1(string t)
+        private static string BeforeLastDot(string t)
         {
             int index = t.Length - 1;
             for (; index >= 0; index--)
@@ -89,7 +89,7 @@ namespace Snow.DWG
         /// Returns the text after the last dot, for example "Font.SHX" gives "SHX", or "" when
         /// there is no dot.
         /// </summary>
-        private static string GetText_2(string t)
+        private static string AfterLastDot(string t)
         {
             int index = t.Length - 1;
             for (; index >= 0; index--)
@@ -118,7 +118,7 @@ namespace Snow.DWG
                 fontName = style.FontFilename;
                 if (fontName != "")
                 {
-                    fontExtension = GetText_2(fontName).ToLower();
+                    fontExtension = AfterLastDot(fontName).ToLower();
                     // Only SHX or extensionless fonts are checked; other kinds, such as ".ttf",
                     // are left as they are.
                     if (fontExtension == "" || fontExtension == "shx")
@@ -142,7 +142,7 @@ namespace Snow.DWG
                 bigFontName = style.BigFontFilename;
                 if (bigFontName != "")
                 {
-                    bigFontExtension = GetText_2(bigFontName).ToLower();
+                    bigFontExtension = AfterLastDot(bigFontName).ToLower();
                     if (bigFontExtension == "" || bigFontExtension == "shx")
                     {
                         if (bigFontExtension == "")
