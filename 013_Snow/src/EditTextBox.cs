@@ -316,7 +316,7 @@ namespace Snow
                 ws = new double[mText.Length];
                 for (i = 0; i < mText.Length; i++)
                 {
-                    shx[i] = TextStyle.Style_1.GetShape(mText[i]);
+                    shx[i] = TextStyle.Default.GetShape(mText[i]);
                     ws[i] = shx[i].GetWidth(Height, Xscale);
 
                     if (Multi && shx[i].CharIndex == '\n')

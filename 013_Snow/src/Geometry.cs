@@ -207,7 +207,7 @@ namespace Snow
 
             // All glyph widths are gathered first because right or centre alignment needs the
             // total width Wz before the first glyph is placed.
-            var lib = TextStyle.Style_1;
+            var lib = TextStyle.Default;
             var shs = new ShxShape[txt.Length];
             var wds = new double[txt.Length];
             double Wz = 0;
@@ -260,7 +260,7 @@ namespace Snow
         {
             if (txt == null || txt.Length == 0) return;
 
-            var lib = TextStyle.Style_1;
+            var lib = TextStyle.Default;
             var shs = new ShxShape[txt.Length];
             var wds = new double[txt.Length];
             Double mxWz = 0;
@@ -385,7 +385,7 @@ namespace Snow
                 int k = 0;
                 for (; k < txt.Length; k++)
                 {
-                    sh = TextStyle.Style_1.GetShape(txt[k]);
+                    sh = TextStyle.Default.GetShape(txt[k]);
                     wd = sh.GetWidth(H, Fz);
                     W += wd;
                     sh.GDIDraw(g, p, mat, new Grand.Point2d(Xstart, Ystart), H, Fz);
@@ -1415,7 +1415,7 @@ namespace Snow
             double w = 0;
             foreach (char c in txt)
             {
-                var sh = TextStyle.Style_1.GetShape(c);
+                var sh = TextStyle.Default.GetShape(c);
                 w += sh.GetWidth(H, Xz);
             }
 

@@ -378,7 +378,7 @@ namespace Snow
             double textsW = 0;
             for (int i = 0; i < txt.Length; i++)
             {
-                shps[i] = TextStyle.Style_1.GetShape(txt[i]);
+                shps[i] = TextStyle.Default.GetShape(txt[i]);
                 widths[i] = shps[i].GetWidth(H, Xz);
                 textsW += widths[i];
             }
@@ -492,7 +492,7 @@ namespace Snow
             double[] widths = new double[txt.Length];
             for (int i = 0; i < txt.Length; i++)
             {
-                shps[i] = TextStyle.Style_1.GetShape(txt[i]);
+                shps[i] = TextStyle.Default.GetShape(txt[i]);
                 widths[i] = shps[i].GetWidth(H, Xz);
                 if (shps[i].CharIndex == '\n')
                 {

@@ -125,7 +125,7 @@ namespace Snow
             double ws = 0;
             for (int i = 0; i < txt.Length; i++)
             {
-                shapes[i] = TextStyle.Style_1.GetShape(txt[i]);
+                shapes[i] = TextStyle.Default.GetShape(txt[i]);
                 len[i] = shapes[i].GetWidth(H, Xz);
                 ws = ws + len[i];
             }
@@ -185,7 +185,7 @@ namespace Snow
             for (int i = 0; i < txt.Length; i++)
             {
                 //获取单个字体
-                shapes[i] = TextStyle.Style_1.GetShape(txt[i]);
+                shapes[i] = TextStyle.Default.GetShape(txt[i]);
                 len[i] = shapes[i].GetWidth(H, Xz);
 
                 // A line break ends the current line: the next line starts at x 0 and one pitch

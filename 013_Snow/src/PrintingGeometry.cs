@@ -306,7 +306,7 @@ namespace Snow
                 {
                     // Widths are measured once here so the alignment total and the drawing advance
                     // use the same values.
-                    shxs[i] = TextStyle.Style_1.GetShape(txt[i]);
+                    shxs[i] = TextStyle.Default.GetShape(txt[i]);
                     ws[i] = shxs[i].GetWidth(H, Xz);
 
                     x += ws[i];
@@ -373,7 +373,7 @@ namespace Snow
                 ShxShape shx;
                 for (i = 0; i < txt.Length; i++)
                 {
-                    shx = TextStyle.Style_1.GetShape(txt[i]);
+                    shx = TextStyle.Default.GetShape(txt[i]);
                     shxs[i] = shx;
                     ws[i] = shx.GetWidth(H, Xz);
                     if (shx.CharIndex == '\n')

@@ -13,11 +13,11 @@ namespace Rain
     /// </summary>
     internal class TextStyle
     {
-        static readonly Lazy<TextStyle> style1 = new Lazy<TextStyle>(() => new TextStyle("Tssdeng.shx", "gbcbig.shx"));
+        static readonly Lazy<TextStyle> defaultStyle = new Lazy<TextStyle>(() => new TextStyle("Tssdeng.shx", "gbcbig.shx"));
 
-        internal static TextStyle Style_1
+        internal static TextStyle Default
         {
-            get { return style1.Value; }
+            get { return defaultStyle.Value; }
         }
 
         readonly ShxFile font, bigFont;

@@ -93,7 +93,7 @@ namespace Tests.Snow
         [Fact]
         public void ShippedFontDrawsLabelsAndBlanksTheRest()
         {
-            var style = Rain.TextStyle.Style_1;
+            var style = Rain.TextStyle.Default;
             double w = Geometry.GetStringWidth("2Φ25@200", 100, 1);
             Assert.True(w > 400 && w < 1200, "width " + w);
             // A character the font lacks is a blank one height wide; a line end has no width.
