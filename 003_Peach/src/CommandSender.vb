@@ -1,5 +1,5 @@
 ''' <summary>Commands sent from the palette and the dialogs.</summary>
-Public Module Module1
+Public Module CommandSender
     ''' <summary>Sends the command line to the active drawing, as if typed, followed by Enter.</summary>
     Public Sub Command(ByVal s As String)
         CAD_Document.SendStringToExecute(s & vbCr, True, False, False)

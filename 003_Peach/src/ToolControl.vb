@@ -30,7 +30,7 @@ Public Class ToolControl
     End Sub
 
     ''' <summary>
-    ''' Tag holds the string passed to Module1.Command on click. Command nodes use image 1, while
+    ''' Tag holds the string passed to CommandSender.Command on click. Command nodes use image 1, while
     ''' group nodes keep the tree's default image 0.
     ''' </summary>
     Private Function AddNode(ByVal n As TreeNode, ByVal txt As String, ByVal com As String) As TreeNode
@@ -47,6 +47,6 @@ Public Class ToolControl
         ' Under VB's = operator an empty string equals Nothing, so nodes tagged "" are skipped as
         ' well.
         If e.Node.Tag = Nothing Then Exit Sub
-        Module1.Command(CStr(e.Node.Tag))
+        CommandSender.Command(CStr(e.Node.Tag))
     End Sub
 End Class
