@@ -1197,8 +1197,7 @@ Partial Public Class CadTooL
                 If R = 0 And G = 0 And B = 0 Then
                     Return Drawing.Color.FromArgb(255, 255, 255, 255)
                 Else
-                    Dim token = Drawing.Color.FromArgb(255, R, G, B)
-                    Return token
+                    Return Drawing.Color.FromArgb(255, R, G, B)
                 End If
             End If
         End If

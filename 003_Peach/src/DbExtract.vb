@@ -126,8 +126,7 @@ Public Class E_TextHeightConverter
     ''' Lists Height1–Height3 so the grid can expand the value into its three heights.
     ''' </summary>
     Public Overrides Function GetProperties(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection
-        Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(GetType(E_TextHeight), attributes)
-        Return pdc
+        Return TypeDescriptor.GetProperties(GetType(E_TextHeight), attributes)
     End Function
     Public Overrides Function GetPropertiesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
         Return True
@@ -253,8 +252,7 @@ Public Class E_JointConverter
         Return True
     End Function
     Public Overrides Function GetProperties(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection
-        Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(GetType(E_Joint), attributes)
-        Return pdc
+        Return TypeDescriptor.GetProperties(GetType(E_Joint), attributes)
     End Function
     Public Overrides Function GetPropertiesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
         Return True

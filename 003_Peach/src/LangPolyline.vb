@@ -978,8 +978,7 @@ Public Class LangPolyline
             Loop
             ' B must stay below 2^24 or it spills into A. Seven or more digits pass that limit,
             ' and nine digits can overflow Integer.
-            Dim IX As Integer = (A << 24) + B
-            Return IX
+            Return (A << 24) + B
         End Function
         '下面是EXEL输出
         Public Sub GetData2(ByVal L As Polyline, ByRef F As IO.StreamWriter)

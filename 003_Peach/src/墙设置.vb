@@ -102,8 +102,7 @@ Public Class 墙设置
             If tS = "" Then
                 tS = "15"
             End If
-            Dim value As Integer = Val(tS)
-            Return value
+            Return Val(tS)
         End Get
         Set(value As Integer)
             Settin("墙水平筋", "端保护层") = value

@@ -125,8 +125,7 @@ Class 板属性
     ''' Evaluates the 起步距 expression with both "jj" and "d" bound to the given value.
     ''' </summary>
     Public Function GetQibu(ByVal jj As Integer) As Integer
-        Dim qb As Integer = Val(NumEval.Eval(起步距, {"jj", jj, "d", jj}))
-        Return qb
+        Return Val(NumEval.Eval(起步距, {"jj", jj, "d", jj}))
     End Function
 
     <DisplayName("保护层"), Category("盖筋")>

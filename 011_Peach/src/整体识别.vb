@@ -190,8 +190,7 @@ Public Class 整体识别
         P3 = Rotation(P3, P1, SA, CA)
         P4 = Rotation(P4, P1, SA, CA)
 
-        Dim L As XLine2D = New XLine2D(P3, P4)
-        Return L
+        Return New XLine2D(P3, P4)
     End Function
 
     Private Shared Sub ZhongLine()

@@ -245,8 +245,7 @@ namespace Snow
 
         public bool MouseFind(Point3d pt)
         {
-            bool b = Find(ref pt);
-            return b;
+            return Find(ref pt);
         }
 
         /// <summary>

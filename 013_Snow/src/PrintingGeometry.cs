@@ -58,8 +58,7 @@ namespace Snow
             pt.X -= min_Pt.X;
             pt.X *= XZ;
             pt.Y *= YZ;
-            PointF t = new PointF((float)pt.X, (float)pt.Y);
-            return t;
+            return new PointF((float)pt.X, (float)pt.Y);
         }
         /// <summary>
         /// Same mapping as the 2d overload. Z is dropped after the matrix is applied.
@@ -72,8 +71,7 @@ namespace Snow
             pt.X -= min_Pt.X;
             pt.X *= XZ;
             pt.Y *= YZ;
-            PointF t = new PointF((float)pt.X,(float)pt.Y);
-            return t;
+            return new PointF((float)pt.X,(float)pt.Y);
         }
 
         /// <summary>

@@ -643,8 +643,7 @@ namespace Snow
             // The region spans Z from -1 to +1 so that flat entities at Z 0 intersect it.
             LB.Z = -1;            // 设置Z方向高度
             RT.Z = +1;
-            Bound3d region = new Bound3d(LB, RT);
-            return region;
+            return new Bound3d(LB, RT);
         }
 
         /// <summary>
