@@ -163,6 +163,8 @@ namespace Publics
 
       SetViewSort(GetDefaultView(sorted), LookupStrings.ResourceStrings.GetString(10420));
       DataTable lines = (DataTable)ToTable2(GetDefaultView(sorted));
+      if (GetCollectionCount(GetTableRows(lines)) <= 0)
+        return result;
       result = GetRowValue(GetRowAt(GetTableRows(lines), GetCollectionCount(GetTableRows(lines)) - 1), LookupStrings.ResourceStrings.GetString(10464)).ToString();
       // Rows are joined from last to first. The separator changes where the gap to the following
       // row exceeds the text height.
