@@ -66,7 +66,7 @@ namespace Publics {
 							if(yxzb2.Count==2 && yxzb2[1]-yxzb2[0]>300){
 								yxzb2.Insert(1,yxzb2[1]-100);
 								yxzb2.Insert(1,yxzb2[0]+100);
-							}else{
+							}else if(yxzb2.Count==3){
 								if(yxzb2[1]-yxzb2[0]>yxzb2[2]-yxzb2[1]){
 									yxzb2.Insert(1,yxzb2[0]+100);
 								}else{
@@ -86,7 +86,7 @@ namespace Publics {
 							if(zyzb2.Count==2 && zyzb2[1]-zyzb2[0]>300){
 								zyzb2.Insert(1,zyzb2[1]-100);
 								zyzb2.Insert(1,zyzb2[0]+100);
-							}else{
+							}else if(zyzb2.Count==3){
 								if(zyzb2[1]-zyzb2[0]>zyzb2[2]-zyzb2[1]){
 									zyzb2.Insert(1,zyzb2[0]+100);
 								}else{
@@ -178,7 +178,7 @@ namespace Publics {
 					if(yxzb2.Count==2 && yxzb2[1]-yxzb2[0]>300){
 						yxzb2.Insert(1,yxzb2[1]-100);
 						yxzb2.Insert(1,yxzb2[0]+100);
-					}else{
+					}else if(yxzb2.Count==3){
 						if(yxzb2[1]-yxzb2[0]>yxzb2[2]-yxzb2[1]){
 							yxzb2.Insert(1,yxzb2[0]+100);
 						}else{
@@ -199,7 +199,7 @@ namespace Publics {
 					if(zyzb2.Count==2 && zyzb2[1]-zyzb2[0]>300){
 						zyzb2.Insert(1,zyzb2[1]-100);
 						zyzb2.Insert(1,zyzb2[0]+100);
-					}else{
+					}else if(zyzb2.Count==3){
 						if(zyzb2[1]-zyzb2[0]>zyzb2[2]-zyzb2[1]){
 							zyzb2.Insert(1,zyzb2[0]+100);
 						}else{
