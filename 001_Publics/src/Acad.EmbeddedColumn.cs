@@ -43,6 +43,7 @@ namespace Publics
                 catch
                 {
                 }
+                if (leftBtm == null || rightTop == null) return;
                 if (innerPt != null)
                 {
                     // dybl scales drawing units before rounding to a multiple of 5, e.g. corners
@@ -153,6 +154,7 @@ namespace Publics
             {
                 leftBtm = ClickSelectPoint(LookupStrings.ResourceStrings.pADXAEF8bD(15292));
                 rightTop = ClickSelectPoint(leftBtm, LookupStrings.ResourceStrings.pADXAEF8bD(15314));
+                if (leftBtm == null || rightTop == null) return;
                 cx = RoundToMultiple(AbsoluteValue(leftBtm[0] - rightTop[0]) * dybl, 5);
                 cy = RoundToMultiple(AbsoluteValue(leftBtm[1] - rightTop[1]) * dybl, 5);
                 // The picked size replaces Ycc, while the selection path adds onto the incoming
@@ -202,6 +204,7 @@ namespace Publics
             {
                 leftBtm = ClickSelectPoint("选择混凝土柱左下角点:");
                 rightTop = ClickSelectPoint(leftBtm, "选择混凝土柱右上角点:");
+                if (leftBtm == null || rightTop == null) return;
                 int cx = RoundToMultiple(AbsoluteValue(leftBtm[0] - rightTop[0]) * dybl, 5);
                 int cy = RoundToMultiple(AbsoluteValue(leftBtm[1] - rightTop[1]) * dybl, 5);
                 // cd is overwritten here but accumulated in the selection branch.

@@ -135,5 +135,13 @@ namespace Tests.Publics
             acad.ShowOrOffAllLayer(true);
             Assert.True(Enumerable.Range(0, ToCAD.Layers.Count).All(i => ToCAD.Layers.get_Item(i).LayerOn));
         }
+
+        [Fact]
+        public void EmbeddedColumnSizeStaysWhenTheCornerPickIsCancelled()
+        {
+            string gj2 = "", jiemian = "400x600";
+            acad.PickEmbeddedColumnSize_wg(ref gj2, ref jiemian, true, 1);
+            Assert.Equal("400x600", jiemian);
+        }
     }
 }
