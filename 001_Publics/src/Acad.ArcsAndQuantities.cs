@@ -38,13 +38,13 @@ namespace Publics
 
                 double 判断地方 = 水平倾角;
                 if (判断地方 > Math.PI) 判断地方 = 判断地方 - Math.PI;
-                if (判断地方 > Math.PI / 2) 判断地方 = 判断地方 - Math.PI / 2;
+                if (判断地方 > Math.PI / 2) 判断地方 = Math.PI - 判断地方;
 
-                string 排序方式 = "Y ";
+                string 排序方式 = "start_Y ";
 
-                if (判断地方 > Math.PI / 2)
+                if (判断地方 > Math.PI / 4)
                 {
-                    排序方式 = "X ";
+                    排序方式 = "start_X ";
                 }
                 // Folds the angle into the right half-plane, so 200° becomes 20°. Every label is
                 // rotated by this angle, and it comes from the first selected arc only.
@@ -77,7 +77,7 @@ namespace Publics
                     list.Rows.Add(dr);
                     auxiliaryEntity.Color = color;
                 }
-                // The trailing space in the sort key is needed so the concatenation reads "Y
+                // The trailing space in the sort key is needed so the concatenation reads "start_Y
                 // DESC". Rows are ordered by start-point coordinate, largest first.
                 list.DefaultView.Sort = 排序方式 + "DESC";
                 DataTable dt = list.DefaultView.ToTable();

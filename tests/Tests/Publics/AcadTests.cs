@@ -75,6 +75,18 @@ namespace Tests.Publics
         }
 
         [Fact]
+        public void NumbersPickedArcsAcrossTheirRowWithTheirLengths()
+        {
+            // Upright chords side by side: the arcs are taken by X, largest first.
+            foreach (var (x, r) in new[] { (0.0, 500.0), (1000.0, 300.0), (2000.0, 400.0) })
+                ToCAD.Document.AddArc(new[] { x, 0 }, r, -Math.PI / 3, Math.PI / 3);
+            Input.Add(Input.All);
+            var lengths = acad.PickArcLength(0, 0, 2, 100, "A", 1);
+            Assert.Equal(new[] { "A1_840", "A2_630", "A3_1050" }, Texts());
+            Assert.Equal(new[] { 840, 630, 1050 }, lengths);
+        }
+
+        [Fact]
         public void LimitLinesCloserThanTheGapCountOnce()
         {
             foreach (var x in new[] { 350.0, 0, 300, 50 })
