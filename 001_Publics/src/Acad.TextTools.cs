@@ -165,7 +165,7 @@ namespace Publics
                            // With dis 1000, startX 35, height 30 and 5 labels, the gap is (1000 -
                            // 70 - 30) / 4 = 225. The lines then fall at 50, 275, ..., 950 from the
                            // start point.
-                           double xoff = (dis - startX * 2 - textHeight) / (textCount - 1);
+                           double xoff = (dis - startX * 2 - textHeight) / (textCount > 1 ? textCount - 1 : 1);
                            for (int k = 0; k < textCount; k++)
                            {
                                if (num != 0)
