@@ -86,18 +86,18 @@ namespace Publics
                             {
                                 if (AreStringsEqual(juxing, LookupStrings.ResourceStrings.pADXAEF8bD(9878)) == true)
                                 {
-                                    // Height is cast before multiplying, so textheight 2.5 at
-                                    // (10,20) gives X 7, Y 20, Width 6, Height 4.
+                                    // Height is multiplied before the cast, so textheight 2.5 at
+                                    // (10,20) gives X 7, Y 20, Width 7, Height 5.
                                     rect.X = (int)(point[0] - textheight * 1);
                                     rect.Y = (int)point[1];
-                                    rect.Width = (int)textheight * 3;
-                                    rect.Height = (int)textheight * 2;
+                                    rect.Width = (int)(textheight * 3);
+                                    rect.Height = (int)(textheight * 2);
                                 }
                                 else if (AreStringsEqual(juxing, LookupStrings.ResourceStrings.pADXAEF8bD(9894)) == true)
                                 {
                                     rect.X = (int)point[0];
                                     rect.Y = (int)(point[1] - textheight / 2);
-                                    rect.Width = (int)textheight * 2;
+                                    rect.Width = (int)(textheight * 2);
                                     rect.Height = (int)textheight;
                                 }
                                 else if (AreStringsEqual(juxing, LookupStrings.ResourceStrings.pADXAEF8bD(9910)) == true)
@@ -114,8 +114,8 @@ namespace Publics
                                 {
                                     rect.X = (int)(point[0] - textheight * 2);
                                     rect.Y = (int)(point[1] - textheight * 1);
-                                    rect.Width = (int)textheight * 2;
-                                    rect.Height = (int)textheight * 3;
+                                    rect.Width = (int)(textheight * 2);
+                                    rect.Height = (int)(textheight * 3);
                                 }
                                 else if (AreStringsEqual(juxing, LookupStrings.ResourceStrings.pADXAEF8bD(9942)) == true)
                                 {
