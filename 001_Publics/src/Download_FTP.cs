@@ -85,6 +85,11 @@ namespace Publics
                     if (this.retryCount == 0)
                     {
                         this.retryCount++;
+                        if (FileStream != null)
+                        {
+                            FileStream.Close();
+                            FileStream = null;
+                        }
                         Thread.Sleep(2000);
                         this.Download();
                     }
