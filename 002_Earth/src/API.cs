@@ -29,7 +29,7 @@ namespace Earth {
             // denying nobody.
             IntPtr vHandle = API._lopen(filename, 2 + 0x40);
             // Any open failure counts as occupied, including a missing file or denied access.
-            if (vHandle == HFILE_ERROR) {
+            if (unchecked((int)vHandle.ToInt64()) == HFILE_ERROR.ToInt32()) {
                 return true;
             }
             // Release the probe handle at once, or this check itself keeps the file open.
