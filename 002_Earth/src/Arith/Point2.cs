@@ -109,10 +109,10 @@ public static Vector2<T> operator -(Point2<T> a, Point2<T> b)
                             [MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 public bool Equals(Point2<T> pt, double dev)
         {
-            // Same tolerance test as Polygon2.Compare, with the same need for a boxed Double
-            // difference.
-            double Dox = (double)Operators.SubtractObject(X, pt.X);
-            double Doy = (double)Operators.SubtractObject(Y, pt.Y);
+            // Same tolerance test as Polygon2.Compare, with the difference taken in double
+            // coordinates.
+            double Dox = Dx - pt.Dx;
+            double Doy = Dy - pt.Dy;
             if (Math.Abs(Dox) <= dev && Math.Abs(Dox) <= dev)
             {
                 return (Dox * Dox + Doy * Doy <= dev * dev);

@@ -63,10 +63,9 @@ namespace Earth.Arith
                             [MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 private bool Compare(Point2<T> a, Point2<T> b)
         {
-            // The difference is unboxed directly as double, so the late-bound subtraction of T
-            // must produce a boxed Double.
-            double Dox = (double)Operators.SubtractObject(a.X, b.X);
-            double Doy = (double)Operators.SubtractObject(a.Y, b.Y);
+            // The difference is taken in double coordinates.
+            double Dox = a.Dx - b.Dx;
+            double Doy = a.Dy - b.Dy;
             if (Math.Abs(Dox) <= Deviation && Math.Abs(Dox) <= Deviation)
             {
                 // With Deviation 1, an offset of (0.6, 0.6) gives 0.72 and merges the points;
@@ -108,7 +107,7 @@ public double Area()
             double a = 0.0;
             for (int i = 0, j = cnt - 1; i < cnt; ++i)
             {
-                a += (double)Operators.MultiplyObject(Operators.AddObject(this[j].X, this[i].X), Operators.SubtractObject(this[j].Y, this[i].Y));
+                a += (this[j].Dx + this[i].Dx) * (this[j].Dy - this[i].Dy);
                 j = i;
             }
             return -a * 0.5;

@@ -18,6 +18,7 @@ namespace Tests.Earth
             Assert.Equal(1, square.PointInPolygon(P(2, 2)));
             Assert.Equal(0, square.PointInPolygon(P(5, 2)));
             Assert.Equal(-1, square.PointInPolygon(P(4, 2)));
+            Assert.Equal(16, new Polygon2<int>(new[] { new Point2<int>(0, 0), new Point2<int>(4, 0), new Point2<int>(4, 4), new Point2<int>(0, 4) }).Area());
         }
 
         [Fact]
