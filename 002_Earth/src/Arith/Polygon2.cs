@@ -31,9 +31,9 @@ namespace Earth.Arith
             {
                 last--;
             }
-            // Needs at least four input slots (indices 0 to 3) after trimming the tail. An empty
+            // Needs at least three input slots (indices 0 to 2) after trimming the tail. An empty
             // list gives last = -1 and stops here.
-            if (last < 3) return;
+            if (last < 2) return;
             int first = 0;
             while (first < last && Compare(pts[first], pts[first + 1]))
             {

@@ -15,6 +15,7 @@ namespace Tests.Earth
             Assert.Equal(4, square.Count);
             Assert.Equal(16, square.Area());
             Assert.Equal(-16, new Polygon2<double>(new[] { P(0, 0), P(0, 4), P(4, 4), P(4, 0) }).Area());
+            Assert.Equal(6, new Polygon2<double>(new[] { P(0, 0), P(4, 0), P(0, 3) }).Area());
             Assert.Equal(1, square.PointInPolygon(P(2, 2)));
             Assert.Equal(0, square.PointInPolygon(P(5, 2)));
             Assert.Equal(-1, square.PointInPolygon(P(4, 2)));
