@@ -34,8 +34,8 @@ namespace Earth.Beam
 					t.Bracket = char.ToUpper(mt.Groups[1].Value[0]);
 				}
 				t.Data = mt.Groups[2].Value;
-				// Group 9 is the B or Z before the last matched bar item.
-				t.Separator = mt.Groups[9].Value;
+				// Group 8 is the B or Z before the last matched bar item.
+				t.Separator = mt.Groups[8].Value;
 			}else{
 				return null;
 			}
