@@ -79,6 +79,10 @@ namespace Earth
             // TrimStart with an empty array trims white space. ToUpper lets lower-case letters
             // match the fixed kinds.
             txt = txt.TrimStart(new char[] { }).ToUpper();
+            if (txt.Length == 0)
+            {
+                return null;
+            }
             if ((txt[0] == 'S' || txt[0] == (char)19997))
             {
                 return new SteelHook(1);
