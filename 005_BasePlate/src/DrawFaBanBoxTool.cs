@@ -77,7 +77,7 @@ namespace BasePlate
             while (true)
             {
                 PromptPointResult ep = t.GetPoint("\n画线下一点:", new FaBanBoxJig(pt.To2d(), Points.ToArray()));
-                if (ep.Status == PromptStatus.Cancel) return;
+                if (ep.Status == PromptStatus.Cancel) { t.EndRecord(); return; }
                 if (ep.Status != PromptStatus.OK) break;
                 pt = ep.Value;
                 // The last entry is a placeholder. A click fixes it and appends a new copy, and
@@ -88,7 +88,7 @@ namespace BasePlate
 
 
             // At least two clicks are needed, leaving three vertices.
-            if (Points.Count < 4) return;
+            if (Points.Count < 4) { t.EndRecord(); return; }
             Points.RemoveAt(Points.Count - 1);
             List<Entity> es = new List<Entity>();
 
