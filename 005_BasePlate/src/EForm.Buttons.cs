@@ -356,9 +356,9 @@ namespace BasePlate
 					string fileName = Path.GetFileName(theEntry.Name);
 					if (directoryName != "")
 					{
-						if (!Directory.Exists(fileDir + "\\" + directoryName))
+						rootDir = fileDir + "\\" + directoryName;
+						if (!Directory.Exists(rootDir))
 						{
-							rootDir = fileDir + "\\" + directoryName;
 							Directory.CreateDirectory(rootDir);
 						}
 					}

@@ -423,9 +423,9 @@ namespace BasePlate
 					}
 					if (directoryName != "")
 					{
-						if (!Directory.Exists(string.Concat(fileDir, "\\", directoryName)))
+						str = string.Concat(fileDir, "\\", directoryName);
+						if (!Directory.Exists(str))
 						{
-							str = string.Concat(fileDir, "\\", directoryName);
 							Directory.CreateDirectory(str);
 						}
 					}
