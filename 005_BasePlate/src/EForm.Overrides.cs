@@ -28,8 +28,8 @@ namespace BasePlate
                 {
                     // LParam packs screen coordinates with x in the low word and y in the high
                     // word; 0x00C80064 gives x = 100, y = 200.
-                    int x = (int)m.LParam & 0xFFFF;
-                    int y = ((int)m.LParam >> 16) & 0xFFFF;
+                    int x = (short)(m.LParam.ToInt64() & 0xFFFF);
+                    int y = (short)((m.LParam.ToInt64() >> 16) & 0xFFFF);
                     Point point = new Point(x, y);
                     point = this.PointToClient(point);
                     // Corners are tested before plain edges, so a corner band wins over the edges
