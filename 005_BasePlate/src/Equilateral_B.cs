@@ -310,13 +310,15 @@ namespace BasePlate
             if (v > 0)
             {
                 vv = f.ReadByte();
-                if (vv != 0) { mLend = SteelEnd.InFiele(f); return; }
+                mLend = vv != 0 ? SteelEnd.InFiele(f) : null;
             }
             else
             {
                 // Data without the hook block gets a default hook length of ten times mJb.ZJ.
                 mLend = new SteelEnd_1(10 * (int)mJb.ZJ, 90, true);
             }
+
+            mData = new M_Data(mLength, this);
         }
         #endregion
 
