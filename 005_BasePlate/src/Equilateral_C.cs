@@ -270,17 +270,17 @@ namespace BasePlate
       isCore = f.ReadBool();
       if (f.ReadByte() != 0)
         FBJ = JB_ZJ_JJ.Read(f);
+      else
+        FBJ = null;
       // Version 0 files have no hook block. For those, the hook defaults to a length of 10 ×
       // diameter at 90.
       if (v > 0)
       {
-        if (f.ReadByte() != 0)
-        {
-          mLend = SteelEnd.InFiele(f);
-        }
+        mLend = f.ReadByte() != 0 ? SteelEnd.InFiele(f) : null;
       }
       else
         mLend = new SteelEnd_1(10 * (int)mJb.ZJ, 90, true);
+      mData = new M_Data(mLength, this);
     }
     [MethodImpl(MethodImplOptions.NoInlining)]
     public List<object> WriteSheet()

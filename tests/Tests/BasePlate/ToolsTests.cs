@@ -73,6 +73,46 @@ namespace Tests.BasePlate
         }
 
         [Fact]
+        public void PileCapsKeepTheirBarsThroughTheProjectFile()
+        {
+            var caps = new List<Entity>();
+            using (var d = new Doc())
+            {
+                d.Draw.Command(Equilateral_B.__DrawEquilateral_B);
+                d.Click(0, 0);
+                d.Idle();
+                var cap = Assert.Single(d.Draw.EntityS.OfType<Equilateral_B>());
+                d.Draw.ShowAll();
+                d.EditLabel(cap, Doc.Tag(7), -700, -1000, "4C14@150");
+                cap.mCore = Equilateral_B.布置方式.从桩心往两边;
+                cap.Lend = null;
+                caps.Add(cap);
+            }
+            using (var d = new Doc())
+            {
+                d.Draw.Command(Equilateral_C.__DrawEquilateral_C);
+                d.Click(100, 50);
+                d.Idle();
+                var cap = Assert.Single(d.Draw.EntityS.OfType<Equilateral_C>());
+                d.Draw.ShowAll();
+                d.EditLabel(cap, Doc.Tag(7), -600, -950, "5C16钢筋200");
+                cap.mCore = Equilateral_C.布置方式.从桩心往两边;
+                cap.Lend = null;
+                caps.Add(cap);
+            }
+            var project = new EProject();
+            project.AddDrawing("", caps);
+            var path = ShellTests.Temp(".JCS");
+            project.SaveFile(path);
+            var again = new EProject();
+            again.OpenFile(path);
+            var es = again.DrawingS[0].EntityS;
+            string Sheet(List<object> rows) => string.Join("|", rows.OfType<string[]>().Select(r => string.Join(",", r)));
+            Assert.Equal(Sheet(((Equilateral_B)caps[0]).WriteSheet()), Sheet(((Equilateral_B)es[0]).WriteSheet()));
+            Assert.Equal(Sheet(((Equilateral_C)caps[1]).WriteSheet()), Sheet(((Equilateral_C)es[1]).WriteSheet()));
+        }
+
+        [Fact]
         public void OpeningsBeamIsEditedInTheFormItsButtonGripOpens()
         {
             var hole = new Protect();
