@@ -69,7 +69,7 @@ namespace BasePlate
             while (true)
             {
                 PromptPointResult ep = t.GetPoint("\n剪切线下一点:", new Polyline2DJig(p2, List, System.Drawing.Color.Red, 10));
-                if (ep.Status == PromptStatus.Cancel) return;
+                if (ep.Status == PromptStatus.Cancel) { t.EndRecord(); return; }
                 // Any non-OK status other than Cancel ends point input. Cancel leaves the whole
                 // command.
                 if (ep.Status != PromptStatus.OK) break;
@@ -84,6 +84,7 @@ namespace BasePlate
                 List.RemoveAt(List.Count - 1);
                 Culi_Polygon(t, new Polygon(List, BF));
             }
+            t.EndRecord();
         }
 
 
@@ -107,6 +108,7 @@ namespace BasePlate
                 };
 
                 Culi_Polygon(t, new Polygon(pts, BF));
+                t.EndRecord();
 
 
             }
