@@ -121,8 +121,7 @@ namespace BasePlate
             // ConstantWidth is cleared so that the per-vertex start/end widths set below take
             // effect.
             line.ConstantWidth = 0;
-            line.set_Width(0, new double[] { startW, startW });
-            line.set_Width(1, new double[] { endW, endW });
+            line.set_Width(0, new double[] { startW, endW });
             line.Color = Apption.GetTrueColor(mColor.R, mColor.G, mColor.B);
             SetLayer(line);
         }
@@ -172,8 +171,6 @@ namespace BasePlate
             // coordinates. PopMatrix at the end must stay paired with this push.
             PushMatrix();
             Translated(pt);
-            var rat = worldMatrax * new Vector2d(Math.Cos(A), Math.Sin(A));
-            A = rat.Angle();
             Rotated(new Vector3d(0,0,1),A);
             Point3d fpt = new Point3d();
             // Line gap is 0.2·H. For 3 lines with H = 10, the gap is 2 and the block height H0 is
@@ -192,7 +189,7 @@ namespace BasePlate
             // to the whole block.
             for (int k = txs.Length-1; k >= 0; k--)
             {
-                DrawString(txs[k], fpt, H, A, Xz, i);
+                DrawString(txs[k], fpt, H, 0, Xz, i);
                 fpt.Y += H + dv;
             }
 
