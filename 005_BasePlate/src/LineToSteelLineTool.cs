@@ -46,9 +46,9 @@ namespace BasePlate
             while (Lines.Count > 0) {
                 mLine lx = Lines[0];
                 Lines.RemoveAt(0);
-                // KuaYue may reverse lx's ends so that lx runs the same way as the line it
-                // crosses.
-                List<mLine> SS = Lines.Where(d => d.KuaYue(lx)).ToList();
+                // KuaYue may reverse a crossing line's ends so that it runs the same way as
+                // lx.
+                List<mLine> SS = Lines.Where(d => lx.KuaYue(d)).ToList();
                 foreach (mLine L in SS) {
                     Lines.Remove(L);
                 }
@@ -180,8 +180,8 @@ namespace BasePlate
                 double a = X % (lx.SP - MP);
                 double b = X % (lx.EP - MP);
                 if (a > 0 && b < 0 || a < 0 && b > 0) {
-                    a = X * (lx.SP - MP);
-                    b = X * (lx.EP - MP);
+                    a = X % (lx.SP - MP);
+                    b = X % (lx.EP - MP);
                     // For example, a=3 and b=-1 give c=0.75, which puts IP three quarters of the
                     // way from lx.SP to lx.EP.
                     double c = a / (a - b);

@@ -156,6 +156,25 @@ namespace Tests.BasePlate
         }
 
         [Fact]
+        public void DrawnLinesRunningEitherWayBecomeOneRebarLine()
+        {
+            using (var f = Ui.Form())
+            {
+                var d = Drawing(f);
+                d.AddEntity(new AcLine2D(new Point2d(0, 0), new Point2d(3000, 0)));
+                d.AddEntity(new AcLine2D(new Point2d(3000, 200), new Point2d(0, 200)));
+                d.AddEntity(new AcLine2D(new Point2d(0, 400), new Point2d(3000, 400)));
+                Setup(f).JJB = "C16@200";
+                Press(f, "button2");
+                for (int i = 0; i < 3; i++)
+                    Ui.Click(d, 1500, i * 200);
+                Ui.Done(d);
+                Ui.Idle(d);
+                Assert.Equal("3C16", Assert.Single(Ui.All<SteelLine>(d)).JBZJString);
+            }
+        }
+
+        [Fact]
         public void SplittingABarSharesItsCountWithAReversedCopy()
         {
             using (var f = Ui.Form())
