@@ -20,7 +20,7 @@ namespace BasePlate
 				return;
 			}
 			// LParam holds screen coordinates: X in the low word, Y in the high word.
-			pt = new Point((int)m.LParam & 0xffff, (int)m.LParam >> 16 & 0xffff);
+			pt = new Point(unchecked((short)(long)m.LParam), unchecked((short)((long)m.LParam >> 16)));
 			pt = PointToClient(pt);
 			// Maximized windows keep the default result, so their edges cannot be dragged.
 			if(this.WindowState!=FormWindowState.Maximized){
