@@ -46,18 +46,21 @@ namespace BasePlate
 			// Only lines running the same way count, so opposite directions return false. This
 			// also writes Dit on lx's ends.
 			if(N*lx.N <= 0.9999)return false;
+			Vector2d N2 = N.Rotate90();
+			if(Math.Abs(N2*(lx.SP.Point - SP.Point)) > NPoint.TOL)return false;
+			if(Math.Abs(N2*(lx.EP.Point - SP.Point)) > NPoint.TOL)return false;
 			
 			double d1 = lx.SP.Dit = N*(lx.SP.Point - SP.Point);
 			double d2 = lx.EP.Dit = N*(lx.EP.Point - SP.Point);
 			
-			// Sorted so d1..d2 is lx's extent along N. Its overlap with 0..EP.Dit must exceed TOL:
+			// Sorted so d1..d2 is lx's extent along N. Its overlap with 0..length of this line must exceed TOL:
 			// 98..150 against 0..100 gives 98 > 95, so no overlap.
 			if(d1 > d2)
 			{
 				double d = d1;d1 = d2;d2 = d;
 			}
 			//d1与d2呈正序;
-			if(Math.Max(d1, 0.0) > Math.Min(d2, EP.Dit) - NPoint.TOL)return false;
+			if(Math.Max(d1, 0.0) > Math.Min(d2, N*(EP.Point - SP.Point)) - NPoint.TOL)return false;
 			
 			return true;
 		}
