@@ -112,6 +112,17 @@ namespace BasePlate
 				plist2.Add(remove[i].SP);
 				plist2.Add(remove[i].EP);
 			}
+			// The collinear endpoints are ordered along lx and joined into consecutive lines.
+			Point2d o = lx.SP.Point;
+			Vector2d d = lx.EP.Point - o;
+			List<NPoint> sorted = plist2.OrderBy(k => { Vector2d w = k.Point - o; return w.X * d.X + w.Y * d.Y; }).ToList();
+			NPoint last = sorted[0];
+			for(int i = 1; i < sorted.Count; i++)
+			{
+				if(sorted[i] == last || EqualPoint(last.Point, sorted[i].Point))continue;
+				Lines.Add(new NLine(last, sorted[i]));
+				last = sorted[i];
+			}
 		}
 		
 		public NPointS()
