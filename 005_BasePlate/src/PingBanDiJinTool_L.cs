@@ -786,13 +786,13 @@ namespace BasePlate
 
             if (ts1.Count == 2)
             {
-                // With nearly equal angles, position decides. A second label at least 10 units
-                // further along yV gives the x spacing; otherwise the label further against xV
+                // With parallel labels, position decides. A label at least 10 units further along
+                // yV than the other gives the x spacing; otherwise the label further against xV
                 // gives it.
-                if (Math.Abs(ts1[0].Item1 - ts1[1].Item1) < 4)
+                if (Math.Abs(Math.Cos(ts1[0].Item1 - ts1[1].Item1)) > 0.999)
                 {
                     double ff = yV * (ts1[1].Item2 - ts1[0].Item2);
-                    if (ff < 10)
+                    if (Math.Abs(ff) < 10)
                     {
                         ff = xV * (ts1[1].Item2 - ts1[0].Item2);
                         if (ff < 0)

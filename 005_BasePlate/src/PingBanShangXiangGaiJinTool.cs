@@ -340,10 +340,10 @@ namespace BasePlate
 			{
 				// For two parallel labels, if they are offset less than 10 along yV, the one
 				// further along xV is Y. Otherwise the one further along yV is X.
-				if (Math.Abs(t[0].Item1 - t[1].Item1) < 4)
+				if (Math.Abs(Math.Cos(t[0].Item1 - t[1].Item1)) > 0.999)
 				{
 					double a = yV * (t[1].Item2 - t[0].Item2);
-					if (a < 10)
+					if (Math.Abs(a) < 10)
 					{
 						a = xV * (t[1].Item2 - t[0].Item2);
 						if (a < 0)

@@ -292,6 +292,23 @@ namespace Tests.BasePlate
         }
 
         [Fact]
+        public void SupportTopBarsTakeEachSpecFromTheLabelAlongThem()
+        {
+            using (var c = Open(L(-320, -220, 320, -220), L(-320, -200, 320, -200), L(-320, 200, 320, 200), L(-320, 220, 320, 220),
+                L(-320, -220, -320, 220), L(-300, -220, -300, 220), L(300, -220, 300, 220), L(320, -220, 320, 220),
+                new AcText("C12@100", new Point3d(0, -100, 0), 20), new AcText("C8@150", new Point3d(-100, 0, 0), 20) { Angle = Math.PI / 2 }))
+            {
+                PingBanShangXiangGaiJinTool.SetValue(MForm.SlabSetting, () => "T1");
+                c.Command(PingBanShangXiangGaiJinTool.Draw);
+                SelectAll(c);
+                c.RightClick();
+                c.Idle();
+                // The level label gives the bars along X, the upright one those along Y.
+                Assert.Equal(new[] { "X100", "Y150" }, c.EntityS.OfType<SteelLine>().Select(l => l.BZstring).OrderBy(s => s));
+            }
+        }
+
+        [Fact]
         public void CoverBarTakesItsLengthFromTheDimensionAndHooksFromTheFormula()
         {
             MForm.SlabSetting.板中弯钩 = "10*直径";
