@@ -280,6 +280,7 @@ namespace BasePlate
                 return false;
 
             double low = 0, high = 0;
+            bool first = true;
             foreach (var re1 in PolylineS)
             {
                 if (re1 is IPolyline2D)
@@ -290,9 +291,10 @@ namespace BasePlate
                         // Vertex offsets along N are measured from JiPot, so FenXi must have set
                         // JiPot before this runs.
                         double l = N * (re2[i] - JiPot);
-                        if (i == 0)
+                        if (first)
                         {
                             low = high = l;
+                            first = false;
                         }
                         else
                         {
@@ -314,6 +316,7 @@ namespace BasePlate
                 return 0;
 
             double low = 0, high = 0;
+            bool first = true;
             foreach (var re1 in PolylineS)
             {
                 if (re1 is IPolyline2D)
@@ -322,9 +325,10 @@ namespace BasePlate
                     for (int i = 0; i < re2.Count; i++)
                     {
                         double len = N * (re2[i] - JiPot);
-                        if (i == 0)
+                        if (first)
                         {
                             low = high = len;
+                            first = false;
                         }
                         else
                         {
@@ -844,8 +848,7 @@ namespace BasePlate
             }
             if (!re.HasValue)
             {
-                string jjb = "4-12@200";
-                re = JB_2ZJ_JJ.Extract(ref jjb, false);
+                re = ZJ;
             }
             // When no dimension is above 100, the remaining texts are tried as bar-number labels.
             // A match clears TextS, so FenXi3/FenXi4 see no dimensions.

@@ -331,5 +331,23 @@ namespace Tests.BasePlate
                 Assert.Empty(c.EntityS.OfType<AcText>());
             }
         }
+
+        [Fact]
+        public void CoverBarWithoutASpecLabelTakesTheSetSpec()
+        {
+            using (var c = Open(L(-100, -250, -100, 250), L(100, -250, 100, 250), new AcText("600", new Point3d(-20, 0, 0), 20)))
+            {
+                MForm.ribbonButton61_Click(null, EventArgs.Empty);
+                SelectAll(c);
+                c.Click(0, -200);
+                c.Click(0, 200);
+                c.RightClick();
+                c.Idle();
+                var bar = Assert.Single(c.EntityS.OfType<SteelLine>());
+                // C10@200 from the settings: 400 picked / 200.
+                Assert.Equal("板面筋200", bar.BZstring);
+                Assert.EndsWith("C10", bar.JBZJ.ToString());
+            }
+        }
     }
 }
