@@ -125,6 +125,12 @@ namespace BasePlate
 					this.toolStripButton3.SelectedIndex = i;
 				}
 			}
+			int num2 = (int)Utility.Option[StringTable.Get(26836), StringTable.Get(26844)];
+			if (num2 > 0 && num2 < this.toolStripButton3.Items.Count)
+			{
+				this.printDocument1.DefaultPageSettings.PaperSize = this.PaperSizeS[num2];
+				this.toolStripButton3.SelectedIndex = num2;
+			}
 			// Subscribed only after the list is filled, so the selection made while filling is not
 			// saved as an option.
 			this.toolStripButton3.SelectedIndexChanged += new EventHandler(this.toolStripButton3_SelectedIndexChanged);
