@@ -29,8 +29,9 @@ namespace BasePlate {
                 while (Lines.Count > 0) {
                     mLine lx = Lines[0];
                     Lines.RemoveAt(0);
+                    lx.Len = 0;
                     // KuaYue is called on each other line with lx as the argument. It may reverse
-                    // lx's ends, and it sets the other line's Len to its offset from lx.
+                    // the other line's ends, and it sets the other line's Len to its offset from lx.
                     List<mLine> SS = Lines.Where(d => d.KuaYue(lx)).ToList();
                     foreach (mLine L in SS) {
                         Lines.Remove(L);
@@ -188,8 +189,8 @@ namespace BasePlate {
                 double  b = X %( lx.EP - MP);
                 // Only a strict sign change counts, so an end giving exactly zero does not.
                 if (a > 0 && b < 0 || a < 0 && b > 0) {
-                    a=X *( lx.SP - MP);
-                    b = X * (lx.EP - MP);
+                    a=X %( lx.SP - MP);
+                    b = X % (lx.EP - MP);
                     // For example, a=3 and b=-1 give c=0.75, which puts IP three quarters of the
                     // way from lx.SP.
                     double  c= a / (a - b);
@@ -197,12 +198,12 @@ namespace BasePlate {
                      Len = lx.N.Rotate90() * (SP - lx.SP);
 
 
-                    // lx is reversed, not this line, so that lx runs the same way as this line.
+                    // This line is reversed, not lx, so that this line runs the same way as lx.
                     if (lx.N * N < 0) {
-                        Point2d p = lx.SP;
-                        lx.SP = lx.EP;
-                        lx.EP = p;
-                        lx.N = lx.N.R();
+                        Point2d p = SP;
+                        SP = EP;
+                        EP = p;
+                        N = N.R();
                     }
                     return true;
                 }

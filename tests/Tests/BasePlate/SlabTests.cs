@@ -195,6 +195,22 @@ namespace Tests.BasePlate
         }
 
         [Fact]
+        public void AnchorageBarsGroupPlateLinesDrawnEitherWay()
+        {
+            JB_ZJ c10 = "C10";
+            using (var c = Open(new FaBanLine(new Point2d(-300, -100), new Point2d(100, -100), "堵头", c10, null, null),
+                new FaBanLine(new Point2d(150, 0), new Point2d(-300, 0), "堵头", c10, null, null),
+                new FaBanLine(new Point2d(-300, 100), new Point2d(200, 100), "堵头", c10, null, null)))
+            {
+                c.Command(ShenSteelLineTool.FaBanShenChenGangJin);
+                SelectAll(c);
+                c.RightClick();
+                c.Idle();
+                Assert.Equal(3, Assert.Single(Bars(c)).SL);
+            }
+        }
+
+        [Fact]
         public void TwoWayBottomBarsTakeTheNumberedSpecs()
         {
             MForm.SlabSetting.底筋编号.Clear();
