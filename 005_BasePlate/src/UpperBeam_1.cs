@@ -29,11 +29,11 @@ namespace BasePlate
 			// Each bar runs past both edges of the opening by 16 × Lfe. For example, Lfe = 20
 			// gives bars from Ldoor − 320 to Ldoor + HoleWide + 320.
 			int num = 16 * this.protect.Lfe;
-			this.Jins[0] = new ProtectJin((SL_JB_ZJ_JJ)StringPool.Get(32822), ldoor - num, ldoor + this.protect.HoleWide + num, height - this.protect._bf3, 0, 0);
+			this.Jins[0] = new ProtectJin((SL_JB_ZJ_JJ)StringPool.Get(32822), ldoor - num, ldoor + this.protect.HoleWide + num, height - this.Height + this.protect._bf2, 0, 0);
 			// The middle bar sits halfway down the part of the beam below JicuH, after allowing
 			// for the _bf2 cover.
 			this.Jins[1] = new ProtectJin((SL_JB_ZJ_JJ)StringPool.Get(32834), ldoor - num, ldoor + this.protect.HoleWide + num, height - this.JicuH - (this.FubanH - this.protect._bf2) / 2, 0, 0);
-			this.Jins[2] = new ProtectJin((SL_JB_ZJ_JJ)StringPool.Get(32852), ldoor - num, ldoor + this.protect.HoleWide + num, height - this.Height + this.protect._bf2, 0, 0);
+			this.Jins[2] = new ProtectJin((SL_JB_ZJ_JJ)StringPool.Get(32852), ldoor - num, ldoor + this.protect.HoleWide + num, height - this.protect._bf3, 0, 0);
 		}
 		
 		
