@@ -322,10 +322,10 @@ namespace BasePlate
 
                 oldhao = new Regex(正则).Replace(hao, 序号, 1);
 
-                int h = (int)Grand.Text.Val(序号) + 1;
+                int h = (int)Grand.Text.Val(序号.Substring(match.Groups[3].Value.Length)) + 1;
 
                 // The stored name is rewritten before returning, using the middle field plus one.
-                hao = new Regex(正则).Replace(hao, h.ToString() + "-" + match.Groups[3].Value, 1);
+                hao = match.Groups[1].Value + "-" + match.Groups[3].Value + h.ToString() + "-" + hao.Substring(hao.LastIndexOf('-') + 1);
 
                 Properties.Name = hao;
                 // Reassigning SelectedObject makes the grid show the rewritten name.

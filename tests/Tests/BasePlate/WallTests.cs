@@ -119,6 +119,17 @@ namespace Tests.BasePlate
         }
 
         [Fact]
+        public void WallsAreNumberedOnFromTheMiddleField()
+        {
+            using (var b = new Bench())
+            {
+                b.P.Name = "3-12-5";
+                Assert.Equal("12", b.Wall(0, 0, 3000, 0).Name);
+                Assert.Equal("13", b.Wall(0, 1000, 3000, 1000).Name);
+            }
+        }
+
+        [Fact]
         public void HorizontalBarsFromFourPointsLapInAU()
         {
             using (var b = new Bench())
