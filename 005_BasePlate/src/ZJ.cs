@@ -75,14 +75,15 @@ namespace BasePlate
 		/// </summary>
 		public ZJ(float z)
 		{
-			float x = (float)Math.Truncate(z);
-			z -= x;
-			z *= 10;
+			decimal d = (decimal)z;
+			decimal x = Math.Truncate(d);
+			d -= x;
+			d *= 10;
 
-			V1 = (byte)x;
+			V1 = (byte)(int)x;
 
-			x = (float)Math.Truncate(z);
-			V2 = (byte)x;
+			x = Math.Truncate(d);
+			V2 = (byte)(int)x;
 		}
 
 		public static implicit operator ZJ(string v) { return new ZJ(v); }
