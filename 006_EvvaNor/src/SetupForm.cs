@@ -85,12 +85,12 @@ namespace EvvaNor
             DataTables.MB_Setup.Lb_bt = this.txt_BT.Text;
             DataTables.MB_Setup.Hxdy = chk_Export.Checked;
             DataTables.MB_Setup.Xstysj = chk_SysTime.Checked;
-            // int.Parse throws on empty or non-numeric text, leaving the remaining fields uncopied
-            // and the file unwritten.
-            DataTables.MB_Setup.Lb_ymxbj = int.Parse(txt_YMW.Text);
-            DataTables.MB_Setup.Lb_ymzbj = int.Parse(txt_YMX.Text);
-            DataTables.MB_Setup.Lb_ymybj = int.Parse(txt_YMY.Text);
-            DataTables.MB_Setup.Lb_ymsbj = int.Parse(txt_YMZ.Text);
+            // Empty or non-numeric margin text keeps the previously stored value.
+            int margin;
+            if (int.TryParse(txt_YMW.Text, out margin)) { DataTables.MB_Setup.Lb_ymxbj = margin; }
+            if (int.TryParse(txt_YMX.Text, out margin)) { DataTables.MB_Setup.Lb_ymzbj = margin; }
+            if (int.TryParse(txt_YMY.Text, out margin)) { DataTables.MB_Setup.Lb_ymybj = margin; }
+            if (int.TryParse(txt_YMZ.Text, out margin)) { DataTables.MB_Setup.Lb_ymsbj = margin; }
             DataTables.MB_Setup.Dysj = chk_Mwsj.Checked;
             DataTables.MB_Setup.Myybt = chk_Myybt.Checked;
             DataTables.MB_Setup.Hbxtbh = chk_MHX.Checked;

@@ -378,10 +378,12 @@ namespace DataTables
 			TableSetup.Sfhx = checkBox_sfhx.Checked;
 			TableSetup.Spjz = checkBox_spjz.Checked;
 			TableSetup.Lb_bt = textBox_bt.Text;
-			TableSetup.Lb_ymsbj = int.Parse(textBox_ymsbj.Text);
-			TableSetup.Lb_ymxbj = int.Parse(textBox_ymxbj.Text);
-			TableSetup.Lb_ymzbj = int.Parse(textBox_ymzbj.Text);
-			TableSetup.Lb_ymybj = int.Parse(textBox_ymybj.Text);
+			// Empty or non-numeric margin text keeps the previously stored value.
+			int margin;
+			if (int.TryParse(textBox_ymsbj.Text, out margin)) { TableSetup.Lb_ymsbj = margin; }
+			if (int.TryParse(textBox_ymxbj.Text, out margin)) { TableSetup.Lb_ymxbj = margin; }
+			if (int.TryParse(textBox_ymzbj.Text, out margin)) { TableSetup.Lb_ymzbj = margin; }
+			if (int.TryParse(textBox_ymybj.Text, out margin)) { TableSetup.Lb_ymybj = margin; }
 			TableSetup.Fzblgg = checkBox_fzblgg.Checked;
 			TableSetup.Fzblgs = checkBox_fzblgs.Checked;
 			TableSetup.Blfmbz = checkBox_blfmbz.Checked;

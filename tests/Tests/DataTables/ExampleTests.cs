@@ -77,6 +77,7 @@ namespace Tests.DataTables
             TableSetupForm f = Settings();
             Ui.Field<TextBox>(f, "textBox_bt").Text = "示例配料单_D1";
             Ui.Field<TextBox>(f, "textBox_ymsbj").Text = "25";
+            Ui.Field<TextBox>(f, "textBox_ymxbj").Text = "";   // an emptied margin keeps its value
             Ui.Field<TongYongBiao>(f, "MainTable")[1, 3].Value = "0.9";  // 12 mm: 0.9 kg/m
             Ui.Field<Button>(f, "确定").PerformClick();
             Assert.True(f.IsDisposed);
@@ -89,6 +90,7 @@ namespace Tests.DataTables
             f = Settings();
             Assert.Equal("示例配料单_D1", Ui.Field<TextBox>(f, "textBox_bt").Text);
             Assert.Equal("25", Ui.Field<TextBox>(f, "textBox_ymsbj").Text);
+            Assert.Equal("40", Ui.Field<TextBox>(f, "textBox_ymxbj").Text);
             Assert.Equal("0.9", Ui.Field<TongYongBiao>(f, "MainTable")[1, 3].Value);
 
             // Reset orders all the list's columns, more than its numbered boxes, with no complaint.

@@ -136,6 +136,11 @@ namespace Tests.EvvaNor
                 again.Show();
                 Assert.Equal("二层模板", DataTables.Ui.Field<TextBox>(again, "txt_BT").Text);
                 Assert.False(DataTables.Ui.Field<CheckBox>(again, "chk_SysTime").Checked);
+
+                // An emptied margin keeps its saved value.
+                DataTables.Ui.Field<TextBox>(again, "txt_YMZ").Text = "";
+                DataTables.Ui.Call(again, "SetupForm_FormClosing", again, new FormClosingEventArgs(CloseReason.UserClosing, false));
+                Assert.Equal(25, MB_Setup.Lb_ymsbj);
             }
             if (!had) File.Delete(file);
         }
