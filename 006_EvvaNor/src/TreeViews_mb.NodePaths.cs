@@ -71,7 +71,7 @@ namespace EvvaNor
                 }
                 else if (level == 1 && newIndex[0] > -1)
                 {
-                    for (i = 0; i < GetVisibleNodeCount(this.Nodes[newIndex[0]], true); i++)
+                    for (i = 0; i < this.Nodes[newIndex[0]].Nodes.Count; i++)
                     {
                         TreeNode child = this.Nodes[newIndex[0]].Nodes[i];
                         if (child.Text == newParts[level])
