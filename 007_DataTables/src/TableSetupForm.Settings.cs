@@ -102,7 +102,7 @@ namespace DataTables
 			LoadMaterialStyles();
 			// Names of one character, or names with no matching file, fall back to the plain
 			// 料牌样式.ini.
-			string fileName = (comboBox_lpys.Text.Length > 1 && File.Exists(EssInfo.confPath + comboBox_lpys.Text + "料牌样式.ini")) ? (EssInfo.confPath + comboBox_lpys.Text + "料牌样式.ini") : (EssInfo.confPath + "料牌样式.ini");
+			string fileName = (comboBox_lpys.Text.Length > 1 && File.Exists(EssInfo.confPath + comboBox_lpys.Text + ".ini")) ? (EssInfo.confPath + comboBox_lpys.Text + ".ini") : (EssInfo.confPath + "料牌样式.ini");
 			CoverForm coverForm = new CoverForm(fileName, "自定义料牌", 11.81f);
 			coverForm.TopMost = true;
 			coverForm.Show();
@@ -113,13 +113,13 @@ namespace DataTables
 		{
 			// An empty box takes the saved style if its file exists. A different typed name is
 			// kept only when its file exists and is cleared otherwise.
-			if (comboBox_lpys.Text == "" && TableSetup.Lb_lpys != "" && File.Exists(EssInfo.confPath + TableSetup.Lb_lpys + "料牌样式.ini"))
+			if (comboBox_lpys.Text == "" && TableSetup.Lb_lpys != "" && File.Exists(EssInfo.confPath + TableSetup.Lb_lpys + ".ini"))
 			{
 				comboBox_lpys.Text = TableSetup.Lb_lpys;
 			}
 			else if (comboBox_lpys.Text != "" && TableSetup.Lb_lpys != comboBox_lpys.Text)
 			{
-				if (File.Exists(EssInfo.confPath + comboBox_lpys.Text + "料牌样式.ini"))
+				if (File.Exists(EssInfo.confPath + comboBox_lpys.Text + ".ini"))
 				{
 					TableSetup.Lb_lpys = comboBox_lpys.Text;
 				}

@@ -79,5 +79,22 @@ namespace Tests.DataTables
             Assert.Equal("1500", length.Text);
             f.Close();
         }
+
+        [Fact]
+        public void AChosenLabelStyleWithItsFileIsKept()
+        {
+            string dir = Ui.TempDir();
+            Defaults(dir);
+            EssInfo.confPath = dir;
+            System.IO.File.WriteAllText(dir + "我的料牌样式.ini", "");
+            using ModalReplies replies = new ModalReplies();
+            TableSetupForm f = Open(HostGrid());
+            ComboBox styles = Ui.Field<ComboBox>(f, "comboBox_lpys");
+            styles.Text = "我的料牌样式";
+            Ui.Call(f, "label_xsbcysz_Click", null, null);   // the hidden page lists the styles
+            Assert.Equal("我的料牌样式", styles.Text);
+            Assert.Equal("我的料牌样式", TableSetup.Lb_lpys);
+            f.Close();
+        }
     }
 }
