@@ -34,10 +34,12 @@ namespace EditorActions {
 				e[i] = new SnapshotAction(fs[i]);
 			}
 			undo.Push(e);
+			redo = new BoundedStack();
 		}
 
 		public void PushAction(ActionBatch e) {
 			undo.Push(e);
+			redo = new BoundedStack();
 		}
 
 		public void Undo() {

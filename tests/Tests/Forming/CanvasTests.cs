@@ -209,6 +209,14 @@ namespace Tests.FormingCanvas
                 Assert.Equal(new Pointf(50, -100), a.Start);
                 c.Redo();
                 Assert.Equal(new Pointf(50, -150), a.Start);
+
+                // A new move after an undo leaves nothing to redo.
+                c.Revoke();
+                c.Down(100, 100);
+                c.Move(100, 200, MouseButtons.Left);
+                c.Up(100, 200);
+                c.Redo();
+                Assert.Equal(new Pointf(50, -200), a.Start);
             }
         }
 
