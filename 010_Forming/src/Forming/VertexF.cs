@@ -109,7 +109,7 @@ namespace Forming {
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void PolylineOff(IList<VertexF> pts, bool close, float off) {
-            List<VertexF> points = new List<VertexF>(pts.Count);
+            List<VertexF> points = new List<VertexF>(pts);
             int n = pts.Count;
             if (!close) {
                 n -= 1;
