@@ -208,7 +208,7 @@ namespace Forming {
                 aec.Radius += rds;
 
                 this.AddStep(this.sw, rds, p2.Point, p2.Bulge > 0 ? aec.StartPoint : aec.EndPoint, GetRound(p2.Bulge));
-                this.createArc(aec, this.dirs.Count > 0 ? this.dirs[0] : 0);
+                this.createArc(aec, cdir);
                 rep = p2.Bulge > 0 ? aec.EndPoint : aec.StartPoint;
             } else {
                 var v = this.nvecs[0].R90 * rds;
@@ -435,6 +435,16 @@ namespace Forming {
                 box.Add(sp);
                 box.Add(ep);
             };
+            if (this.IsCircle) {
+                w += gapDis;
+                Arcf a1 = new Arcf(this.pts[0].Point, this.pts[1].Point, this.pts[0].Bulge);
+                Arcf a2 = new Arcf(this.pts[1].Point, this.pts[0].Point, this.pts[1].Bulge);
+                a1.Radius += w;
+                a2.Radius += w;
+                box.Update(a1.GetBound());
+                box.Update(a2.GetBound());
+                return box;
+            }
             this.MidAround(w);
             return box;
         }
