@@ -167,7 +167,7 @@ namespace Forming
             }
 
             float length = (pt1 - pt0).Length();
-            Pointf p = pt0 + v * length * 0.5f;
+            Pointf p = pt + v * ((d0 + d1) * 0.5f);
 
             // Both null and "" mean the measured length is used as the text.
             if (text == null || text == "")
