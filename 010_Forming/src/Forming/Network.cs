@@ -215,7 +215,7 @@ namespace Forming
                     return 1;
                 if (low == high && point.Y == low)
                     return 0;
-                float side = edge.Normal2() * (point - (Pointf)edge.Start());
+                float side = edge.Normal2().R90 * (point - (Pointf)edge.Start());
                 return Sign(side);
             }
         }
@@ -422,11 +422,15 @@ namespace Forming
                             AddEdge(first, crossing, index + 1);
                             AddEdge(crossing, second, index + 1);
 
-                            // The existing edge is split at the crossing: its far part is appended
+                            // Unless the crossing coincides with an end, the existing edge is split
+                            // at the crossing: its far part is appended
                             // and this edge keeps start to crossing. The crossing lies between
                             // start and end, so the stored direction and orientation still hold.
-                            edges.Add(new Edge(crossing, edge.End()));
-                            edge.SetEnd(crossing);
+                            if (crossing.IsCoincident(edge.Start()) == false && crossing.IsCoincident(edge.End()) == false)
+                            {
+                                edges.Add(new Edge(crossing, edge.End()));
+                                edge.SetEnd(crossing);
+                            }
                             return;
                         }
                     }
