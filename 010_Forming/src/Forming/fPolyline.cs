@@ -147,8 +147,10 @@ namespace Forming {
 						// radius by a, and a positive bulge shrinks it.
 						if (_vf.Bulge<0) {
 							arc.Radius += a;
+							startPoint = endPoint = new VertexF(arc.EndPoint,0);
 						} else {
 							arc.Radius -= a;
+							startPoint = endPoint = new VertexF(arc.StartPoint,0);
 						}
 					}
 				} else
