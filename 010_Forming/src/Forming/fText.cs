@@ -64,7 +64,7 @@ namespace Forming {
         protected override void Draw(Monitor g) {
             g.SetEdit("123");
             g.DrawLine(p + new Vectorf(0, -50), p + new Vectorf(600, -50));
-            g.DrawText(txt, p, height, 0, 0, 1);
+            g.DrawText(txt, p, height, angle, a, xs);
             g.DrawLine(p + new Vectorf(0, Height + 50), p + new Vectorf(600, Height + 50));
         }
 
