@@ -74,7 +74,7 @@ namespace TextEditing {
 			if(String.IsNullOrEmpty(GetContent())) {
 				SetContent(a);
 				SelectionLength = 0;
-				CaretIndex = 1;
+				CaretIndex = a.Length;
 			} else {
 				// Remove the selection first so the text lands at its start.
 				if(SelectionLength != 0)
@@ -278,7 +278,7 @@ namespace TextEditing {
 				SelectionLength = 0;
 				return true;
 			} else if(key == 38) {
-				if(SelectionLength < GetContent().Length)
+				if(CaretIndex + SelectionLength < GetContent().Length)
 					CaretIndex += (SelectionLength + 1);
 				SelectionLength = 0;
 				return true;
