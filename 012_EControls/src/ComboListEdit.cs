@@ -71,8 +71,8 @@ namespace EControls
                         return;
                     }
                 }
-                // When v is not found, row 0 stays highlighted and mPick keeps whatever it held
-                // before.
+                // When v is not found, row 0 stays highlighted and no row holds the initial value.
+                this.mPick = -1;
                 return;
             }
 

@@ -166,6 +166,12 @@ namespace Tests.EControls
             list.Press((int)(h * 2.5));
             Assert.Single(got);
             Assert.Equal(new object[] { 3, 7, "HRB500" }, got[0]);
+
+            // a value the list does not hold leaves the first row to be picked too
+            list.SetData(items, 3, 7, items[0]);
+            list.SetData(items, 3, 7, "HRB335");
+            list.Press((int)(h * 0.5));
+            Assert.Equal(new object[] { 3, 7, "HPB300" }, got[1]);
         }
     }
 }
