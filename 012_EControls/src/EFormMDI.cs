@@ -225,13 +225,13 @@ namespace EControls
                 sizef = g.MeasureString(f.Text, Font12);
                 sizef.Width += 10;
                 // Tabs that would overrun the strip are skipped. A first tab that overflows on its
-                // own is stretched to full width, and setting i past the end stops the loop after
-                // it.
+                // own is stretched to the strip width less 20 px, and setting i past the end stops
+                // the loop after it.
                 if (width + sizef.Width > this.Width - 20)
                 {
                     if (i == 0)
                     {
-                        sizef.Width = this.Width;
+                        sizef.Width = this.Width - 20;
                         i = FORMS.Count;
                     }
                     else
