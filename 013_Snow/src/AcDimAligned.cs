@@ -191,7 +191,7 @@ namespace Snow
                 mEnd += gp.V;
                 this.mEnd = mEnd;
                 vector = (this.mEnd - this.mStart).Normal();
-                this.mOffset = vector.Rotate90() * (point2 - this.mStart);
+                this.mOffset = vector.Rotate90() * (point - this.mStart);
             }
             else if (num == 2)
             {
@@ -256,8 +256,11 @@ namespace Snow
 
         public override void Transform(Matrax3d m)
         {
+            Point2d point = this.mStart + ((this.mEnd - this.mStart).Normal().Rotate90() * this.mOffset);
             this.mStart = m * this.mStart;
             this.mEnd = m * this.mEnd;
+            point = m * point;
+            this.mOffset = (this.mEnd - this.mStart).Normal().Rotate90() * (point - this.mStart);
         }
 
         public override void WriteFiele(SnowFile f)
