@@ -400,8 +400,16 @@ namespace Snow
         /// <param name="m"></param>
         public override void Transform(Matrax3d m)
         {
+            Point2d sp = m * Start;
+            Point2d ep = m * End;
             mPoint = m * mPoint;
             mAngle = (float)m.TAngle(mAngle);
+            Vector2d dir = new Vector2d(Math.Cos(mAngle), Math.Sin(mAngle));
+            Vector2d ndir = dir.Rotate90();
+            mPoint = mPoint + dir * (dir * (sp - mPoint));
+            mLen = dir * (ep - mPoint);
+            mStart = ndir * (sp - mPoint);
+            mEnd = ndir * (ep - mPoint);
         }
 
         #endregion

@@ -321,5 +321,28 @@ namespace Tests.Snow
                 Assert.Equal(100, System.Math.Max(l.Start.X, l.End.X), 6);
             }
         }
+
+        [Fact]
+        public void ScaleAlsoScalesDimensions()
+        {
+            using (var c = new Canvas())
+            {
+                var aligned = new AcDimAligned(new Point2d(0, 0), new Point2d(100, 0), new Point2d(50, 20));
+                var linear = new AcDimLinear(0, new Point2d(0, -50), new Point2d(100, -50), new Point2d(50, -80));
+                c.AddEntity(aligned);
+                c.AddEntity(linear);
+                c.Command("Scale");
+                c.Click(300, 250);
+                c.Click(-300, -250);
+                c.RightClick();
+                c.Click(0, 0);
+                c.Type("2");
+                c.Idle();
+                var grips = new System.Collections.Generic.List<Grip>();
+                aligned.GetGripPoints(grips);
+                Near(new Point2d(0, 40), grips[2].Point.To2d());
+                Near(new Point2d(200, -100), linear.End);
+            }
+        }
     }
 }
