@@ -47,14 +47,14 @@ namespace Snow.Bod
 
         public override bool Equals(object obj)
         {
-            // A Point3d matches within distance 1 of this point. For example, an offset of
-            // (0.5,0.5,0.5) gives 0.75 and matches, while (0.6,0.6,0.6) gives 1.08 and does not.
+            // A Point3d matches within distance 1e-10 of this point. For example, an offset of
+            // (5e-11,5e-11,5e-11) gives 7.5e-21 and matches, while (6e-11,6e-11,6e-11) gives 1.08e-20 and does not.
             if (obj is Point3d)
             {
                 Vector3d vec = this.Point - (Point3d)obj;
-                if (Math.Abs(vec.X) > 1 || Math.Abs(vec.Y) > 1)
+                if (Math.Abs(vec.X) > 1e-10 || Math.Abs(vec.Y) > 1e-10)
                     return false;
-                return vec.LengthSqrd() <= 1;
+                return vec.LengthSqrd() <= 1e-20;
             }
             // Any other object, including another SPoint, is compared by reference.
             return base.Equals(obj);
