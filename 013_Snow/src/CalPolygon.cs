@@ -142,7 +142,7 @@ namespace Snow {
 
         public bool IsEmpty {
             get {
-                return this.StartEdge != null;
+                return this.StartEdge == null;
             }
         }
         /// <summary>
