@@ -198,7 +198,10 @@ namespace Snow.DWG
             var l = new DxfLwPolyline();
             var vs = new DxfLwPolyline.Vertex[ps.Count];
             for (int i = 0; i < ps.Count; i++)
-                vs[i] = new DxfLwPolyline.Vertex(ps[i].X, ps[i].Y);
+            {
+                var p = world * ps[i];
+                vs[i] = new DxfLwPolyline.Vertex(p.X, p.Y);
+            }
             l.Vertices.AddRange(vs);
             l.ConstantWidth = 1;
             l.Closed = close;
@@ -211,7 +214,10 @@ namespace Snow.DWG
             var l = new DxfLwPolyline();
             var vs = new DxfLwPolyline.Vertex[ps.Count];
             for (int i = 0; i < ps.Count; i++)
-                vs[i] = new DxfLwPolyline.Vertex(ps[i].X, ps[i].Y);
+            {
+                var p = world * ps[i];
+                vs[i] = new DxfLwPolyline.Vertex(p.X, p.Y);
+            }
             l.Vertices.AddRange(vs);
             l.ConstantWidth = wide;
             l.Closed = close;
@@ -227,7 +233,10 @@ namespace Snow.DWG
             var l = new DxfLwPolyline();
             var vs = new DxfLwPolyline.Vertex[ps.Count];
             for (int i = 0; i < ps.Count; i++)
-                vs[i] = new DxfLwPolyline.Vertex(ps[i].X, ps[i].Y);
+            {
+                var p = world * ps[i];
+                vs[i] = new DxfLwPolyline.Vertex(p.X, p.Y);
+            }
             l.Vertices.AddRange(vs);
             l.ConstantWidth = 1;
             l.Closed = close;
