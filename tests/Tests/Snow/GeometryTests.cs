@@ -119,5 +119,32 @@ namespace Tests.Snow
                 return n;
             }
         }
+
+        [Fact]
+        public void GripsReshapeArcsAndDimensions()
+        {
+            using (var c = new Canvas())
+            {
+                var arc = new DbArc(new Point3d(0, 0, 0), 100, 0, System.Math.PI);
+                c.AddEntity(arc);
+                c.Draw();
+                c.Pick(71, 71);
+                c.Pick(0, 100);
+                c.Pick(0, 50);
+                Assert.Equal(125, arc.Radius, 6);
+                Assert.Equal(-75, arc.Circle.Y, 6);
+                c.Key(System.Windows.Forms.Keys.Escape);
+
+                var dim = new AcDimAligned(new Point2d(-200, -200), new Point2d(100, -200), new Point2d(0, -140));
+                c.AddEntity(dim);
+                c.Draw();
+                c.Pick(-150, -140);
+                c.Pick(100, -200);
+                c.Pick(100, 100);
+                var grips = new List<Grip>();
+                dim.GetGripPoints(grips);
+                Assert.True((grips[2].Point.To2d() - new Point2d(-230, -170)).Length() < 1e-6, "dimension line start " + grips[2].Point.X + "," + grips[2].Point.Y);
+            }
+        }
     }
 }
