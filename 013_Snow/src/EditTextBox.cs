@@ -684,7 +684,7 @@ namespace Snow
 
         /// <summary>
         /// "%%13d" with d from 0 to 4 becomes the character with code 130 + d, and "%%P" becomes
-        /// '±'. A tag needs five characters left, so "10%%P" at the end stays literal. For an
+        /// '±'. The "%%13d" tag needs five characters left and "%%P" needs three. For an
         /// unmatched "%%x" one '%' is copied and the second is checked again on the next pass.
         /// </summary>
         string Replace(string txt)
@@ -693,11 +693,11 @@ namespace Snow
             for (int i = 0; i < txt.Length; i++)
             {
                 char s = txt[i];
-                if (s == '%' && i <= txt.Length - 5)
+                if (s == '%' && i <= txt.Length - 3)
                 {
                     if (txt[i + 1] == '%')
                     {
-                        if (txt[i + 2] == '1' && txt[i + 3] == '3' &&
+                        if (i + 4 < txt.Length && txt[i + 2] == '1' && txt[i + 3] == '3' &&
                             (txt[i + 4] >= '0' && txt[i + 4] <= '4'))
                         {
                             Int32 gb = 130 + (txt[i + 4] - '0');

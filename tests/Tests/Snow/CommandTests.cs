@@ -344,5 +344,21 @@ namespace Tests.Snow
                 Near(new Point2d(200, -100), linear.End);
             }
         }
+
+        [Fact]
+        public void DTextTurnsATrailingPlusMinusCodeIntoTheSign()
+        {
+            using (var c = new Canvas())
+            {
+                c.Command("DText");
+                c.Click(0, 0);
+                c.Until(() => c.textBox != null);
+                c.Chars("10%%P");
+                c.Pick(300, -200);
+                c.Escape();
+                c.Idle();
+                Assert.Equal("10\u00B1", Assert.Single(c.EntityS.OfType<AcText>()).Text);
+            }
+        }
     }
 }
