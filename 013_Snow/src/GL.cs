@@ -318,9 +318,12 @@ namespace Snow
 			IntPtr tess =  GL.gluNewTess();
 			// These callbacks are called during gluTessEndPolygon, not while they are being
 			// registered.
-			GL.gluTessCallback(tess, GLU_TESS_BEGIN, new Call_Begin(GL.glBegin));
-			GL.gluTessCallback(tess, GLU_TESS_VERTEX, new Call_Vertex(GL._Vertex3D));
-			GL.gluTessCallback(tess, GLU_TESS_END, new Call_End(GL.glEnd));
+			Call_Begin beginCb = new Call_Begin(GL.glBegin);
+			Call_Vertex vertexCb = new Call_Vertex(GL._Vertex3D);
+			Call_End endCb = new Call_End(GL.glEnd);
+			GL.gluTessCallback(tess, GLU_TESS_BEGIN, beginCb);
+			GL.gluTessCallback(tess, GLU_TESS_VERTEX, vertexCb);
+			GL.gluTessCallback(tess, GLU_TESS_END, endCb);
 
 			GL.gluTessBeginPolygon(tess, IntPtr.Zero);
 			GL.gluTessBeginContour(tess);
@@ -339,6 +342,9 @@ namespace Snow
 			GL.gluTessEndContour(tess);
 			GL.gluTessEndPolygon(tess);
 			GL.gluDeleteTess(tess);
+			GC.KeepAlive(beginCb);
+			GC.KeepAlive(vertexCb);
+			GC.KeepAlive(endCb);
 			foreach(IntPtr di in ptrs)
 				Marshal.FreeHGlobal(di);
 		}
@@ -610,11 +616,14 @@ namespace Snow
 			if(mPts == null || mPts.Count < 3) return;
 			IntPtr tess =  GL.gluNewTess();
 			if(tess == System.IntPtr.Zero) return;
-			GL.gluTessCallback(tess, GL.GLU_TESS_BEGIN, new GL.Call_Begin(GL.glBegin));
+			GL.Call_Begin beginCb = new GL.Call_Begin(GL.glBegin);
+			GL.Call_Vertex vertexCb = new GL.Call_Vertex(SetPoint);
+			GL.Call_End endCb = new GL.Call_End(GL.glEnd);
+			GL.gluTessCallback(tess, GL.GLU_TESS_BEGIN, beginCb);
 			// No combine callback is registered, so this callback only receives the index pointers
 			// passed to gluTessVertex below.
-			GL.gluTessCallback(tess, GL.GLU_TESS_VERTEX, new GL.Call_Vertex(SetPoint));
-			GL.gluTessCallback(tess, GL.GLU_TESS_END, new GL.Call_End(GL.glEnd));
+			GL.gluTessCallback(tess, GL.GLU_TESS_VERTEX, vertexCb);
+			GL.gluTessCallback(tess, GL.GLU_TESS_END, endCb);
 			GL.gluTessBeginPolygon(tess, IntPtr.Zero);
 			GL.gluTessBeginContour(tess);
 			for(int i = 0; i < mPts.Count; i ++) {
@@ -627,6 +636,9 @@ namespace Snow
 			GL.gluTessEndContour(tess);
 			GL.gluTessEndPolygon(tess);
 			GL.gluDeleteTess(tess);
+			GC.KeepAlive(beginCb);
+			GC.KeepAlive(vertexCb);
+			GC.KeepAlive(endCb);
 		}
 		
 		private void SetPoint(IntPtr dt) {
@@ -656,9 +668,12 @@ namespace Snow
 			if(mPts == null || mPts.Count < 3) return;
 			IntPtr tess =  GL.gluNewTess();
 			if(tess == System.IntPtr.Zero) return;
-			GL.gluTessCallback(tess, GL.GLU_TESS_BEGIN, new GL.Call_Begin(GL.glBegin));
-			GL.gluTessCallback(tess, GL.GLU_TESS_VERTEX, new GL.Call_Vertex(SetPoint));
-			GL.gluTessCallback(tess, GL.GLU_TESS_END, new GL.Call_End(GL.glEnd));
+			GL.Call_Begin beginCb = new GL.Call_Begin(GL.glBegin);
+			GL.Call_Vertex vertexCb = new GL.Call_Vertex(SetPoint);
+			GL.Call_End endCb = new GL.Call_End(GL.glEnd);
+			GL.gluTessCallback(tess, GL.GLU_TESS_BEGIN, beginCb);
+			GL.gluTessCallback(tess, GL.GLU_TESS_VERTEX, vertexCb);
+			GL.gluTessCallback(tess, GL.GLU_TESS_END, endCb);
 			GL.gluTessBeginPolygon(tess, IntPtr.Zero);
 			GL.gluTessBeginContour(tess);
 			for(int i = 0; i < mPts.Count; i ++) {
@@ -668,6 +683,9 @@ namespace Snow
 			GL.gluTessEndContour(tess);
 			GL.gluTessEndPolygon(tess);
 			GL.gluDeleteTess(tess);
+			GC.KeepAlive(beginCb);
+			GC.KeepAlive(vertexCb);
+			GC.KeepAlive(endCb);
 		}
 		
 		private void SetPoint(IntPtr dt) {
