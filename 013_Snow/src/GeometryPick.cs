@@ -480,7 +480,7 @@ namespace Snow
         {
             if (txt == null || txt.Length == 0) return;
 
-            Point2d[] pts = new Point2d[txt.Length];
+            Point2d[] pts = new Point2d[txt.Length + 1];
             int ptsi = 0;
 
             double ttw = 0;
