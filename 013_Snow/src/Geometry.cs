@@ -264,7 +264,7 @@ namespace Snow
             var shs = new ShxShape[txt.Length];
             var wds = new double[txt.Length];
             Double mxWz = 0;
-            var Wzs = new Double[txt.Length];
+            var Wzs = new Double[txt.Length + 1];
             var Wz = 0.0;
             var Hz = 0.0;
             var m = 0;

@@ -173,7 +173,7 @@ namespace Snow
             if (txt == null || txt.Length == 0)
                 return;
 
-            Point2d[] points = new Point2d[txt.Length];  //换行点 
+            Point2d[] points = new Point2d[txt.Length + 1];  //换行点 
             int size = 0;
 
             double x = 0, maxX = 0, y = 0;

@@ -146,5 +146,22 @@ namespace Tests.Snow
                 Assert.True((grips[2].Point.To2d() - new Point2d(-230, -170)).Length() < 1e-6, "dimension line start " + grips[2].Point.X + "," + grips[2].Point.Y);
             }
         }
+
+        [Fact]
+        public void TextOfOnlyALineBreakMeasuresAndPicks()
+        {
+            using (var c = new Canvas())
+            {
+                var text = new AcMText("\n", new Point3d(0, 0, 0), 100);
+                c.AddEntity(text);
+                c.Draw();
+                var min = new Point3d();
+                var max = new Point3d();
+                text.GetBoundingBox(ref min, ref max);
+                Assert.Equal(220, max.Y - min.Y, 6);
+                c.Pick(0, 50);
+                Assert.Empty(c.SeleEntityS);
+            }
+        }
     }
 }
