@@ -87,7 +87,7 @@ namespace Snow
                     var arco = Arc2d.CreatorArc(pts[j].To2d(), pts[i].To2d(), pts[j].C);
                     if (arco != null)
                     {
-                        s += get_Area(arco.Value);
+                        s += pts[j].C < 0 ? -get_Area(arco.Value) : get_Area(arco.Value);
                     }
                     else
                         b = true;
@@ -109,7 +109,7 @@ namespace Snow
         private static double get_Area(Arc2d arc)
         {
             double s = 0;
-            int n = (int)(arc.Length() / 10);
+            int n = Math.Max(1, (int)(arc.Length() / 10));
             double step = arc.TotalAngle / n;
             Point2d last = arc.StartPoint;
             double angle = arc.StartAngle;
@@ -620,8 +620,8 @@ namespace Snow
             {
                 d1 = N.Rotate90() * (e.Sp - Sp);
                 d2 = N.Rotate90() * (e.Ep - Sp);
-                if ((d1 > -WC && d2 > -WC) ||   // 外部
-                    (d1 < WC && d2 < WC))
+                if ((d1 > WC && d2 > WC) ||   // 外部
+                    (d1 < -WC && d2 < -WC))
                     return 0;
                 if (-WC < d1 && d1 < WC && -WC < d2 && d2 < WC)
                     return 0;
