@@ -327,7 +327,7 @@ namespace Snow
         public PolygonList Offset(double v)
         {
             ShearOffset co = new ShearOffset(2, 0.25);
-            co.AddPath(this, JoinType.jtMiter, EndType.etOpenButt);
+            co.AddPath(this, JoinType.jtMiter, EndType.etClosedPolygon);
             List<List<Point2d>> plss = new List<List<Point2d>>();
             co.Execute(ref plss, v);
             int count = plss.Count;
@@ -538,7 +538,7 @@ namespace Snow
         private static void TriangleDiv2(List<int> datas,Edge e)
         {
             // Three nodes are left, so emit the final triangle.
-            if (e.Next == e.Prev)
+            if (e.Next.Next == e.Prev)
             {
                 datas.Add(e.ID);
                 datas.Add(e.Next.ID);
@@ -646,16 +646,10 @@ namespace Snow
             private static bool _Contains(Point2d p1,Point2d p2,Point2d p3,Point2d pt)
             {
                 // A zero result passes each test, so borderline points count as contained.
-                double d = (p2 - p1) * (pt - p1);
-                if (d < 0)
-                    return false;
-                d = (p3 - p2) * (pt - p2);
-                if (d < 0)
-                    return false;
-                d = (p1 - p3) * (pt - p3);
-                if (d < 0)
-                    return false;
-                return true;
+                double d1 = (p2 - p1).Rotate90() * (pt - p1);
+                double d2 = (p3 - p2).Rotate90() * (pt - p2);
+                double d3 = (p1 - p3).Rotate90() * (pt - p3);
+                return !((d1 < 0 || d2 < 0 || d3 < 0) && (d1 > 0 || d2 > 0 || d3 > 0));
             }
 
             public Edge Contains()

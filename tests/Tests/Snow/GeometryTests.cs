@@ -69,11 +69,10 @@ namespace Tests.Snow
             Assert.Equal(1, a.PointInPolygon(new Point2d(10, 10)));
             Assert.Equal(0, a.PointInPolygon(new Point2d(200, 10)));
             Assert.Null(a & Square(500, 500, 10));
-            // The outline is offset as an open path: a band 20 wide along its three first sides.
-            var band = a.Offset(10);
-            double area = System.Math.Abs(band.Area());
-            Assert.True(area > 5500 && area < 7000, "band area " + area);
-            Assert.Equal(1, band[0].PointInPolygon(new Point2d(50, 5)));
+            // The closed outline is offset on every side, with mitred corners.
+            var grown = a.Offset(10);
+            Assert.Equal(14400, System.Math.Abs(grown.Area()), 6);
+            Assert.Equal(1, grown[0].PointInPolygon(new Point2d(-5, 50)));
         }
 
         [Fact]
