@@ -647,6 +647,7 @@ namespace Snow
         public override void DrawArc(Point3d circle, double r, double startangle, double endangle)
         {
             //画圆弧.
+            if (!this.isPrinting) return;
 
             Vector2d v0 = new Vector2d(Math.Cos(startangle), Math.Sin(startangle));
             Vector2d v1 = new Vector2d(Math.Cos(endangle), Math.Sin(endangle));
