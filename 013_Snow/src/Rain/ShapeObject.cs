@@ -110,6 +110,8 @@ namespace Rain
             // Width is the largest X reached by any move, line or pen lift. It starts at 0, so a
             // glyph lying wholly at negative X reports 0.
             X = (float)Math.Max(pt.X, X);
+            y1 = (float)Math.Min(pt.Y, y1);
+            y2 = (float)Math.Max(pt.Y, y2);
         }
 
         internal override void MoveTo(Point2d pt)
