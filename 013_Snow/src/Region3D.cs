@@ -88,7 +88,8 @@ namespace Snow
         public bool IsCoplane(Region3D r, double accuracy = 0)
         {
             double d = Math.Abs(mNormal * (r.mPoint - mPoint));
-            return d <= accuracy;
+            Vector3d c = mNormal % r.mNormal;
+            return d <= accuracy && Math.Sqrt(c * c) <= accuracy;
         }
     }
 }
