@@ -548,8 +548,8 @@ namespace Snow
             // An extreme vertex (smallest Y, then smallest X) is convex, so it is the ear
             // candidate.
             Edge p1 = e.Min();
-            // p2 is the vertex nearest p1 among those inside triangle p1, p1.Next, p1.Prev. Null
-            // means that triangle is an ear and can be cut off.
+            // p2 is the vertex farthest from the line p1.Prev, p1.Next among those inside
+            // triangle p1, p1.Next, p1.Prev. Null means that triangle is an ear and can be cut off.
             Edge p2 = p1.Contains();
             if (p2 == null)
             {
@@ -656,7 +656,7 @@ namespace Snow
             {
                 Edge result = null;
                 // Only vertices other than the two neighbours are tested. Among those inside, the
-                // one nearest this vertex wins.
+                // one farthest from the line through the two neighbours wins.
                 for (Edge e = Next.Next; e != Prev; e = e.Next)
                 {
                     if (_Contains(Point, Next.Point, Prev.Point, e.Point))
@@ -665,8 +665,8 @@ namespace Snow
                             result = e;
                         else
                         {
-                            Vector2d v = Point - e.Point;
-                            if (v.LengthSqrd() < (Point - result.Point).LengthSqrd())
+                            Vector2d v = Next.Point - Prev.Point;
+                            if (Math.Abs(v % (e.Point - Prev.Point)) > Math.Abs(v % (result.Point - Prev.Point)))
                                 result = e;
                         }
                     }

@@ -59,7 +59,8 @@ namespace Snow
         /// <summary>
         /// Clips the lowest, then leftmost vertex when no other vertex lies in its corner triangle;
         /// that extreme vertex is always convex. Otherwise the ring is split along the diagonal to
-        /// the nearest such vertex. Recursion deepens by one frame per clipped ear.
+        /// the one of them farthest from the line through the tip's neighbours. Recursion deepens
+        /// by one frame per clipped ear.
         /// </summary>
         private void Fen(SEdge e)
         {
@@ -156,12 +157,19 @@ namespace Snow
                         else
                         {
                             var w1 = this.Point - tmp.Point;
-                            if (w1.LengthSqrd() < (this.Point - rt.Point).LengthSqrd())
+                            double d1 = Depth(tmp), d2 = Depth(rt);
+                            if (d1 > d2 || (d1 == d2 && w1.LengthSqrd() < (this.Point - rt.Point).LengthSqrd()))
                                 rt = tmp;
                         }
                     }
                 }
                 return rt;
+            }
+            private double Depth(SEdge e)
+            {
+                double c = (Next.Point.X - Prev.Point.X) * (e.Point.Y - Prev.Point.Y)
+                         - (Next.Point.Y - Prev.Point.Y) * (e.Point.X - Prev.Point.X);
+                return c * c;
             }
             private bool Contains(SEdge e)
             {
