@@ -152,9 +152,9 @@ namespace Snow {
                             ne = e;
                         }
                         else {
-                            Grand.Vector3d v = this.Point.GetPoint() - e.Point.GetPoint();
-                            // Squared lengths are enough to find the nearest inside vertex.
-                            if (v.LengthSqrd() < (this.Point.GetPoint() - ne.Point.GetPoint()).LengthSqrd()) {
+                            Grand.Vector3d v = this.Next.Point.GetPoint() - this.Prev.Point.GetPoint();
+                            // The inside vertex farthest from the line through the two neighbours wins.
+                            if ((v % (e.Point.GetPoint() - this.Prev.Point.GetPoint())).LengthSqrd() > (v % (ne.Point.GetPoint() - this.Prev.Point.GetPoint())).LengthSqrd()) {
                                 ne = e;
                             }
                         }

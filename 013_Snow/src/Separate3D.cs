@@ -157,8 +157,7 @@ namespace Snow
                             rt = tmp;
                         else
                         {
-                            var w1 = this.Point - tmp.Point;
-                            if (w1.LengthSqrd() < (this.Point - rt.Point).LengthSqrd())
+                            if (FromEdge(tmp) > FromEdge(rt))
                                 rt = tmp;
                         }
                     }
@@ -168,6 +167,17 @@ namespace Snow
             private bool Contains(SEdge e)
             {
                 return PointinTriangle(this.Point, this.Next.Point, this.Prev.Point, e.Point);
+            }
+
+            /// <summary>
+            /// Squared distance of e from the line through Prev and Next.
+            /// </summary>
+            private double FromEdge(SEdge e)
+            {
+                var d = this.Next.Point - this.Prev.Point;
+                var w = e.Point - this.Prev.Point;
+                var t = w * d;
+                return w.LengthSqrd() - t * t / d.LengthSqrd();
             }
 
             /// <summary>
