@@ -80,7 +80,8 @@ namespace Snow
         /// </summary>
         public static Tnetwork Cube(Point3d pt, Vector3d n, double x, double y, double z)
         {
-            Vector3d ax = (n % Vector3d.ZAxis).Normal();
+            Vector3d ax = n % Vector3d.ZAxis;
+            ax = ax.LengthSqrd() == 0 ? Vector3d.XAxis : ax.Normal();
             double angle = Math.Acos(n * Vector3d.ZAxis);
             Matrax3d m = Matrax3d.CreateRotate(ax, angle);
             m.Move(pt.X, pt.Y, pt.Z);
