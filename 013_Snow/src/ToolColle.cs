@@ -18,16 +18,18 @@ namespace Snow
 
             // A pre-selected set is removed at once, without asking for objects.
             Entity[] es = t.GetLastSelectionSet();
-            t.StartRecord();
             if (es != null)
             {
+                t.StartRecord();
                 t.Remove(es);
+                t.EndRecord();
                 return;
             }
 
             //选择对象
             PromptEntitySResult pt = t.SelectEntityS("选择对象");
             if (pt.Status != PromptStatus.OK) return;
+            t.StartRecord();
             t.Remove(pt.Value);
             t.EndRecord();
         }
@@ -88,10 +90,10 @@ namespace Snow
             PromptPointResult pt1 = t.GetPoint("指定基点");
             if (pt1.Status != PromptStatus.OK) return;
 
-            t.StartRecord();
             //指定第二点
             PromptPointResult pt2 = t.GetPoint("指定第二点", new CopyEntityJig(pt1.Value, es));
             if (pt2.Status != PromptStatus.OK) return;
+            t.StartRecord();
 
             foreach (Entity item in es)
             {
@@ -116,12 +118,12 @@ namespace Snow
             //指定基点
             PromptPointResult pt1 = t.GetPoint("指定基点");
             if (pt1.Status != PromptStatus.OK) return;
-            t.StartRecord();
             // This jig is also asked for the mirror matrix once the second point is known.
             CopyEntityJig jig = new CopyEntityJig(pt1.Value, es, 1);
             //指定第二点
             PromptPointResult pt2 = t.GetPoint("指定第二点",jig);
             if (pt2.Status != PromptStatus.OK) return;
+            t.StartRecord();
 
             Matrax3d m = jig.Mirror(pt2.Value);
             // Mirroring adds transformed copies; the originals are kept.
