@@ -79,14 +79,16 @@ namespace Snow
             }
 
             List<Entity> Rs = new List<Entity>();
+            bool cut = false;
 
             for (int i = 0; i < ses.Length; i++)
             {
                 Entity[] item = EOs[i].Trim(box);
-                if (item != null) Rs.AddRange(item);
+                if (item != null) { Rs.AddRange(item); cut = true; }
+                else Rs.Add(ses[i].Copy());
             }
-            // Null means no pieces, and the picked objects are then left in place.
-            if (Rs.Count == 0) return null;
+            // Null means nothing was cut, and the picked objects are then left in place.
+            if (!cut) return null;
             return Rs;
         }
 

@@ -360,5 +360,26 @@ namespace Tests.Snow
                 Assert.Equal("10\u00B1", Assert.Single(c.EntityS.OfType<AcText>()).Text);
             }
         }
+
+        [Fact]
+        public void TrimKeepsPickedLinesThatNoEdgeCrosses()
+        {
+            using (var c = WithLine(new Point2d(-100, 0), new Point2d(100, 0), out var line))
+            {
+                c.AddEntity(new AcLine2D(new Point2d(0, -100), new Point2d(0, 100)));
+                c.AddEntity(new AcLine2D(new Point2d(50, 0), new Point2d(50, 100)));
+                c.Command("Trim");
+                c.Click(0, 50);
+                c.RightClick();
+                // A crossing box over both the horizontal line and the uncut one at x 50.
+                c.Click(70, 20);
+                c.Click(40, -10);
+                c.RightClick();
+                c.Idle();
+                Assert.Single(c.EntityS.OfType<AcLine2D>().Where(l => l.Start.X == 50 && l.End.X == 50));
+                var horizontal = c.EntityS.OfType<AcLine2D>().Single(l => l.Start.Y == 0 && l.End.Y == 0);
+                Assert.Equal(0, System.Math.Max(horizontal.Start.X, horizontal.End.X), 6);
+            }
+        }
     }
 }
