@@ -698,9 +698,12 @@ namespace Snow
                 // Vertex3D handles all three.
                 IntPtr tobj = GL.gluNewTess();
 
-                GL.gluTessCallback(tobj, GL.GLU_TESS_BEGIN, new GL.Call_Begin(glBegin));
-                GL.gluTessCallback(tobj, GL.GLU_TESS_VERTEX, new GL.Call_Vertex(Vertex3D));
-                GL.gluTessCallback(tobj, GL.GLU_TESS_END, new GL.Call_End(glEnd));
+                var cbBegin = new GL.Call_Begin(glBegin);
+                var cbVertex = new GL.Call_Vertex(Vertex3D);
+                var cbEnd = new GL.Call_End(glEnd);
+                GL.gluTessCallback(tobj, GL.GLU_TESS_BEGIN, cbBegin);
+                GL.gluTessCallback(tobj, GL.GLU_TESS_VERTEX, cbVertex);
+                GL.gluTessCallback(tobj, GL.GLU_TESS_END, cbEnd);
 
 
                 GL.gluTessBeginPolygon(tobj, IntPtr.Zero);
@@ -715,6 +718,9 @@ namespace Snow
                 GL.gluTessEndContour(tobj);
                 GL.gluTessEndPolygon(tobj);
                 GL.gluDeleteTess(tobj);
+                GC.KeepAlive(cbBegin);
+                GC.KeepAlive(cbVertex);
+                GC.KeepAlive(cbEnd);
             }
         }
 
