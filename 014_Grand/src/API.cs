@@ -33,7 +33,7 @@ namespace Grand
         public static bool FileOccupy(string filename)
         {
             IntPtr vHandle = API._lopen(filename, OF_READWRITE | OF_SHARE_DENY_NONE);
-            if (vHandle == HFILE_ERROR)
+            if (unchecked((int)vHandle.ToInt64()) == HFILE_ERROR.ToInt32())
             {
                 return true;
             }
