@@ -252,6 +252,13 @@ namespace Grand
             {
                 if (pts.Length == 1)
                 {
+                    var d0 = (pt - pts[0]).LengthSqrd();
+                    var ds = (pt - StartPoint).LengthSqrd();
+                    var de = (pt - EndPoint).LengthSqrd();
+                    if (ds < d0 && ds <= de)
+                        return StartPoint;
+                    if (de < d0)
+                        return EndPoint;
                     return pts[0];
                 }
                 else

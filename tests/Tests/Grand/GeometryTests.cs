@@ -31,6 +31,7 @@ namespace Tests.Grand
             Assert.Single(sa);
             Assert.True(sa[0] == new Point2d(0, 5));
             Assert.Null(new SegmentLine2d(0, 0, 0, 4).IntersectPoint((Linear2d)arc));
+            Assert.True(arc.DistLatelyPoint(new Point2d(1, -10)) == new Point2d(5, 0));
 
             // arc from bulge: bulge 1 is a half circle to the right of travel
             var a = Arc2d.CreatorArc(new Point2d(0, 0), new Point2d(2, 0), 1).Value;
