@@ -110,7 +110,8 @@ namespace Grand
                         || Math.Abs(dist - Math.Abs(C.Radius - Radius)) < 1e-14)
                     //存在一个交点
                     {
-                        var pt = Circle + vec / dist * Radius;
+                        var pt = (C.Radius > Radius && Math.Abs(dist - (C.Radius - Radius)) < 1e-14)
+                            ? Circle - vec / dist * Radius : Circle + vec / dist * Radius;
                         Point2d[] pts = new Point2d[1];
                         pts[0] = pt;
                         return pts;
