@@ -67,7 +67,7 @@ namespace Grand
                 Pair<T1, T2> v = (Pair<T1, T2>)obj;
                 // Uses the Equals of each stored value, so two pairs are equal only when both
                 // members are equal.
-                return mValue1.Equals(v.mValue1) && mValue2.Equals(v.mValue2);
+                return object.Equals(mValue1, v.mValue1) && object.Equals(mValue2, v.mValue2);
             }
             return false;
         }
@@ -80,7 +80,7 @@ namespace Grand
         {
             // XOR gives (a, b) and (b, a) the same hash, and a pair with two equal values hashes
             // to 0.
-            return mValue1.GetHashCode()^ mValue2.GetHashCode();
+            return (mValue1 == null ? 0 : mValue1.GetHashCode())^ (mValue2 == null ? 0 : mValue2.GetHashCode());
         }
     }
 
@@ -149,7 +149,7 @@ namespace Grand
                 Pair<T> v = (Pair<T>)obj;
                 // Uses the Equals of each stored value, so two pairs are equal only when both
                 // members are equal.
-                return mValue1.Equals(v.mValue1) && mValue2.Equals(v.mValue2);
+                return object.Equals(mValue1, v.mValue1) && object.Equals(mValue2, v.mValue2);
             }
             return false;
         }
@@ -162,7 +162,7 @@ namespace Grand
         {
             // XOR gives (a, b) and (b, a) the same hash, and a pair with two equal values hashes
             // to 0.
-            return mValue1.GetHashCode()^mValue2.GetHashCode();
+            return (mValue1 == null ? 0 : mValue1.GetHashCode())^(mValue2 == null ? 0 : mValue2.GetHashCode());
         }
     }
 }
