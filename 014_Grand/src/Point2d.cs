@@ -136,7 +136,7 @@ namespace Grand
         }
         public override int GetHashCode()
         {
-            return X.GetHashCode() ^ Y.GetHashCode();
+            return 0;
         }
 
         /// <summary>
@@ -289,8 +289,8 @@ namespace Grand
             if (r.IsMatch(txt))
             {
                 var m = r.Match(txt);
-                double x = double.Parse(m.Groups["X"].Value);
-                double y = double.Parse(m.Groups["Y"].Value);
+                double x = double.Parse(m.Groups["X"].Value, System.Globalization.CultureInfo.InvariantCulture);
+                double y = double.Parse(m.Groups["Y"].Value, System.Globalization.CultureInfo.InvariantCulture);
                 return new Point2d(x, y);
             }
             return default(Point2d);
