@@ -335,10 +335,12 @@ namespace Grand
             int cc = b.mLen1 != 0 ? b.mLen1 : b.mLen2;
             int dd = b.mLen2 != 0 ? b.mLen2 : b.mLen1;
 
-            // Same folding as addition. A negative difference wraps through the UInt16 cast in the
-            // constructor: (3,0)-(5,0) gives 65534.
+            // Same folding as addition. A negative difference is clamped to zero: (3,0)-(5,0)
+            // gives 0.
             aa -= cc;
             bb -= dd;
+            aa = Math.Max(aa, 0);
+            bb = Math.Max(bb, 0);
 
             if (aa == bb)
             {
