@@ -22,6 +22,17 @@ namespace Grand
             Value = v;
         }
 
+        private static string ToText(object v)
+        {
+            if (v is double || v is float)
+            {
+                double d = Convert.ToDouble(v);
+                if (Math.Abs(d) < (double)decimal.MaxValue)
+                    return ((decimal)d).ToString(System.Globalization.CultureInfo.InvariantCulture);
+            }
+            return Convert.ToString(v, System.Globalization.CultureInfo.InvariantCulture);
+        }
+
         /// <summary>
         /// Writes one scalar or list element preceded by a space. Strings are quoted, and each
         /// embedded quote gets a backslash that ReadString turns back into a quote: a"b is written
@@ -32,7 +43,7 @@ namespace Grand
             bf.Append(' ');
             if (t >= (int)TypeCode.Boolean && t <= (int)TypeCode.Double)
             {
-                bf.Append(v.ToString());
+                bf.Append(ToText(v));
                 return;
             }
             if (t == (int)TypeCode.String)
@@ -68,7 +79,7 @@ namespace Grand
                 bf.Append(' ');
                 bf.Append(ty.ToString());
                 bf.Append(' ');
-                bf.Append(Value.ToString());
+                bf.Append(ToText(Value));
                 bf.Append(')');
                 return;
             }
@@ -121,7 +132,7 @@ namespace Grand
         {
             if (tp != PType) return false;
             int ty = (int)Type.GetTypeCode(PType);
-            if ((ty >= (int)TypeCode.Boolean && ty <= (int)TypeCode.Double) || ty == (int)TypeCode.String) return Value.Equals(v);
+            if ((ty >= (int)TypeCode.Boolean && ty <= (int)TypeCode.Double) || ty == (int)TypeCode.String) return object.Equals(Value, v);
             if (ty == (int)TypeCode.Object)
             {
                 if (Value is System.Collections.IList)
@@ -284,7 +295,7 @@ namespace Grand
                 Array ls = Array.CreateInstance(Types[ty - 20], dt.Count - 2);
                 for (int i = 2; i < dt.Count; i++)
                 {
-                    ls.SetValue(dt[i], i - 2);
+                    ls.SetValue(Convert.ChangeType(dt[i], Types[ty - 20], System.Globalization.CultureInfo.InvariantCulture), i - 2);
                 }
                 m_sett.Add((string)dt[0], new SettingsValue(ls.GetType(), ls));
             }
@@ -389,13 +400,14 @@ namespace Grand
         }
 
         /// <summary>
-        /// Returns int when there are no digits after the point, otherwise double. A sign not
+        /// Returns int when there are no digits after the point (long or double when it does not
+        /// fit), otherwise double. A sign not
         /// followed by a digit is read as a bare word, such as -x.
         /// </summary>
         private static object ReadNumber(LBuilder n)
         {
-            int v0 = 0;
-            int v1 = 0;
+            decimal v0 = 0;
+            decimal v1 = 0;
             int vl = 0;
             bool num = false;
             bool op = false;
@@ -433,13 +445,16 @@ namespace Grand
             }
             if (vl == 0)
             {
-                return op ? -v0 : v0;
+                if (op) v0 = -v0;
+                if (v0 >= int.MinValue && v0 <= int.MaxValue) return (int)v0;
+                if (v0 >= long.MinValue && v0 <= long.MaxValue) return (long)v0;
+                return (double)v0;
             }
             else
             {
                 // For 3.25: v0 = 3, v1 = 25 and vl = 2, giving 3 + 25 * 10^-2.
-                double v = v0;
-                v += v1 * Math.Pow(10, -vl);
+                double v = (double)v0;
+                v += (double)v1 * Math.Pow(10, -vl);
                 return op ? -v : v;
             }
         }

@@ -64,6 +64,7 @@ namespace Tests.Grand
             p.SetValue("ratio", 0.25);
             p.SetValue("on", true);
             p.SetValue("list", new List<int> { 1, 2 });
+            p.SetValue("flags", new List<bool> { true, false });
             p.Save(3);
 
             var q = new PropertyValue(path);
@@ -73,6 +74,7 @@ namespace Tests.Grand
             Assert.Equal(0.25, q.GetValue<double>("ratio"));
             Assert.True(q.GetValue<bool>("on"));
             Assert.Equal(new[] { 1, 2 }, q.GetValue<int[]>("list"));
+            Assert.Equal(new[] { true, false }, q.GetValue<bool[]>("flags"));
             Assert.Equal(7, q.GetValue("missing", 7));
             File.Delete(path);
         }
