@@ -303,9 +303,9 @@ namespace Grand
                 if (char.IsNumber(t[i]))
                 {
                     uint v = (uint)(t[i] - '0');
-                    for (int j = i + 1; j < t.Length; j++)
+                    for (int j = i + 1, s = i; j < t.Length; j++)
                     {
-                        if (j - i > 8 || !char.IsNumber(t[j])) break;
+                        if (j - s > 8 || !char.IsNumber(t[j])) break;
                         v = v * 10 + (uint)(t[j] - '0');
                         // i advances with j so the outer loop resumes after the digit run.
                         i++;
@@ -584,7 +584,7 @@ namespace Grand
                 case CodeType.Number: //数字
                     {
                         token.Adopt();
-                        return double.Parse(code.Value);
+                        return double.Parse(code.Value, System.Globalization.CultureInfo.InvariantCulture);
                     }
                 case CodeType.Letter: //字母开头的变量或者函数
                     {
