@@ -179,9 +179,9 @@ namespace Grand
                 xd.XmlResolver = null;
                 xd.LoadXml(doc);
                 if (!xd.HasChildNodes) return null;
-                // Wraps the first top-level node. That node is the root element only when no
-                // declaration, comment or processing instruction comes before it.
-                return new XmlReadNode(xd.ChildNodes[0]);
+                // Wraps the root element, skipping any declaration, comment or processing
+                // instruction that comes before it.
+                return new XmlReadNode(xd.DocumentElement);
             }
 
         }
@@ -196,7 +196,7 @@ namespace Grand
             xd.XmlResolver = null;
             xd.LoadXml(txt);
             if (!xd.HasChildNodes) return null;
-            var rt = new XmlReadNode(xd.ChildNodes[0]);
+            var rt = new XmlReadNode(xd.DocumentElement);
 
             return rt;
         }
