@@ -101,8 +101,9 @@ Public Class E_TextHeightConverter
             End If
 
             If destinationType Is GetType(System.ComponentModel.Design.Serialization.InstanceDescriptor) Then
-                Dim nf As New E_TextHeight(200, 200, 200)
-                Return nf
+                Dim nf As E_TextHeight = DirectCast(value, E_TextHeight)
+                Dim ci As System.Reflection.ConstructorInfo = GetType(E_TextHeight).GetConstructor(New System.Type() {GetType(Integer), GetType(Integer), GetType(Integer)})
+                Return New System.ComponentModel.Design.Serialization.InstanceDescriptor(ci, New Object() {nf.Height1, nf.Height2, nf.Height3})
             End If
         End If
 
@@ -231,8 +232,9 @@ Public Class E_JointConverter
             End If
 
             If destinationType Is GetType(System.ComponentModel.Design.Serialization.InstanceDescriptor) Then
-                Dim nf As New E_Joint(E_JointType.搭接, "LAP%")
-                Return nf
+                Dim nf As E_Joint = DirectCast(value, E_Joint)
+                Dim ci As System.Reflection.ConstructorInfo = GetType(E_Joint).GetConstructor(New System.Type() {GetType(E_JointType), GetType(String)})
+                Return New System.ComponentModel.Design.Serialization.InstanceDescriptor(ci, New Object() {nf.JType, If(nf.Length, "")})
             End If
         End If
 
