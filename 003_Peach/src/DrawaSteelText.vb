@@ -48,6 +48,7 @@ Public Class DrawaSteelText
             Dim ftCo As Double = System.Math.Cos(ftRotation)
             Dim ftSi As Double = System.Math.Sin(ftRotation)
             Dim ptOS = txt.AlignmentPoint
+            If txt.HorizontalMode = TextHorizontalMode.TextLeft AndAlso txt.VerticalMode = TextVerticalMode.TextBase Then ptOS = txt.Position
 
             ' Offsets are local to the label, relative to its alignment point. For a centered
             ' label 100 wide, x = -50 and x1 = 50.

@@ -155,6 +155,13 @@ Public Class OverruleTests
     End Sub
 
     <Fact>
+    Public Sub DrawaSteelText_draws_a_left_label_at_its_position()
+        Cad.Start()
+        Cad.Add(New DBText With {.TextString = "{C8|x}", .Position = P(1000, 500), .Height = 100, .TextStyleName = "Standard"}, Peach.PENAME_A6, 12)
+        Assert.Contains(Regen(), Function(s) s.Contains("text ""C8"" at (1000,500,0)"))
+    End Sub
+
+    <Fact>
     Public Sub BlockReference_ObjectRule_copies_a_tagged_wall_block_as_a_plain_one()
         Cad.Start()
         Dim b = Cad.Add(New BlockReference(P(0, 0), ObjectId.Null), "EWDSM50", 2)
