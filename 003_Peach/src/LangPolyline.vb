@@ -177,7 +177,7 @@ Public Class LangPolyline
                         Dim y100 As Double = y1 + SAG * (L + 2 * r + 200) * XV
                         ' This six-vertex polyline, 10 wide, runs along the +r side from 200 past
                         ' L+2r, drops to ±L on the -r side, and returns.
-                        Dim F As New Polyline
+                        Using F As New Polyline
                         F.AddVertexAt(0, New Point2d(x50, y50), 0, 10, 10)
                         F.AddVertexAt(1, New Point2d(x60, y60), 0, 10, 10)
                         F.AddVertexAt(2, New Point2d(x70, y70), 0, 10, 10)
@@ -185,9 +185,10 @@ Public Class LangPolyline
                         F.AddVertexAt(4, New Point2d(x90, y90), 0, 10, 10)
                         F.AddVertexAt(5, New Point2d(x100, y100), 0, 10, 10)
                         wd.Geometry.Polyline(F, 0, 5)
+                        End Using
 
                         Dim RX As Double = (L + 2 * r) : Dim RH As Double = -75
-                        Dim TX As Double = RX * CAG - RH * SAG + x * XV : Dim TH As Double = RH * CAG + RX * SAG + y
+                        Dim TX As Double = RX * CAG - RH * SAG + x : Dim TH As Double = RH * CAG + RX * SAG + y
                         wd.Geometry.Text(New Point3d(TX, TH, 0), New Vector3d(0, 0, 1), New Vector3d(StrV, StrH, 1), SS(2), False, ts)
                     End If
 
@@ -287,7 +288,7 @@ Public Class LangPolyline
                         If W > 50 Then
                             Dim r0 As Double = W - 20
                             Dim RX As Double = Lg + 2 * r0
-                            Dim TX As Double = RX * CAG + x * XV
+                            Dim TX As Double = RX * CAG + x
                             Dim TH As Double = RX * SAG + y
                             grips.Add(New LangGripA(New Point3d(TX, TH, 0), 6, i1, LF))
                         End If
@@ -301,7 +302,7 @@ Public Class LangPolyline
     Public Shared Sub MoveGripPointsAt(ByVal line As Polyline, ByVal GP As LangGripA, ByVal offset As Vector3d, ByVal Xdata As ResultBuffer)
         Dim newVertexPosition As Point3d = GP.GripPoint + offset
         Dim n As Integer = line.NumberOfVertices
-        Dim v50 As Double = line.GetEndWidthAt(GP.Index)
+        Dim v50 As Double = If(GP.UI < 6, line.GetEndWidthAt(GP.Index), 0)
         ' A polyline with fewer than three vertices just moves the vertex, and its data is left
         ' unchanged.
         If n < 3 Then
@@ -346,7 +347,7 @@ Public Class LangPolyline
                 If New0.X > p2.X Then Return
                 Dim LData As New LData(Xdata)
                 If (p2.X - New0.X) < 50 Then
-                    If line.GetStartWidthAt(GP.Index) = 0 Then
+                    If line.GetStartWidthAt(GP.Index - 1) = 0 Then
                         LData.ItemTR(LData.LastItem) = ""
                         LData.ItemTC(LData.LastItem) = ""
                     Else
@@ -1056,9 +1057,9 @@ Public Class LangPolyline
                     If CBaS(K3) <> "" Then KS2 &= CBaS(K3) & ")"""">""("
                     If K3 > 0 AndAlso (K3 - 1) < IJ.Count Then K4 = IJ(K3 - 1)
                     If K4 <> 0 Then KS2 &= ",(" & K4 & ")"""">""("
-                    Dim k9 As String() = Split(Symbol(FujaS(K3)), ",")
+                    Dim k9 As String() = Split(Symbol(FujaS(K3)), "|")
                     For I4 As Integer = 0 To k9.Length - 1
-                        Dim KA0 As String() = Split(k9(I4), "|") : If KA0.Length < 2 Then Continue For
+                        Dim KA0 As String() = Split(k9(I4), ",") : If KA0.Length < 2 Then Continue For
                         Dim kL As Integer = CInt(Val(KA0(1))) : If kL <= 0 Then Continue For
                         Dim kP As Integer = CInt(Val(KA0(0)))
                         Dim K6 As String = If(KA0.Length > 2, KA0(2) & ">", "")
