@@ -77,9 +77,9 @@ L0:
         End Try
         ToolBarFF = COM_Application.MenuGroups.Item(0).Toolbars.Add("Peach")
 
-        AddToolButton(ToolBarFF, "", "Line to Rotated Block", "Line to Rotated Block ", "1.ico")
-        AddToolButton(ToolBarFF, "", "Value ", "X Value ", "2.ico")
-        AddToolButton(ToolBarFF, "", "Value ", "Y Value ", "3.ico")
+        AddToolButton(ToolBarFF, "", "Line to Rotated Block", "LineToRotatedBlock", "1.ico")
+        AddToolButton(ToolBarFF, "", "Value ", "XValue", "2.ico")
+        AddToolButton(ToolBarFF, "", "Value ", "YValue", "3.ico")
         MedtTY = Val(Settin("4.0", "ToolbarType", ""))
 
 
@@ -98,7 +98,7 @@ L0:
     Private Shared Function AddToolButton(Toolbar As Object, ByVal name As String, ByVal bz As String, ByVal coom As String, ByVal im As String)
         Dim _custToolButton11_ As Object
 
-        ' For example, coom "X Value " gives "^C^C_X Value  ".
+        ' For example, coom "XValue" gives "^C^C_XValue ".
         Dim cooo As String = "^C^C_" + coom + " "
         _custToolButton11_ = Toolbar.AddToolbarButton("", name, bz, cooo)
         Dim SSNM As String

@@ -117,7 +117,7 @@ Public Class CommandTests
         Dim tb = Peach.MenuGroup.AddToolbarFF()
         Assert.Equal("Peach", tb.Name)
         Assert.Equal(3, tb.Count)
-        Assert.Equal("^C^C_X Value  ", tb.Item(1).Macro)
+        Assert.Equal("^C^C_XValue ", tb.Item(1).Macro)
         Assert.Equal({120, 80}, New Integer() {tb.Left, tb.Top})
         Assert.True(tb.Visible)
     End Sub
