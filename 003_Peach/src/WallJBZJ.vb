@@ -49,7 +49,7 @@ Public Structure WallJBZJ
             If _JB2.ZJ2 < 1 Then
                 Return _JB1.ZJ1
             Else
-                Return _JB1.ZJ2
+                Return _JB2.ZJ2
             End If
         End If
         Return GetZJ(1)
@@ -176,9 +176,8 @@ Public Class WallJBZJConverter
             If (destinationType Is GetType(InstanceDescriptor)) Then
                 Dim ctor As ConstructorInfo
                 Dim _WallJBZJ As WallJBZJ = DirectCast(value, WallJBZJ)
-                Dim types() As Type = New Type(1) {}
-                types(0) = GetType(Integer)
-                types(1) = GetType(Integer)
+                Dim types() As Type = New Type(0) {}
+                types(0) = GetType(String)
                 ctor = GetType(WallJBZJ).GetConstructor(types)
                 If ctor IsNot Nothing Then
                     Return (New InstanceDescriptor(CType(ctor,
