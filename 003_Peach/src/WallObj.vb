@@ -61,6 +61,7 @@ Public Class WallObj
                     Next
                 End With
 
+                tsT.Commit()
             End Using
         End Set
     End Property
