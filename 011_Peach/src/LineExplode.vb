@@ -55,7 +55,7 @@ Public Class LineExplode
             ' A value ending in "dz" is merged in front of the spec text. Clearing t then
             ' suppresses the second label.
             If t.EndsWith("dz") Then
-                t = t.Substring(0, t.Length - 1)
+                t = t.Substring(0, t.Length - 2)
                 t2 = t & "dz" & t2
                 t = ""
             End If
@@ -538,6 +538,8 @@ Public Class LineExplode
         End If
         Dim pl As New Polyline
         pl.SetDatabaseDefaults()
+        pl.Layer = line.Layer
+        pl.Color = line.Color
         Dim J = 0
         ' Here a hook is drawn only for a nonzero Y or Z. There is no default bent hook as in kind
         ' 5.
