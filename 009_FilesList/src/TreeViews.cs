@@ -931,7 +931,7 @@ namespace FilesList
                     else if (i == 1 && ss[0] > -1)
                     {
                         ss[i] = -1;
-                        for (int j = 0; j < Nodes[ss[0]].GetNodeCount(true); j++)
+                        for (int j = 0; j < Nodes[ss[0]].Nodes.Count; j++)
                         {
                             if (Nodes[ss[0]].Nodes[j].Text == sList[i])
                             {
@@ -969,7 +969,7 @@ namespace FilesList
                 }
                 else if (i == 1 && ss2[0] > -1)
                 {
-                    for (int j = 0; j < Nodes[ss2[0]].GetNodeCount(true); j++)
+                    for (int j = 0; j < Nodes[ss2[0]].Nodes.Count; j++)
                     {
                         if (Nodes[ss2[0]].Nodes[j].Text == sList2[i])
                         {
@@ -1371,6 +1371,7 @@ namespace FilesList
                             dr1[1] = tn.Text ?? "";
                             dt.Rows.Add(dr1);
                         }
+                        else if (tn.Nodes.Count == 0) goto default;
 
                         break;
                     case 2:
@@ -1390,6 +1391,7 @@ namespace FilesList
                                 dr3[i] = tmp.Text; //从后向前写  
                                 if (i > 0) tmp = tmp.Parent;
                             }
+                            dt.Rows.Add(dr3);
                         }
 
                         break;

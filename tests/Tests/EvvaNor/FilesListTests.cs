@@ -120,9 +120,16 @@ namespace Tests.EvvaNor
             Assert.Equal(expected, Sheets());
             Assert.True(File.Exists(Data + "/文件管理顺序.sz"));
 
+            Menu("1号楼", "新增区段");
             form.Tree.RefreshTreeView();
             form.Tree.ExpandAll();
             Assert.Equal(expected, Sheets());
+
+            // An empty section, as the order file rebuilds it, keeps its own row in the order.
+            DataTable order = new DataTable();
+            foreach (string c in new[] { "DH", "FD", "GJ" }) order.Columns.Add(c);
+            form.Tree.NodeToTable(form.Tree.Nodes, order);
+            Assert.Contains(order.Rows.Cast<DataRow>(), r => r[1].Equals("新增区段1") && r[2] is DBNull);
         }
 
         [Fact]
