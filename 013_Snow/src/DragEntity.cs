@@ -15,7 +15,7 @@ namespace Snow
         {
             this.Point = pt;
             this.entity = e;
-            this.entity.Visible = true;
+            this.entity.Hidden = true;
         }
 
         internal virtual void Draw(Geometry g, Point3d pt)

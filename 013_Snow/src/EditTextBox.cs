@@ -80,8 +80,8 @@ namespace Snow
 
             _entity = e;
 
-            // Stays visible while editing. End hides it again.
-            _entity.Visible = true;
+            // Hidden from the canvas while editing, since the text box draws it. End shows it again.
+            _entity.Hidden = true;
 
             SelectionStart = 0;
             // The whole text starts selected, so the first typed character replaces it.
@@ -522,7 +522,7 @@ namespace Snow
         }
 
         /// <summary>
-        /// When gan is true the edit is committed. The entity is always hidden. RevokeModify is
+        /// When gan is true the edit is committed. The entity is always shown again. RevokeModify is
         /// created before ReceiveInput changes the entity. The method returns null when the text is
         /// unchanged, the edit is cancelled or the input is rejected. In prompt mode,
         /// whitespace-only text leaves the status as it was, and Stop is always called.
@@ -531,7 +531,7 @@ namespace Snow
         {
             if (_entity != null)
             {
-                _entity.Visible = false;
+                _entity.Hidden = false;
                 if (gan && yText != mText)
                 {
                     RevokeModify ret = new RevokeModify(_entity);

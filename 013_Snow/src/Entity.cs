@@ -19,7 +19,7 @@ namespace Snow
         internal bool isSelected;
         public string Layer;
         internal Color mColor;
-        public bool Visible;
+        public bool Hidden;
 
         /// <summary>
         /// New entities take whatever DefaultColor holds at construction time. Changing it later

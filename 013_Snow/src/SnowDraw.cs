@@ -305,7 +305,7 @@ namespace Snow
                     // Hidden entities, entities with an empty or zero bound, and entities outside
                     // the view are skipped. The scan stops at the first entity that yields a catch
                     // point.
-                    if (e.Visible||e is UnknownEntity||e.Bound.IsEmpty||e.Bound.IsZero||!e.Bound.Intersect(region)) continue;
+                    if (e.Hidden||e is UnknownEntity||e.Bound.IsEmpty||e.Bound.IsZero||!e.Bound.Intersect(region)) continue;
                     e.Draw(gp);
                     if (gp.catchPoint != null) break;
                 }
@@ -405,9 +405,9 @@ namespace Snow
             if (it[5]) { BitmapData3 = null; CoomString = ""; }
             if (it[6] && Drag != null)
             {
-                // Entities with Visible set are the ones skipped by drawing and picking. Clearing
+                // Entities with Hidden set are the ones skipped by drawing and picking. Clearing
                 // the flag here makes the dragged entity show again.
-                Drag.entity.Visible = false;
+                Drag.entity.Hidden = false;
                 Drag = null;
             }
         }
@@ -426,7 +426,7 @@ namespace Snow
             for (int i = EntityS.Count - 1; i >= 0; i--)
             {
                 Entity e = EntityS[i];
-                if (e.Visible || e is UnknownEntity || e.Bound.IsEmpty || e.Bound.IsZero) continue;
+                if (e.Hidden || e is UnknownEntity || e.Bound.IsEmpty || e.Bound.IsZero) continue;
                 // findAll tests entities outside the current view as well.
                 if (findAll || e.Bound.Intersect(region))
                 {
@@ -690,7 +690,7 @@ namespace Snow
                 {//循环不能遍历for和foreach,所以每次获得reference
                     if (count != EntityS.Count) break;
                     Entity e = EntityS[i];
-                    if (e.Visible || e.GetType() == typeof(UnknownEntity)) continue;
+                    if (e.Hidden || e.GetType() == typeof(UnknownEntity)) continue;
                     e.Draw(showE);
                     if (showE.isOK()) ShowEntityS.Add(e);
                 }
@@ -1143,7 +1143,7 @@ namespace Snow
             Bound3d region = g._ViewRegion;
             foreach (Entity e in EntityS)
             {
-                if (e.Visible) continue;
+                if (e.Hidden) continue;
                 if (e is UnknownEntity) continue;
                 if (b && e.Equals(SeleGrip.entity)) continue;   // 抓手坐标等于当前图素
                 // Bounds are worked out lazily on first draw. An entity that still has no extent
@@ -1481,7 +1481,7 @@ namespace Snow
                 {
                     for (int i = ShowEntityS.Count - 1; i >= 0; i--)
                     {
-                        if (ShowEntityS[i].Visible) continue;
+                        if (ShowEntityS[i].Hidden) continue;
                         if (ShowEntityS[i].isSelected) continue;
                         if (filter == null || filter(ShowEntityS[i]))
                             L.Add(ShowEntityS[i]);
@@ -1517,7 +1517,7 @@ namespace Snow
                 {
                     for (int i = ShowEntityS.Count - 1; i >= 0; i--)
                     {
-                        if (ShowEntityS[i].Visible) continue;
+                        if (ShowEntityS[i].Hidden) continue;
                         if (ShowEntityS[i].isSelected) continue;
                         ShowEntityS[i].Draw(ge);
                         if (!ge.isOK()) continue;
@@ -1548,7 +1548,7 @@ namespace Snow
                     new Point(pt.X + SELEBOX, pt.Y + SELEBOX)));
                 for (int i = ShowEntityS.Count - 1; i >= 0; i--)
                 {
-                    if (ShowEntityS[i].Visible) continue;
+                    if (ShowEntityS[i].Hidden) continue;
                     ShowEntityS[i].Draw(ge);
                     bool isOK = ge.isOK();
                     // An already selected entity is deselected only while Shift is held and the
@@ -1593,7 +1593,7 @@ namespace Snow
                 {
                     for (int i = ShowEntityS.Count - 1; i >= 0; i--)
                     {
-                        if (ShowEntityS[i].Visible) continue;
+                        if (ShowEntityS[i].Hidden) continue;
                         ShowEntityS[i].Draw(ge);
                         if (ge.isOK() && (filter == null || filter(ShowEntityS[i]))) break;
                     }
@@ -1622,7 +1622,7 @@ namespace Snow
             GeometryPick ge = new GeometryPick(mContext, DimTypeS, ClientRectangle.Width, ClientRectangle.Height, isL, new Bounds(leftTop, rightBottom));
             for (int i = EntityS.Count - 1; i >= 0; i--)
             {
-                if (EntityS[i].Visible || EntityS[i].isSelected || EntityS[i].GetType() == typeof(UnknownEntity)) continue;
+                if (EntityS[i].Hidden || EntityS[i].isSelected || EntityS[i].GetType() == typeof(UnknownEntity)) continue;
                 if (filter != null && !filter(EntityS[i])) continue;
                 EntityS[i].Draw(ge);
                 if (ge.isOK()) _Entitys2.Add(EntityS[i]);
@@ -2515,7 +2515,7 @@ namespace Snow
             foreach (Entity e in EntityS)
             {
                 //在这里可以判断说显示的图元才保存
-                if (!e.Visible&&!(e is UnknownEntity))
+                if (!e.Hidden&&!(e is UnknownEntity))
                 {
                     dwggeometry.SetMode(GMode.None);
                     dwggeometry.Draw(e);

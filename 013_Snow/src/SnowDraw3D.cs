@@ -250,7 +250,7 @@ namespace Snow
                         GL.glNewList(DrawID, GL.GL_COMPILE);
                         foreach (Entity e in EntityS)
                         {
-                            if (!e.Visible)
+                            if (!e.Hidden)
                             {
                                 g.SetColor(e.Color);
                                 e.Draw(g);
@@ -264,7 +264,7 @@ namespace Snow
             else
                 foreach (Entity e in EntityS)
                 {
-                    if (!e.Visible)
+                    if (!e.Hidden)
                     {
                         g.SetColor(e.Color);
                         e.Draw(g);

@@ -196,9 +196,9 @@ namespace Snow
                     Doc.EndRecord();
                 }
 
-                // DragEntity set Visible to true when the drag began. It is cleared here whether
+                // DragEntity set Hidden to true when the drag began. It is cleared here whether
                 // or not the entity moved.
-                Doc.Drag.entity.Visible = false;
+                Doc.Drag.entity.Hidden = false;
                 Doc.Drag = null;
                 
                 Doc.UpdateGrips();

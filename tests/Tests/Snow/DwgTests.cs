@@ -164,7 +164,7 @@ EOF
             {
                 c.AddEntity(new AcLine2D(new Point2d(0, 0), new Point2d(100, 0)) { Color = Color.Blue, Layer = "A" });
                 c.AddEntity(new AcText("C25", new Point3d(0, 50, 0), 100));
-                c.AddEntity(new AcLine2D(new Point2d(0, 0), new Point2d(0, 100)) { Visible = true });
+                c.AddEntity(new AcLine2D(new Point2d(0, 0), new Point2d(0, 100)) { Hidden = true });
                 c.SaveDWG(path);
             }
             using (var c = new Canvas())
