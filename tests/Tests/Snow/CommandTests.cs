@@ -376,7 +376,7 @@ namespace Tests.Snow
                 c.Click(40, -10);
                 c.RightClick();
                 c.Idle();
-                Assert.Single(c.EntityS.OfType<AcLine2D>().Where(l => l.Start.X == 50 && l.End.X == 50));
+                Assert.Single(c.EntityS.OfType<AcLine2D>(), l => l.Start.X == 50 && l.End.X == 50);
                 var horizontal = c.EntityS.OfType<AcLine2D>().Single(l => l.Start.Y == 0 && l.End.Y == 0);
                 Assert.Equal(0, System.Math.Max(horizontal.Start.X, horizontal.End.X), 6);
             }
