@@ -98,16 +98,15 @@ namespace Snow
                 if (i == 1) sp += offset;
                 if (i == 2) ep += offset;
                 if (i == 3) mp += offset;
-                Vector2d a = mp - sp, b = ep - sp;
-                double aa = a * a, bb = b * b, ab = a * b, det = 2 * (aa * bb - ab * ab);
+                var circle = Circle2d.CreatorCircle(sp, mp, ep);
                 // Three points in a line give no arc, and the arc stays as it was.
-                if (det == 0) return;
-                Point2d pc = sp + (a * (bb * (aa - ab) / det) + b * (aa * (bb - ab) / det));
+                if (circle == null) return;
+                Point2d pc = circle.Value.Circle;
                 Circle = pc.To3d();
-                Radius = (sp - pc).Length();
+                Radius = circle.Value.Radius;
                 // The arc runs counterclockwise, so when the mid point now lies clockwise the ends
                 // swap.
-                if (a % b < 0) { Point2d t = sp; sp = ep; ep = t; }
+                if ((mp - sp) % (ep - sp) < 0) { Point2d t = sp; sp = ep; ep = t; }
                 StartAngle = (sp - pc).Angle();
                 EndAngle = (ep - pc).Angle();
             }
