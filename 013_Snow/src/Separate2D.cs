@@ -167,8 +167,7 @@ namespace Snow
             }
             private double Depth(SEdge e)
             {
-                double c = (Next.Point.X - Prev.Point.X) * (e.Point.Y - Prev.Point.Y)
-                         - (Next.Point.Y - Prev.Point.Y) * (e.Point.X - Prev.Point.X);
+                double c = (Next.Point - Prev.Point) % (e.Point - Prev.Point);
                 return c * c;
             }
             private bool Contains(SEdge e)
