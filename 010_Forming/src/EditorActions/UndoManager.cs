@@ -33,8 +33,7 @@ namespace EditorActions {
 			for(int i=0;i<fs.Length;i++){
 				e[i] = new SnapshotAction(fs[i]);
 			}
-			undo.Push(e);
-			redo = new BoundedStack();
+			PushAction(e);
 		}
 
 		public void PushAction(ActionBatch e) {
