@@ -115,7 +115,7 @@ namespace BasePlate
 			// The collinear endpoints are ordered along lx and joined into consecutive lines.
 			Point2d o = lx.SP.Point;
 			Vector2d d = lx.EP.Point - o;
-			List<NPoint> sorted = plist2.OrderBy(k => { Vector2d w = k.Point - o; return w.X * d.X + w.Y * d.Y; }).ToList();
+			List<NPoint> sorted = plist2.OrderBy(k => (k.Point - o) * d).ToList();
 			NPoint last = sorted[0];
 			for(int i = 1; i < sorted.Count; i++)
 			{
