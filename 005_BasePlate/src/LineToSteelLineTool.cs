@@ -180,8 +180,6 @@ namespace BasePlate
                 double a = X % (lx.SP - MP);
                 double b = X % (lx.EP - MP);
                 if (a > 0 && b < 0 || a < 0 && b > 0) {
-                    a = X % (lx.SP - MP);
-                    b = X % (lx.EP - MP);
                     // For example, a=3 and b=-1 give c=0.75, which puts IP three quarters of the
                     // way from lx.SP to lx.EP.
                     double c = a / (a - b);

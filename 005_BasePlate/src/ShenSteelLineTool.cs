@@ -189,8 +189,6 @@ namespace BasePlate {
                 double  b = X %( lx.EP - MP);
                 // Only a strict sign change counts, so an end giving exactly zero does not.
                 if (a > 0 && b < 0 || a < 0 && b > 0) {
-                    a=X %( lx.SP - MP);
-                    b = X % (lx.EP - MP);
                     // For example, a=3 and b=-1 give c=0.75, which puts IP three quarters of the
                     // way from lx.SP.
                     double  c= a / (a - b);
