@@ -64,7 +64,7 @@ namespace Publics
                 if (!Directory.Exists(path))
                     Directory.CreateDirectory(path);
 
-                if (!DownloadFile("http://downloads.example/download/XiaoE_file_svr.exe", path, @"\" + "XiaoE_file_svr" + ".exe"))
+                if (!DownloadFile("https://downloads.example/download/XiaoE_file_svr.exe", path, @"\" + "XiaoE_file_svr" + ".exe"))
                     return;
                 Process p;
                 p = Process.Start(path + @"\" + "XiaoE_file_svr" + ".exe");

@@ -282,9 +282,9 @@ namespace BasePlate
 			System.IO.Directory.CreateDirectory(localPath);//创建目录
 			if (!System.IO.File.Exists(System.Windows.Forms.Application.StartupPath + "\\启动程序.exe"))
 			{
-				DownLoadFile(@"http://downloads.example/tools/Startup.exe", System.Windows.Forms.Application.StartupPath, "\\启动程序.exe");
+				DownLoadFile(@"https://downloads.example/tools/Startup.exe", System.Windows.Forms.Application.StartupPath, "\\启动程序.exe");
 			}
-			if (DownLoadFile(@"http://downloads.example/tools/XiaoE1.1.zip", localPath, fileName))
+			if (DownLoadFile(@"https://downloads.example/tools/XiaoE1.1.zip", localPath, fileName))
 			{
 				if (unZipFile(localPath + fileName, localPath))
 				{
