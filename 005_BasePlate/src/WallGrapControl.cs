@@ -168,7 +168,7 @@ namespace BasePlate
                 get { return (string)Utility.Option["墙钢筋图", "拉钩"]; }
                 set { Utility.Option["墙钢筋图", "拉钩"] = (BVal)WallGrap.LaGouFormat(value); }
             }
-            [EntityAttribute(Mark = 5)]
+            [EntityAttribute(Mark = 4)]
             [Category("水平筋")]
             [DisplayName("搭接长度")]
             public string DaJie

@@ -266,6 +266,12 @@ namespace Tests.BasePlate
                 b.Click(1500, 380);
                 b.Done();
                 Assert.Equal(300u, w.Width);
+                // The walls have no lap length: its row opens no menu, so no tie takes its value.
+                b.P.DaJie = "400";
+                grid.SelectedGridItem = rows.Cast<GridItem>().Single(i => i.Label == "搭接长度");
+                grid.ContextMenuStrip.Show(grid, new System.Drawing.Point(20, 20));
+                Pump();
+                Assert.False(grid.ContextMenuStrip.Visible);
             }
         }
 
