@@ -420,12 +420,14 @@ Partial Public Class CadTooL
 
 
         Dim MT As Matrix3d
-        ' Only the 大方 choice fills MT: a scale of SF along X with Y and Z unchanged and no
-        ' translation part.
-        If Horizontal_Vertical_SFx = 1 Then
+        ' 大方 scales by SF along X, 小方 along Y and 水平 along X and Y, with Z unchanged and no
+        ' translation part; a scale number scales by that number along all three.
+        If Horizontal_Vertical_SFx = 4 Then
+            MT = Matrix3d.Scaling(D, pp.Value)
+        Else
             Dim NL(15) As Double
-            NL(0) = SF
-            NL(5) = 1
+            NL(0) = If(Horizontal_Vertical_SFx = 2, 1, SF)
+            NL(5) = If(Horizontal_Vertical_SFx = 1, 1, SF)
             NL(10) = 1
             NL(15) = 1
             MT = New Matrix3d(NL)

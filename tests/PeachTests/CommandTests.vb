@@ -100,6 +100,21 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub ESD_scales_along_Y_along_X_and_Y_or_by_the_typed_scale()
+        Cad.Start("小方", P(0, 0), 2.0, Input.All)
+        Dim l = Cad.Add(New Line(P(100, 50), P(300, 50)))
+        Cad.Run("ESD")
+        Assert.Equal(P(100, 100), l.StartPoint)
+        Input.Add("水平", P(0, 0), 3.0, Input.All)
+        Cad.Run("ESD")
+        Assert.Equal(P(300, 300), l.StartPoint)
+        Input.Add("0.5", P(0, 0), 3.0, Input.All)
+        Cad.Run("ESD")
+        Assert.Equal(P(150, 150), l.StartPoint)
+        Assert.Equal(P(450, 150), l.EndPoint)
+    End Sub
+
+    <Fact>
     Public Sub ESD_ends_on_a_reply_that_is_neither_a_direction_nor_a_scale()
         Cad.Start("abc", P(0, 0), 2.0, Input.All)
         Dim l = Cad.Add(New Line(P(100, 50), P(300, 50)))
