@@ -70,7 +70,7 @@ get
                     first = (T)Convert.ChangeType(maxVal, typeof(T));
                     second = (T)Convert.ChangeType(minVal, typeof(T));
                 }
-                return new Bound2<T>(first, second, first, second);
+                return new Bound2<T>(first, first, second, second);
             }
         }
 

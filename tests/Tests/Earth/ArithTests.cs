@@ -32,6 +32,17 @@ namespace Tests.Earth
         }
 
         [Fact]
+        public void BoundInfinityIsEmptyUntilUpdated()
+        {
+            var b = Bound2<double>.Infinity;
+            Assert.True(b.IsEmpty);
+            b.Update(P(3, -2));
+            b.Update(P(1, 4));
+            Assert.Equal(new[] { 1.0, -2, 3, 4 }, new[] { b.Left, b.Bottom, b.Right, b.Top });
+            Assert.False(b.IsEmpty);
+        }
+
+        [Fact]
         public void FileOccupyTellsWhetherAFileOpensForWriting()
         {
             var path = Path.GetTempFileName();
