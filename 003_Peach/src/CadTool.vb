@@ -420,8 +420,8 @@ Partial Public Class CadTooL
 
 
         Dim MT As Matrix3d
-        ' 大方 scales by SF along X, 小方 along Y and 水平 along X and Y, with Z unchanged and no
-        ' translation part; a scale number scales by that number along all three.
+        ' 大方 scales by SF along X, 小方 along Y and 水平 along X and Y, with Z unchanged; a scale
+        ' number scales by that number along all three. Either way the base point stays in place.
         If Horizontal_Vertical_SFx = 4 Then
             MT = Matrix3d.Scaling(D, pp.Value)
         Else
@@ -431,6 +431,7 @@ Partial Public Class CadTooL
             NL(10) = 1
             NL(15) = 1
             MT = New Matrix3d(NL)
+            MT = Matrix3d.Displacement(pp.Value - pp.Value.TransformBy(MT)) * MT
         End If
         Using Acctr = CAD_Transaction
 

@@ -97,6 +97,10 @@ Public Class CommandTests
         Cad.Run("ESD")
         Assert.Equal(P(200, 50), l.StartPoint)
         Assert.Equal(P(600, 50), l.EndPoint)
+        Input.Add("大方", P(400, 0), 0.5, Input.All)
+        Cad.Run("ESD")
+        Assert.Equal(P(300, 50), l.StartPoint)
+        Assert.Equal(P(500, 50), l.EndPoint)
     End Sub
 
     <Fact>
