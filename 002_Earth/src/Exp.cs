@@ -399,7 +399,7 @@ namespace Earth
 						return 0;
 					}
 					++k;
-					double val = Eval(ref txt, ref k, true, ref err, variable, Ignore, op);
+					double val = Eval(ref txt, ref k, true, ref err, variable, Ignore, -1);
 					if (err != "")
 						return 0;
 					values.Add(val);

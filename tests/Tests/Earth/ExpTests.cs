@@ -13,6 +13,7 @@ namespace Tests.Earth
             Assert.Equal(34, Exp.Eval("x ^ 2 + y ^ 2 + 3 * x", ref err, false, "x", 3, "y", 4));
             Assert.Equal(5, Exp.Eval("p.X + max(p.y, 1)", ref err, false, "p", new Point(2, 3)));
             Assert.Equal(1, Exp.Eval("w >= 10 ? 1 : 0", ref err, false, "W", 12));
+            Assert.Equal(8, Exp.Eval("x > 0 ? (x + 1) * 2 : 0", ref err, false, "x", 3));
             Assert.Equal("", err);
         }
 
