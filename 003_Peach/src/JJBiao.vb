@@ -272,7 +272,7 @@ Public Structure Jb_Zj
             ElseIf Regex.IsMatch(value, RegStr2) Then
                 Dim m = Regex.Match(value, RegStr2)
                 ZJ = Val(m.Groups("2").Value) '直径
-                JB = Chr(64 + Val(m.Groups("1").Value)) '数料
+                JB = m.Groups("1").Value '数料
             End If
         End Set
         Get

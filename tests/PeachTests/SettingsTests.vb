@@ -65,5 +65,6 @@ Public Class SettingsTests
         Assert.Equal({4, 25, 2, 22, 150}, {v.SL1, CInt(v.ZJ1), v.SL2, CInt(v.ZJ2), v.JJ})
         Assert.Equal("4C25/2C22@150", v.ToString)
         Assert.True(New SL2_JB2_ZJ2_JJ("C25").isErr)
+        Assert.Equal("C25", New Jb_Zj("C25").Text)
     End Sub
 End Class
