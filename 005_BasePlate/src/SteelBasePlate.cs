@@ -370,7 +370,7 @@ namespace BasePlate
                     {
                         if (sres != "")
                             sres += '\n';
-                        sres += m.Groups[1].Value + m.Groups[3].Value + m.Groups[5].Value + "@" + m.Groups[7].Value;
+                        sres += m.Groups[2].Value + m.Groups[3].Value + m.Groups[4].Value + m.Groups[5].Value + "@" + m.Groups[7].Value;
                     }
                 }
             }
