@@ -488,11 +488,11 @@ namespace BasePlate
             {
                 if (string.IsNullOrWhiteSpace(text))
                     return "";
-                return text.Replace("|", "\r\n");
+                return text.Replace("\n", "\r\n");
             }
             set
             {
-                text = SetString(value.Replace("\r\n", "|"));
+                text = SetString(value.Replace("\r\n", "\n"));
             }
         }
         /// <summary>

@@ -281,9 +281,11 @@ namespace Tests.BasePlate
                 f.GetGripPoints(grips);
                 Near(0, 0, grips[0].Point.To2d());
                 Assert.Equal("F1", f.NumString);
-                // A description typed in the property grid is kept as count, grade, diameter @ spacing.
+                // A description typed in the property grid keeps each of its lines as count, grade, diameter @ spacing.
                 f.Text2 = "4C12 100";
                 Assert.Equal("4C12@100", f.Text2);
+                f.Text2 = "4C12@100\r\n2C8@200";
+                Assert.Equal("4C12@100\r\n2C8@200", f.Text2);
             }
         }
 
