@@ -358,7 +358,7 @@ namespace BasePlate
             // 4 is "0", are dropped, and the kept lines are joined with '\n'.
             if (string.IsNullOrWhiteSpace(v))
                 return "";
-            var isStr = @"((HPB|HRB|HRBF|CPB|CRB|JPB|JRB|KL|L)?(\d+)(Φ|A|B|C|D|\d|\w)(\d+)(@|\s*)(\d+))";
+            var isStr = @"((HPB|HRB|HRBF|CPB|CRB|JPB|JRB|KL|L)?(\d+)(Φ|A|B|C|D|[\u0082-\u0085]|\d|\w)(\d+)(@|\s*)(\d+))";
             var strs = v.Split('\n');
             var sres = "";
             foreach (var item in strs)

@@ -286,6 +286,9 @@ namespace Tests.BasePlate
                 Assert.Equal("4C12@100", f.Text2);
                 f.Text2 = "4C12@100\r\n2C8@200";
                 Assert.Equal("4C12@100\r\n2C8@200", f.Text2);
+                // One edited on the drawing comes with its grade as the grade's code, and is kept too.
+                f.ReceiveInput("4C12@100", 1);
+                Assert.Equal("4C12@100", JB.Replace(f.Text2, true));
             }
         }
 
