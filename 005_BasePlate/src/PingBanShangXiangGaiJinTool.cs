@@ -440,7 +440,7 @@ namespace BasePlate
 				// With a single spec, the text left after extraction decides which direction it
 				// belongs to.
 				bool ax = t.Contains("X1Y") || t.Contains("X2Y");
-				bool ay = t.Contains("X1") || t.Contains("X2");
+				bool ay = t.Replace("X1Y", "").Contains("X1") || t.Replace("X2Y", "").Contains("X2");
 
 				if (ax && ay)
 				{
