@@ -131,7 +131,7 @@ tstyle)
         Dim arrGeoData As New List(Of Object)
         Dim l_rb As ResultBuffer = Text.GetXDataForApplication(PENAME_A3)
         ' Only labels whose second xdata value equals 12 are read.
-        If l_rb.Cast(Of Object)().ElementAtOrDefault(1).Value <> 12 Then Exit Sub
+        If l_rb?.Cast(Of Object)().ElementAtOrDefault(1).Value <> 12 Then Exit Sub
         Dim SpecPat = "(æ|р)á(è.|т.|т.æ|рź)é"
         Dim Masalebrsc = ""
         Dim Zomebi = ""
@@ -171,7 +171,7 @@ tstyle)
     Public Shared Function BJdata(ByVal Text As DBText, ByRef len As Integer) As String
         Dim arrGeoData As New List(Of Object)
         Dim l_rb As ResultBuffer = Text.GetXDataForApplication(PENAME_A4)
-        If l_rb.Cast(Of Object)().ElementAtOrDefault(1).Value <> 12 Then Return ""
+        If l_rb?.Cast(Of Object)().ElementAtOrDefault(1).Value <> 12 Then Return ""
         Dim SpecPat = ""
         Dim Masalebrsc = ""
         Dim Zomebi = ""

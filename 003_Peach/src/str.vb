@@ -152,7 +152,7 @@ Public Class EMtext
         Dim MtextArr As String() = Text.Text.Split(Chr(13))
         Dim Ls As New List(Of String())
         Dim N As String = ""
-        If Text.GetXDataForApplication("GJFENG").Cast(Of Object).ElementAtOrDefault(1).Value <> 13 Then Exit Sub
+        If Text.GetXDataForApplication("GJFENG")?.Cast(Of Object).ElementAtOrDefault(1).Value <> 13 Then Exit Sub
         N = ""
         Dim Lm As New List(Of Draw_Mtext)
         Dim Flf = True

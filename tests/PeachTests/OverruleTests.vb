@@ -80,6 +80,9 @@ Public Class OverruleTests
         Assert.Contains(drawn, Function(s) s.Contains("text ""护栏"""))
         Assert.Contains(drawn, Function(s) s.Contains("text ""12+5"""))
         Assert.Equal("护栏 标注:评级 线型:A 12+5 30 12+5", Explode(m).Cast(Of DBText).Single.TextString)
+        Dim rows As New List(Of Object())
+        Peach.EMtext.GJFdata(New MText With {.Contents = "护栏\P标注:评级 线型:A 12+5 30"}, rows)
+        Assert.Empty(rows)
     End Sub
 
     Private Shared Function Beam() As Polyline
@@ -159,6 +162,10 @@ Public Class OverruleTests
         Cad.Start()
         Cad.Add(New DBText With {.TextString = "{C8|x}", .Position = P(1000, 500), .Height = 100, .TextStyleName = "Standard"}, Peach.PENAME_A6, 12)
         Assert.Contains(Regen(), Function(s) s.Contains("text ""C8"" at (1000,500,0)"))
+        Dim plain As New DBText With {.TextString = "{C8|x}"}, len = 0, specs As New Dictionary(Of String, List(Of Object))
+        Assert.Equal("", Peach.DrawaSteelText.BJdata(plain, len))
+        Peach.DrawaSteelText.GJFdata(plain, specs)
+        Assert.Empty(specs)
     End Sub
 
     <Fact>
