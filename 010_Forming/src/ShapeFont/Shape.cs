@@ -292,13 +292,17 @@ namespace ShapeFont
                     throw new Exception("没有形状 " + subcode + " 文件 " + font.FileName);
                 if (plotter.ConsumeSuppression())
                 {
-                    // This subshape is plotted separately from the origin in horizontal mode. Its
-                    // path is appended unconnected, and this plotter's position is unchanged.
+                    // This subshape is plotted separately from the origin in horizontal mode, then
+                    // scaled and moved to its origin. Its path is appended unconnected, and this
+                    // plotter's position is unchanged.
                     ShapePlotter sub = subshape.CreatePlotter(false);
                     int originX = geometry[offset + 4];
                     int originY = geometry[offset + 5];
                     float scaleX = (float)geometry[offset + 6] / (float)font.Width;
                     float scaleY = (float)geometry[offset + 7] / (float)font.Height;
+                    Pointf[] pts = sub.GetPath().Points();
+                    for (int i = 0; i < sub.GetPath().PointCount(); i++)
+                        pts[i] = new Pointf(originX + scaleX * pts[i].X, originY + scaleY * pts[i].Y);
                     plotter.AppendPath(sub.GetPath(), false);
                 }
                 subsize = 8;

@@ -119,6 +119,24 @@ namespace Tests.FormingCanvas
             Assert.Equal(new Pointf(8, 10), end);
             Assert.Equal(new System.Drawing.RectangleF(0, 0, 0, 10), strokes);
             Assert.Null(new Fonts.ShxFont(path).GetShape('A'));
+            // A big font's 'A' draws subshape 1, a 10-unit diagonal, at origin (5, 2) with width 40
+            // of the font's 20 and height 5 of its 10.
+            var big = new List<byte>(Encoding.ASCII.GetBytes("AutoCAD-86 bigfont 1.0\r\n\x1a"));
+            byte[][] defs = { new byte[] { 0, 10, 0, 0, 20, 0 }, new byte[] { 0, 0xA2, 0 }, new byte[] { 0, 7, 0, 0, 1, 5, 2, 40, 5, 0 } };
+            foreach (int v in new[] { 3, 0, 0 }) big.AddRange(BitConverter.GetBytes((ushort)v));
+            uint at = (uint)(big.Count + 8 * defs.Length);
+            for (int i = 0; i < defs.Length; i++)
+            {
+                big.AddRange(BitConverter.GetBytes((ushort)new[] { 0, 1, 65 }[i]));
+                big.AddRange(BitConverter.GetBytes((ushort)defs[i].Length));
+                big.AddRange(BitConverter.GetBytes(at));
+                at += (uint)defs[i].Length;
+            }
+            foreach (var d in defs) big.AddRange(d);
+            File.WriteAllBytes(path, big.ToArray());
+            var bigfont = new Fonts.ShxFont(path);
+            File.Delete(path);
+            Assert.Equal(new System.Drawing.RectangleF(5, 2, 20, 5), bigfont.GetShape('A').GetPath(false, out end).ToGraphicsPath().GetBounds());
             var shipped = new Fonts.ShxFont(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Fonts", "Tssdeng.shx"));
             Assert.NotNull(shipped.GetShape('A'));
         }
