@@ -120,11 +120,11 @@ namespace Publics {
 				if(0<ss){
 					TryPlay(LookupStrings.ResourceStrings.GetString(11424));
 					for(int i=0;i<ss;i++){
-						 if((string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDbText"){
-							  // Text entities are deleted only when sfsc is set and are never
-							  // parsed.
+						 if((string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDbPolyline"|| (string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDb2dPolyline") {
+							  // Polylines are deleted only when sfsc is set and are never
+							  // read.
 							  if(sfsc){DeleteEntity(GetSelectionItem(kseldd,i));}
-						 }else if((string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDbPolyline"|| (string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDb2dPolyline") {
+						 }else if((string)GetObjectName(GetSelectionItem(kseldd,i))=="AcDbText"){
 							currentEntity=(ToCAD.Entity)GetSelectionItem(kseldd,i);
 							string dmLabel1val = (string)TrimString(GetTextString(currentEntity));
 							dmLabel1val = ComposeFileName(dmLabel1val,GlobalSetup.LevelOneMark,GlobalSetup.LevelTwoMark,GlobalSetup.LevelThreeMark,GlobalSetup.LevelFourMark);
