@@ -1004,7 +1004,7 @@ namespace EvvaNor
                     }
                     if (ssmc.Contains("孔") && Regex.IsMatch(ssmc, "\\d"))
                     {
-                        Match match = Regex.Match(ssmc, "^(\\d+\\.?\\d{0,})X([^XxX×*]+)^[01]$");
+                        Match match = Regex.Match(ssmc, "^(\\d+\\.?\\d{0,})X([^XxX×*]+)[01]$");
                         ks = int.Parse(match.Groups[1].Value);
                         tiao = match.Groups[2].Value;//孔选梁
                         blu = true;
