@@ -80,6 +80,8 @@ namespace EvvaNor
             if (!Regex.IsMatch(ResultBox.Text, pattern))
             {
                 MessageBox.Show("请正确输入内容！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                e.Cancel = true;
+                return;
             }
             // Copies the width part back so WidthBox matches ResultBox.
             WidthBox.Text = DataGridViewHelper.TextSplit(ResultBox.Text, "/", 0);

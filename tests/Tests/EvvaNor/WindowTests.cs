@@ -174,6 +174,12 @@ namespace Tests.EvvaNor
                 DataTables.Ui.Call(f, "ResultBox_Validating", f, new System.ComponentModel.CancelEventArgs());
                 Application.DoEvents();
                 Assert.Equal(new[] { "提示" }, w.Replies.Captions);
+                // It is also rejected: the entry stays in its box and the width is not overwritten.
+                var leave = new System.ComponentModel.CancelEventArgs();
+                DataTables.Ui.Field<TextBox>(f, "ResultBox").Text = "2b0/10";
+                DataTables.Ui.Call(f, "ResultBox_Validating", f, leave);
+                Assert.True(leave.Cancel);
+                Assert.Equal("260", DataTables.Ui.Field<TextBox>(f, "WidthBox").Text);
             }
         }
 
