@@ -59,7 +59,7 @@ namespace EvvaNor
 			// used below.
 			SetImageIndex(node, imageGroup * 2);
 			SetSelectedImageIndex(node, imageGroup * 2 + 1);
-			if (StringNotEquals(PathParts[0], StringTable.StringTable.GetString(3458)) && StringEquals(PathParts[3], "")) {
+			if (StringNotEquals(PathParts[0], StringTable.StringTable.GetString(3458)) && depth == level && StringEquals(PathParts[3], "")) {
 				parentNode = GetNodeParent(parentNode);
 			}
 			if (StringEquals(PathParts[0], StringTable.StringTable.GetString(3464))) {

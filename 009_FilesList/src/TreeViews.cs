@@ -798,7 +798,7 @@ namespace FilesList
             if (cop[3] != "") imag = 3; //文件
             Ntv.ImageIndex = imag * 2;
             Ntv.SelectedImageIndex = imag * 2 + 1;
-            if (cop[0] != "0" && cop[3] == "") SelectedNode = SelectedNode.Parent; //如果复制的是栋，区段，则父节点
+            if (cop[0] != "0" && ji0 == ji1 && cop[3] == "") SelectedNode = SelectedNode.Parent; //如果同级粘贴区段等，则父节点
             if (cop[0] == "0")
             {
                 Nodes.Add(Ntv);

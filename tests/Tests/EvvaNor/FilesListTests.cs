@@ -106,6 +106,12 @@ namespace Tests.EvvaNor
             Menu("1号楼", "粘贴");
             Assert.True(File.Exists(Data + "/1号楼-复件/一区/承台.emb"));
             Assert.Equal(new[] { "一区", "新增区段1" }, Node("1号楼-复件").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
+
+            // A section pasted onto its building goes inside it, on disk and in the tree.
+            Menu("1号楼\\一区", "复制");
+            Menu("1号楼", "粘贴");
+            Assert.True(File.Exists(Data + "/1号楼/一区-复件/承台.emb"));
+            Assert.Equal(new[] { "一区", "一区-复件", "新增区段1" }, Node("1号楼").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
         }
 
         [Fact]

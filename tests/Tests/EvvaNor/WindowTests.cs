@@ -75,6 +75,26 @@ namespace Tests.EvvaNor
         }
 
         [Fact]
+        public void TheMenuPastesACopiedSectionIntoABuilding()
+        {
+            using (Window w = new Window())
+            {
+                TreeNode from = w.Form.Tree.Nodes.Cast<TreeNode>().First(n => n.Text == "1号楼"), to = w.Form.Tree.Nodes.Cast<TreeNode>().First(n => n.Text == "2号楼");
+                // A section as the tree shows it, on the folder its path names: with the stand-in the
+                // template folder's hidden name ends with no separator.
+                from.Nodes.Add("一区");
+                Directory.CreateDirectory(w.Root + "1号楼/一区");
+                w.Form.Tree.SelectedNode = from.Nodes[0];
+                w.Menu("刷新文件");
+                w.Form.Tree.SelectedNode = to;
+                w.Menu("新建文件");
+                // The copy's name takes the hidden suffix ("#3470").
+                Assert.Equal(new[] { "一区#3470" }, to.Nodes.Cast<TreeNode>().Select(n => n.Text));
+                Assert.Empty(w.Replies.Captions);
+            }
+        }
+
+        [Fact]
         public void TheMenuTurnsCheckBoxesOnAndOff()
         {
             using (Window w = new Window())
