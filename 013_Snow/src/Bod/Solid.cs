@@ -261,32 +261,32 @@ namespace Snow.Bod
                 SPointType type;
                 // The cut runs over the overlap of the two segments: it starts at the later start
                 // and ends at the earlier end.
-                if (Lb.StartDist > La.StartDist)
+                if (Lb.StartDist >= La.StartDist)
                 {
                     dis = Lb.StartDist;
-                    type = Lb.MiddleType;
+                    type = Lb.StartType;
                     pt = Lb.StartPos;
                 }
                 else
                 {
                     dis = La.StartDist;
-                    type = Lb.StartType;
+                    type = Lb.MiddleType;
                     pt = La.StartPos;
                 }
 
                 double dis1;
                 Point3d pt1;
                 SPointType type1;
-                if (Lb.EndDist < La.EndDist)
+                if (Lb.EndDist <= La.EndDist)
                 {
                     dis1 = Lb.EndDist;
-                    type1 = Lb.MiddleType;
+                    type1 = Lb.EndType;
                     pt1 = Lb.EndPos;
                 }
                 else
                 {
                     dis1 = La.EndDist;
-                    type1 = Lb.EndType;
+                    type1 = Lb.MiddleType;
                     pt1 = La.EndPos;
                 }
 

@@ -146,6 +146,34 @@ namespace Tests.Snow
             }
         }
 
+        static global::Snow.Bod.Solid Triangle(Point3d a, Point3d b, Point3d c)
+        {
+            var s = new global::Snow.Bod.Solid();
+            var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            typeof(global::Snow.Bod.Solid).GetField("mPoints", flags).SetValue(s, new[] { a, b, c });
+            typeof(global::Snow.Bod.Solid).GetField("mIndexs", flags).SetValue(s, new[] { 0, 1, 2 });
+            return s;
+        }
+
+        [Fact]
+        public void SolidUnionCutsAFaceAlongTheOverlapOfTheCrossingSegments()
+        {
+            // The upright triangle crosses the flat one's plane from (-1.5,-1.5) to (1.5,1.5); the flat
+            // one holds (0,0) to (2,2) of that line, so the cut runs from its corner to (1.5,1.5) inside it.
+            var u = global::Snow.Bod.Solid.Union(
+                Triangle(new Point3d(-2, -2, -1), new Point3d(2, 2, -1), new Point3d(0, 0, 3)),
+                Triangle(new Point3d(0, 0, 0), new Point3d(4, 0, 0), new Point3d(0, 4, 0)));
+            var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            var p = (Point3d[])typeof(global::Snow.Bod.Solid).GetField("mPoints", flags).GetValue(u);
+            var ix = (int[])typeof(global::Snow.Bod.Solid).GetField("mIndexs", flags).GetValue(u);
+            var flat = new List<double>();
+            for (int i = 2; i < ix.Length; i += 3)
+                if (p[ix[i - 2]].Z == 0 && p[ix[i - 1]].Z == 0 && p[ix[i]].Z == 0)
+                    flat.Add(System.Math.Round(((p[ix[i - 1]] - p[ix[i - 2]]) % (p[ix[i]] - p[ix[i - 2]])).Length() / 2, 6));
+            // Three pieces round the inner end, none of them empty.
+            Assert.Equal(new[] { 2.0, 3, 3 }, flat.OrderBy(a => a));
+        }
+
         [Fact]
         public void TextOfOnlyALineBreakMeasuresAndPicks()
         {
