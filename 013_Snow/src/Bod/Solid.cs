@@ -468,21 +468,21 @@ namespace Snow.Bod
                 {
                     tris[0] = new STriangle(face[0], np1, np2, face.Normal);
                     tris[1] = new STriangle(np1, face[1], np2, face.Normal);
-                    tris[2] = new STriangle(face[0], face[1], np1, face.Normal);
+                    tris[2] = new STriangle(face[1], face[2], np2, face.Normal);
                     tris[3] = new STriangle(face[2], face[0], np2, face.Normal);
                 }
                 else if (endPoint.Equals(face[1]))
                 {
                     tris[0] = new STriangle(face[1], np1, np2, face.Normal);
                     tris[1] = new STriangle(np1, face[2], np2, face.Normal);
-                    tris[2] = new STriangle(face[1], face[2], np1, face.Normal);
+                    tris[2] = new STriangle(face[2], face[0], np2, face.Normal);
                     tris[3] = new STriangle(face[0], face[1], np2, face.Normal);
                 }
                 else
                 {
                     tris[0] = new STriangle(face[2], np1, np2, face.Normal);
                     tris[1] = new STriangle(np1, face[0], np2, face.Normal);
-                    tris[2] = new STriangle(face[2], face[0], np1, face.Normal);
+                    tris[2] = new STriangle(face[0], face[1], np2, face.Normal);
                     tris[3] = new STriangle(face[1], face[2], np2, face.Normal);
                 }
                 return tris;

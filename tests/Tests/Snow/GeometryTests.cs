@@ -158,20 +158,26 @@ namespace Tests.Snow
         [Fact]
         public void SolidUnionCutsAFaceAlongTheOverlapOfTheCrossingSegments()
         {
+            // The areas of the pieces the flat triangle is cut into by an upright one.
+            IEnumerable<double> Flat(global::Snow.Bod.Solid upright)
+            {
+                var u = global::Snow.Bod.Solid.Union(upright, Triangle(new Point3d(0, 0, 0), new Point3d(4, 0, 0), new Point3d(0, 4, 0)));
+                var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+                var p = (Point3d[])typeof(global::Snow.Bod.Solid).GetField("mPoints", flags).GetValue(u);
+                var ix = (int[])typeof(global::Snow.Bod.Solid).GetField("mIndexs", flags).GetValue(u);
+                var flat = new List<double>();
+                for (int i = 2; i < ix.Length; i += 3)
+                    if (p[ix[i - 2]].Z == 0 && p[ix[i - 1]].Z == 0 && p[ix[i]].Z == 0)
+                        flat.Add(System.Math.Round(((p[ix[i - 1]] - p[ix[i - 2]]) % (p[ix[i]] - p[ix[i - 2]])).Length() / 2, 6));
+                return flat.OrderBy(a => a);
+            }
             // The upright triangle crosses the flat one's plane from (-1.5,-1.5) to (1.5,1.5); the flat
-            // one holds (0,0) to (2,2) of that line, so the cut runs from its corner to (1.5,1.5) inside it.
-            var u = global::Snow.Bod.Solid.Union(
-                Triangle(new Point3d(-2, -2, -1), new Point3d(2, 2, -1), new Point3d(0, 0, 3)),
-                Triangle(new Point3d(0, 0, 0), new Point3d(4, 0, 0), new Point3d(0, 4, 0)));
-            var flags = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
-            var p = (Point3d[])typeof(global::Snow.Bod.Solid).GetField("mPoints", flags).GetValue(u);
-            var ix = (int[])typeof(global::Snow.Bod.Solid).GetField("mIndexs", flags).GetValue(u);
-            var flat = new List<double>();
-            for (int i = 2; i < ix.Length; i += 3)
-                if (p[ix[i - 2]].Z == 0 && p[ix[i - 1]].Z == 0 && p[ix[i]].Z == 0)
-                    flat.Add(System.Math.Round(((p[ix[i - 1]] - p[ix[i - 2]]) % (p[ix[i]] - p[ix[i - 2]])).Length() / 2, 6));
-            // Three pieces round the inner end, none of them empty.
-            Assert.Equal(new[] { 2.0, 3, 3 }, flat.OrderBy(a => a));
+            // one holds (0,0) to (2,2) of that line, so the cut runs from its corner to (1.5,1.5) inside it:
+            // three pieces round the inner end, none of them empty.
+            Assert.Equal(new[] { 2.0, 3, 3 }, Flat(Triangle(new Point3d(-2, -2, -1), new Point3d(2, 2, -1), new Point3d(0, 0, 3))));
+            // A cut from (2.5,1) inside to (3,1) on the long edge: four pieces round the inner end that
+            // cover the whole triangle.
+            Assert.Equal(new[] { 0.25, 0.75, 2, 5 }, Flat(Triangle(new Point3d(2, 1, -1), new Point3d(6, 1, -1), new Point3d(4, 1, 3))));
         }
 
         [Fact]
