@@ -200,6 +200,8 @@ namespace Tests.EvvaNor
                 DataTables.Ui.Call(f, "ResultBox_Validating", f, leave);
                 Assert.True(leave.Cancel);
                 Assert.Equal("260", DataTables.Ui.Field<TextBox>(f, "WidthBox").Text);
+                // Put right, so the form can close.
+                DataTables.Ui.Field<TextBox>(f, "ResultBox").Text = "260/10";
             }
         }
 
