@@ -164,7 +164,7 @@ Public Class EMtext
         Next
         If Ls.Count = 0 Then Exit Sub
         If N <> "" Then
-            Dim N2 As String = "(\(+[0-9A-Z]{1,5}\)+)"
+            Dim N2 As String = "\(+([0-9A-Z]{1,5})\)+"
             Dim I1, I2 As Integer
             If Regex.IsMatch(N, N2) Then
                 Dim MM = Regex.Match(N, N2)

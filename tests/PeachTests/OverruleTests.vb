@@ -83,6 +83,9 @@ Public Class OverruleTests
         Dim rows As New List(Of Object())
         Peach.EMtext.GJFdata(New MText With {.Contents = "护栏\P标注:评级 线型:A 12+5 30"}, rows)
         Assert.Empty(rows)
+        ' A title's bracketed count raises each row's first value.
+        Peach.EMtext.GJFdata(Cad.Add(New MText With {.Contents = "护栏(3)\P标注:评级 线型:A 12+5 30"}, "GJFENG", 13), rows)
+        Assert.Equal("12\^3", CType(rows.Single()(1), List(Of String())).Single()(4))
     End Sub
 
     Private Shared Function Beam() As Polyline
