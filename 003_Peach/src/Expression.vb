@@ -229,10 +229,10 @@ Public Class Expression
         Dim JpName As String = ""
         Dim Lc As String = ""
         Dim data As String
-        Dim pattern As String = "例-集\d-\d-\d\s*;"
+        Dim pattern As String = "例-(\S+-)?集\d-\d-\d\s*;"
         If Text.RegularExpressions.Regex.IsMatch(Txt, pattern) Then
-            Dim Mh As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Txt, "例-((?<Suo>\S+)-)集(?<ji>\d+)-(?<Jm>\d+)-(?<js>\d+)\s*;")
-            Txt = New Text.RegularExpressions.Regex("例-集\d-\d-\d\s*;").Replace(Txt, "", 1)
+            Dim Mh As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Txt, "例-((?<Suo>\S+)-)?集(?<ji>\d+)-(?<Jm>\d+)-(?<js>\d+)\s*;")
+            Txt = New Text.RegularExpressions.Regex(pattern).Replace(Txt, "", 1)
             JpName = Mh.Groups("Suo").Value
             If Mh.Groups("ji").Value <> "" Then
                 Lc = "集" & Val(Mh.Groups("ji").Value) & "-W"

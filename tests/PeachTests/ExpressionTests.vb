@@ -19,4 +19,10 @@ Public Class ExpressionTests
         Expression.SetValue(d, "偏距：", "150")
         Assert.Equal("150", Expression.GetValue(d, "偏距："))
     End Sub
+
+    <Fact>
+    Public Sub LjData_reads_the_atlas_marker_with_or_without_its_prefix()
+        Assert.StartsWith("A;集1-W;", Expression.LjData("例-A-集1-2-3; KL1"))
+        Assert.StartsWith("集2-W;", Expression.LjData("例-集2-2-3; KL1"))
+    End Sub
 End Class
