@@ -968,7 +968,7 @@ namespace EvvaNor
                     c_Text = qdtModify[i];
                     string ssmc = c_Text.TextString.Trim();
                     bool blu = false;
-                    string pattern1 = "^^JLZ|JLT|ZYH|1$";
+                    string pattern1 = "^(JLZ|JLT|ZYH|1)$";
                     if (Regex.IsMatch(ssmc, pattern1))
                     {
                         Match match1 = Regex.Match(ssmc, pattern1);

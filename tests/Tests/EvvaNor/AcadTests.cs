@@ -70,12 +70,15 @@ namespace Tests.EvvaNor
         public void ReadsTheHoleCountAndStripOfABeamLabel()
         {
             var label = ToCAD.Document.AddText("2X孔选梁1", new[] { 0.0, 0 }, 100);
+            ToCAD.Document.AddText("JLT", new[] { 500.0, 0 }, 100);
             Input.Add(Input.All);
             string gjmc = "", tiao = "";
             int sl = 0, ks = 0;
             float b = 0, h = 0;
             acad.MB_PickBeamData(ref gjmc, ref sl, ref ks, ref tiao, ref b, ref h, 3);
             Assert.Equal((2, "孔选梁", 3), (ks, tiao, label.Color));
+            // Only a whole type token names the member; the label's last digit does not.
+            Assert.Equal("JLT", gjmc);
         }
 
         [Fact]
