@@ -47,12 +47,23 @@ namespace EvvaNor
         /// <param name="e"></param>
         private void CalculateButton_Click(object sender, EventArgs e)
         {
-            double length = double.Parse(LengthBox.Text);
-            double width = double.Parse(WidthBox.Text);
-            double height = double.Parse(HeightBox.Text);
-            double rise = double.Parse(RiseBox.Text);
-            // ResultBox holds "width/stepCount", so index 1 is the step count; "270/11" gives 11.
-            int stepCount = int.Parse(DataGridViewHelper.TextSplit(ResultBox.Text, "/", 1));
+            double length, width, height, rise;
+            int stepCount, count;
+            try
+            {
+                length = double.Parse(LengthBox.Text);
+                width = double.Parse(WidthBox.Text);
+                height = double.Parse(HeightBox.Text);
+                rise = double.Parse(RiseBox.Text);
+                // ResultBox holds "width/stepCount", so index 1 is the step count; "270/11" gives 11.
+                stepCount = int.Parse(DataGridViewHelper.TextSplit(ResultBox.Text, "/", 1));
+                count = int.Parse(CountBox.Text);
+            }
+            catch (FormatException)
+            {
+                MessageBox.Show("请正确输入内容！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                return;
+            }
             // Inputs are in millimetres. Dividing by 1000 gives metres, e.g. length 300 and width
             // 270 give sqrt(162900)/1000 ≈ 0.404.
             double slopeLength = Math.Round(Math.Sqrt(length * length + width * width) / 1000d, 3);
@@ -66,7 +77,7 @@ namespace EvvaNor
             string volumeText = Math.Round(length / 1000d * width / 1000d * height / 1000d, 3) + "*" + stepCount;
             string widthText = "(" + (width / 1000d) + "*" + stepCount + ")*" + (height / 1000d);
 
-            GridTemplate.DataToDataGridView(dgv, false, NameBox.Text, int.Parse(CountBox.Text),
+            GridTemplate.DataToDataGridView(dgv, false, NameBox.Text, count,
                 slabText + "+" + stepText + "+" + slopeText,
                 areaText + "+" + volumeText,
                 widthText, "");

@@ -202,6 +202,13 @@ namespace Tests.EvvaNor
                 Assert.Equal("260", DataTables.Ui.Field<TextBox>(f, "WidthBox").Text);
                 // Put right, so the form can close.
                 DataTables.Ui.Field<TextBox>(f, "ResultBox").Text = "260/10";
+                // An empty box is pointed out too, and no row is added.
+                int rows = g.RowCount;
+                DataTables.Ui.Field<TextBox>(f, "HeightBox").Text = "";
+                DataTables.Ui.Field<Button>(f, "CalculateButton").PerformClick();
+                Application.DoEvents();
+                Assert.Equal(new[] { "提示", "提示", "提示" }, w.Replies.Captions);
+                Assert.Equal(rows, g.RowCount);
             }
         }
 
