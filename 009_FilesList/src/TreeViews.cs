@@ -383,12 +383,13 @@ namespace FilesList
                     Delete(SelectedNode); //删物理目录
 
                     // SelectedNode is read again after the removal. If it names an existing sheet
-                    // file, that sheet is opened; otherwise the grid is emptied and the label asks
-                    // for a sheet.
+                    // file, that sheet is opened; otherwise, once the open sheet's file is gone
+                    // too, the grid is emptied and the label asks for a sheet.
                     nodePath = "";
                     selectNodePath(this, SelectedNode); //取path
                     if (!File.Exists(gjbPath + nodePath + ".emb"))
                     {
+                        if (File.Exists(gjbPath + m_setup.Open_path + ".emb")) return;
                         label_lbmc.Text = "请打开料表";
                         dgv1.Rows.Clear();
                     }

@@ -112,6 +112,12 @@ namespace Tests.EvvaNor
             Menu("1号楼", "粘贴");
             Assert.True(File.Exists(Data + "/1号楼/一区-复件/承台.emb"));
             Assert.Equal(new[] { "一区", "一区-复件", "新增区段1" }, Node("1号楼").Nodes.Cast<TreeNode>().Select(n => n.Text).OrderBy(s => s));
+
+            // Deleting a section leaves the open sheet, and its grid, open.
+            string open = form.Tree.label_lbmc.Text;
+            form.Grid.Rows.Add("梁", 2, "1", "1", "");
+            Menu("1号楼\\新增区段1", "删除");
+            Assert.Equal(new object[] { open, "梁" }, new[] { form.Tree.label_lbmc.Text, form.Grid[0, 0].Value });
         }
 
         [Fact]
