@@ -298,10 +298,12 @@ namespace Grand
                 return null;
             }
             // Touching circles, outside or inside, within m_precision give one point on the line
-            // of centres.
+            // of centres, away from the other centre when this circle touches the larger one from
+            // inside.
             if (Math.Abs(b - A.Radius - Radius) < m_precision || Math.Abs(b - Math.Abs(A.Radius - Radius)) < m_precision)
             {
-                var p = Center + d / b * Radius;
+                var p = (A.Radius > Radius && Math.Abs(b - (A.Radius - Radius)) < m_precision)
+                    ? Center - d / b * Radius : Center + d / b * Radius;
                 return new Pointf[] { p };
             }
             // Circles too far apart or one inside the other return null.

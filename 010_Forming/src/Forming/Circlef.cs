@@ -27,9 +27,11 @@ namespace Forming {
                 return null;
             }
 
-            // When the circles touch, the single point lies on the center line at this radius.
+            // When the circles touch, the single point lies on the center line at this radius,
+            // away from the other center when this circle touches the larger one from inside.
             if (Math.Abs(vl - A.Radius - this.Radius) < zero || Math.Abs(vl - Math.Abs(A.Radius - this.Radius)) < zero) {
-                Pointf pt = this.Center + vec / vl * this.Radius;
+                Pointf pt = (A.Radius > this.Radius && Math.Abs(vl - (A.Radius - this.Radius)) < zero)
+                    ? this.Center - vec / vl * this.Radius : this.Center + vec / vl * this.Radius;
                 return new Pointf[] { pt };
             } else if (vl > A.Radius + this.Radius || vl < Math.Abs(A.Radius - this.Radius)) {
                 return null;

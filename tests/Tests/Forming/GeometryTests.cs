@@ -28,6 +28,8 @@ namespace Tests.FormingCanvas
                 Near(0, (t - circle.Center) * (pt - t));
             }
             Assert.Null(circle.Tangent(new Pointf(3, 0)));
+            // A small circle touching a larger one from inside meets it on its far side.
+            Assert.Equal(new Pointf(-2, 0), new Circlef(new Pointf(0, 0), 2).Intersections(new Circlef(new Pointf(3, 0), 5)).Single());
         }
 
         [Fact]
@@ -47,6 +49,8 @@ namespace Tests.FormingCanvas
             var hit = quarter.Intersect(new SLine(new Pointf(-20, 5), new Pointf(20, 5))).Single();
             Near(8.660254f, hit.X);
             Assert.Null(quarter.Intersect(new SLine(new Pointf(-20, 9), new Pointf(-1, 9))));
+            var left = new ArcLine(new Pointf(0, 0), 2, (float)Math.PI / 2, (float)Math.PI * 3 / 2);
+            Assert.Equal(new Pointf(-2, 0), left.Intersect(new ArcLine(new Pointf(3, 0), 5, (float)Math.PI / 2, (float)Math.PI * 3 / 2)).Single());
             var cross = new SLine(new Pointf(0, 0), new Pointf(10, 10)).Intersect(new SLine(new Pointf(0, 10), new Pointf(10, 0)));
             Assert.Equal(new Pointf(5, 5), cross.Single());
         }

@@ -98,6 +98,7 @@ namespace Tests.Grand
             var two = new Circlef(new Pointf(0, 0), 5).Intersections(new Circlef(new Pointf(6, 0), 5));
             Assert.Equal(3f, two[0].X, 4);
             Assert.Equal(8f, Math.Abs(two[0].Y - two[1].Y), 4);
+            Assert.Equal(-2f, new Circlef(new Pointf(0, 0), 2).Intersections(new Circlef(new Pointf(3, 0), 5))[0].X, 4);
 
             var tg = new Circlef(new Pointf(0, 0), 3).Tangent(new Pointf(5, 0));
             Assert.Equal(2, tg.Length);
