@@ -173,7 +173,8 @@ namespace Forming {
 
 				// 单交点情形
 				if (Math.Abs(n - sa.Radius - Radius) < 1E-10 || Math.Abs(n - Math.Abs(sa.Radius - Radius)) < 1E-10) {
-					Pointf pt = Center + cv / (float)n * Radius;
+					Pointf pt = (sa.Radius > Radius && Math.Abs(n - (sa.Radius - Radius)) < 1E-10)
+						? Center - cv / (float)n * Radius : Center + cv / (float)n * Radius;
 					if (Contains(pt) && sa.Contains(pt)) {
 						return new Pointf[] { pt };
 					} else {
