@@ -262,9 +262,9 @@ namespace Earth
 		}
 
 		/// <summary>
-		/// Splits the arguments at commas and evaluates each one as its own expression with the
-		/// same variables. The depth count stops a ')' that closes a nested group from ending the
-		/// list. An empty argument, "()" included, sets err.
+		/// Splits the arguments at commas outside nested groups and evaluates each one as its own
+		/// expression with the same variables. The depth count stops a ',' or a ')' inside a nested
+		/// group from ending an argument or the list. An empty argument, "()" included, sets err.
 		/// </summary>
 		static object[] Parameter(ref string txt, ref int k, ref string err, object[] variable, bool Ignore)
 		{
@@ -274,7 +274,7 @@ namespace Earth
 			while (k < txt.Length)
 			{
 				char ch = txt[k++];
-				if (ch == ',')
+				if (ch == ',' && braces == 0)
 				{
 					if (str.Length == 0)
 					{

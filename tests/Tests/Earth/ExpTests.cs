@@ -14,6 +14,7 @@ namespace Tests.Earth
             Assert.Equal(5, Exp.Eval("p.X + max(p.y, 1)", ref err, false, "p", new Point(2, 3)));
             Assert.Equal(1, Exp.Eval("w >= 10 ? 1 : 0", ref err, false, "W", 12));
             Assert.Equal(8, Exp.Eval("x > 0 ? (x + 1) * 2 : 0", ref err, false, "x", 3));
+            Assert.Equal(8, Exp.Eval("max(pow(2, 3), 5)", ref err, false));
             Assert.Equal("", err);
         }
 
