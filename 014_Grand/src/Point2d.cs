@@ -272,9 +272,9 @@ namespace Grand
         {
             if (ExpRegex == null)
             {
-                // Matches only unsigned decimals with an optional '.' fraction. The first match
+                // Matches decimals with an optional minus sign and '.' fraction. The first match
                 // anywhere in the text is used.
-                ExpRegex = new Regex("(?<X>\\d+(\\.\\d+)?)\\s*[,]\\s*(?<Y>\\d+(\\.\\d+)?)");
+                ExpRegex = new Regex("(?<X>-?\\d+(\\.\\d+)?)\\s*[,]\\s*(?<Y>-?\\d+(\\.\\d+)?)");
             }
             return ExpRegex;
         }

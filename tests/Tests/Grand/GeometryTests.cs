@@ -15,6 +15,8 @@ namespace Tests.Grand
             // points and vectors
             var p = new Point2d(1, 0).Rotate(new Point2d(0, 0), Math.PI / 2);
             Assert.True(p == new Point2d(0, 1));
+            Point2d typed = "(-3.5, -2)";
+            Assert.True(typed == new Point2d(-3.5, -2));
             Assert.Equal(3 * Math.PI / 2, new Vector2d(0, -1).Angle(), 9);
             Assert.Equal(new Vector2d(0, 1).X, new Vector2d(1, 0).Rotate90().X);
             Assert.True(Point2d.SlopesEquals(new Point2d(0, 0), new Point2d(2, 2), new Point2d(5, 5)));
