@@ -48,7 +48,7 @@ namespace Grand.控件
             }
             /// <summary>
             /// Builds a list node from the public properties of obj that are both readable and
-            /// writable.
+            /// writable and carry a display name.
             /// </summary>
             public static NodeBase Create(object obj)
             {
@@ -60,17 +60,17 @@ namespace Grand.控件
                     if (p.CanRead && p.CanWrite)
                     {
                         DisplayNameAttribute p_type = (DisplayNameAttribute)Attribute.GetCustomAttribute(p, typeof(DisplayNameAttribute));
-                        if (p_type != null && p_type.DisplayName == "")
+                        if (p_type != null && p_type.DisplayName != "")
                         {
                             // TypeCode values below Boolean are Empty, Object and DBNull.
                             if (Type.GetTypeCode(p.PropertyType) < TypeCode.Boolean)
                             { AttrNode list = new AttrNode(obj, p, p_type.DisplayName); r.Add(list); }
-                            else if (obj is System.Collections.IEnumerable)
+                            else if (p.GetValue(obj, null) is System.Collections.IEnumerable)
                             {
                                 NodeList list = new NodeList();
-                                System.Collections.IEnumerable enu = (System.Collections.IEnumerable)obj;
-                                // Recurses into each element of obj, adding one child list per
-                                // element.
+                                System.Collections.IEnumerable enu = (System.Collections.IEnumerable)p.GetValue(obj, null);
+                                // Recurses into each element of the property's value, adding one
+                                // child list per element.
                                 foreach (object o in enu) list.Add(Create(o));
                                 r.Add(list);
                             }
