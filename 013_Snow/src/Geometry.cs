@@ -1614,7 +1614,7 @@ namespace Snow
 
         /// <summary>
         /// Only this exact type changes GL state. Derived geometries leave the colour and depth
-        /// test untouched.
+        /// test untouched. EndBlendColor turns the depth test back on in 3D, where frames use it.
         /// </summary>
         public static void SetBlendColor(Geometry g,Color c)
         {
@@ -1630,6 +1630,7 @@ namespace Snow
             if (g.GetType() == typeof(Geometry))
             {
                 GL.glDisable(GL.GL_BLEND);
+                if (g.is3D) GL.glEnable(GL.GL_DEPTH_TEST);
             }
         }
     }

@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Grand;
 using Snow;
@@ -8,6 +9,9 @@ namespace Tests.Snow
 {
     public class View3DTests
     {
+        [DllImport("libGL.so.1")]
+        static extern byte glIsEnabled(uint cap);
+
         class View : SnowDraw3D
         {
             public void Drag(int dx, int dy)
@@ -32,6 +36,15 @@ namespace Tests.Snow
                 v.Drag(30, 0);
                 var after = v.mContext.modelMatrax * new Point3d(100, 0, 0);
                 Assert.True((after - before).Length() > 10, "a 30 px drag turns the view");
+
+                // A translucent colour's depth-test pause ends with its blend.
+                v.mContext.Start3D(v.ClientRectangle);
+                var g = new Geometry(null) { is3D = true };
+                Geometry.SetBlendColor(g, Color.FromArgb(128, Color.Red));
+                Geometry.EndBlendColor(g);
+                bool depth = glIsEnabled(0x0B71) != 0;
+                v.mContext.End3D();
+                Assert.True(depth);
             }
         }
     }
