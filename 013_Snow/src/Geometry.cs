@@ -696,7 +696,9 @@ namespace Snow
 
         public virtual void FillPolyline(IList<PolyPoint> ps, int type, double zoom)
         {
-            if (0 < type && type < 4)
+            // Types 1 and 3 hatch the bulged outline itself. Type 2's hatch and the solid fill
+            // take the outline with its arcs expanded into points.
+            if (type == 1 || type == 3)
             {
                 GL.glBegin(GL.GL_LINES);
                 switch (type)
@@ -745,7 +747,7 @@ namespace Snow
                         pts.Add(ps[j].To2d());
                     j = i++;
                 }
-                FillPolyline(pts);
+                FillPolyline(pts, type, zoom);
             }
         }
 

@@ -772,12 +772,12 @@ namespace Snow
 
         public override void FillPolyline(IList<PolyPoint> ps, int type, double zoom)
         {
-            if (!(0 < type && type < 4))
+            if (!(type == 1 || type == 3))
             {
                 List<Point2d> ps2 = new List<Point2d>();
                 // j trails i and starts at the last vertex, so every vertex pairs with the next
                 // one, wrapping round. An empty list adds nothing, and FillPolyline then returns
-                // at once.
+                // at once. Type 2 hatches the expanded outline; other types fill it.
                 for (int i = 0, j = ps.Count - 1; i < ps.Count; j = i++)
                 {
                     if (ps[j].C != 0)
@@ -788,7 +788,7 @@ namespace Snow
                     }
                     else ps2.Add(ps[j].To2d());
                 }
-                FillPolyline(ps2);
+                if (type == 2) FillPolyline(ps2, type, zoom); else FillPolyline(ps2);
                 return;
             }
 

@@ -196,5 +196,14 @@ namespace Tests.Snow
                 Assert.Empty(c.SeleEntityS);
             }
         }
+
+        [Fact]
+        public void ABulgedOutlineHatchedWithTypeTwoIsPickedOnItsHatch()
+        {
+            // Without a context a world unit is 100 pixels: (50, 50) falls at pixel (5100, -4900).
+            var pick = new GeometryPick(null, null, 200, 200, false, new Bounds(new Point(4100, -5900), new Point(6100, -3900)));
+            pick.FillPolyline(new[] { new PolyPoint(0, 0, 0), new PolyPoint(100, 0, 0.5), new PolyPoint(100, 100, 0), new PolyPoint(0, 100, 0) }, 2, 1);
+            Assert.True(pick.isOK());
+        }
     }
 }
