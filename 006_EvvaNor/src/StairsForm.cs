@@ -55,7 +55,8 @@ namespace EvvaNor
                 width = double.Parse(WidthBox.Text);
                 height = double.Parse(HeightBox.Text);
                 rise = double.Parse(RiseBox.Text);
-                // ResultBox holds "width/stepCount", so index 1 is the step count; "270/11" gives 11.
+                // ResultBox holds "width/stepCount", so index 1 is the step count; "270/11" gives
+                // 11.
                 stepCount = int.Parse(DataGridViewHelper.TextSplit(ResultBox.Text, "/", 1));
                 count = int.Parse(CountBox.Text);
             }
