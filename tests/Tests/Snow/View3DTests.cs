@@ -42,7 +42,7 @@ namespace Tests.Snow
                 var g = new Geometry(null) { is3D = true };
                 Geometry.SetBlendColor(g, Color.FromArgb(128, Color.Red));
                 Geometry.EndBlendColor(g);
-                bool depth = glIsEnabled(0x0B71) != 0;
+                bool depth = glIsEnabled(GL.GL_DEPTH_TEST) != 0;
                 v.mContext.End3D();
                 Assert.True(depth);
             }
