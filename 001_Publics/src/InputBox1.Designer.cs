@@ -113,6 +113,7 @@ namespace Publics
 
 		private void OK_Button_Click(object sender, EventArgs e)
 		{
+			DialogResult = DialogResult.OK;
 			Close();
 		}
 
@@ -141,7 +142,8 @@ namespace Publics
             ofrm.StartPosition = FormStartPosition.Manual;
             ofrm.Left = Left;
             ofrm.Top = Top;
-            ofrm.ShowDialog();
+            // Only OK returns the text; Cancel, Escape and the close box return nothing.
+            if (ofrm.ShowDialog() != DialogResult.OK) ofrm.Input1.Text = string.Empty;
             return Conversions.ToString(ofrm.Input1.Text);
 		}
 
@@ -161,7 +163,8 @@ namespace Publics
             {
                 ofrm.Input1.Text = DefaultResponse;
             }
-            ofrm.ShowDialog();
+            // Only OK returns the text; Cancel, Escape and the close box return nothing.
+            if (ofrm.ShowDialog() != DialogResult.OK) ofrm.Input1.Text = string.Empty;
             return Conversions.ToString(ofrm.Input1.Text);
 		}
 

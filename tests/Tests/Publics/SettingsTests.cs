@@ -52,12 +52,14 @@ namespace Tests.Publics
             Assert.Equal(1.5f, EssInfo.time);
         }
 
-        private static string Answer(bool ok, string typed)
+        /// <summary>Types into the box, then presses the named button, or the close box when none is named.</summary>
+        private static string Answer(string button, string typed)
         {
             Tests.BasePlate.Ui.OnDialog(box =>
             {
                 ((TextBox)Tests.BasePlate.Ui.Get(box, "Input1")).Text = typed;
-                ((Button)Tests.BasePlate.Ui.Get(box, ok ? "OK_Button" : "Cancel_Button")).PerformClick();
+                if (button == null) box.Close();
+                else ((Button)Tests.BasePlate.Ui.Get(box, button)).PerformClick();
             });
             return InputBox1.ShowInputBox(10, 20, "编号", "输入编号", "A1");
         }
@@ -65,8 +67,9 @@ namespace Tests.Publics
         [Fact]
         public void InputBoxGivesTheTextOrNothingOnCancel()
         {
-            Assert.Equal("KZ3", Answer(true, "KZ3"));
-            Assert.Equal("", Answer(false, "KZ3"));
+            Assert.Equal("KZ3", Answer("OK_Button", "KZ3"));
+            Assert.Equal("", Answer("Cancel_Button", "KZ3"));
+            Assert.Equal("", Answer(null, "KZ3"));
         }
     }
 }
