@@ -254,10 +254,10 @@ public static Bound2<T> operator +(Bound2<T> p, Vector2<T> v)
         [MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 public static Bound2<T> operator *(Bound2<T> p, double z)
         {
-            T x1 = (T)Operators.MultiplyObject(p.X1, z);
-            T y1 = (T)Operators.MultiplyObject(p.Y1, z);
-            T x2 = (T)Operators.MultiplyObject(p.X2, z);
-            T y2 = (T)Operators.MultiplyObject(p.Y2, z);
+            T x1 = (T)Convert.ChangeType(Operators.MultiplyObject(p.X1, z), typeof(T));
+            T y1 = (T)Convert.ChangeType(Operators.MultiplyObject(p.Y1, z), typeof(T));
+            T x2 = (T)Convert.ChangeType(Operators.MultiplyObject(p.X2, z), typeof(T));
+            T y2 = (T)Convert.ChangeType(Operators.MultiplyObject(p.Y2, z), typeof(T));
             return new Bound2<T>(x1, y1, x2, y2);
         }
 

@@ -29,6 +29,9 @@ namespace Tests.Earth
             Assert.Equal(new[] { 10.0, 20, 12, 21 }, new[] { b.Left, b.Bottom, b.Right, b.Top });
             b = b - new Vector2<double>(10, 20);
             Assert.Equal(new[] { 0.0, 0, 2, 1 }, new[] { b.Left, b.Bottom, b.Right, b.Top });
+            // A box of whole numbers scaled by a double stays a box of whole numbers.
+            var w = new Bound2<int>(new Point2<int>(1, 2), new Point2<int>(3, 4)) * 2.0;
+            Assert.Equal(new[] { 2, 4, 6, 8 }, new[] { w.Left, w.Bottom, w.Right, w.Top });
         }
 
         [Fact]
