@@ -71,8 +71,8 @@ namespace Earth
 		/// </summary>
 		static double GetVal(ref string txt, ref int k)
 		{
-			int p = 0;
-			int q = 0;
+			double p = 0;
+			double q = 0;
 			int n = 0;
 			bool pz = true;
 			while (k < txt.Length)

@@ -15,6 +15,8 @@ namespace Tests.Earth
             Assert.Equal(1, Exp.Eval("w >= 10 ? 1 : 0", ref err, false, "W", 12));
             Assert.Equal(8, Exp.Eval("x > 0 ? (x + 1) * 2 : 0", ref err, false, "x", 3));
             Assert.Equal(8, Exp.Eval("max(pow(2, 3), 5)", ref err, false));
+            Assert.Equal(3000000000.5, Exp.Eval("3000000000.5", ref err, false));
+            Assert.Equal(0.12345678901, Exp.Eval("0.12345678901", ref err, false), 12);
             Assert.Equal("", err);
         }
 
