@@ -552,14 +552,14 @@ namespace EvvaNor
         private float GetNumeric(Entity ent)
         {
             float result = 0;
-            // MText and MLeader use their override text only when it is purely numeric, and fall
-            // back to the measured value otherwise. Entity types not listed here return 0.
-            if (ent.ObjectName == "AcDbMText")
+            // Dimensions, MText and MLeader use their override text only when it is purely numeric,
+            // and fall back to the measured value otherwise. Entity types not listed here return 0.
+            if (ent.ObjectName == "AcDbMText" || ent.ObjectName.EndsWith("Dimension"))
             {
                 Entity e = ent;
                 string qwz = e.TextOverride;
                 if (qwz != "" && Regex.IsMatch(qwz, "^\\d+(\\.\\d+)?$"))
-                    result = int.Parse(qwz);
+                    result = float.Parse(qwz);
                 else
                     result = (float)e.Measurement();
             }
@@ -568,7 +568,7 @@ namespace EvvaNor
                 Entity e = ent;
                 string qwz = e.TextOverride;
                 if (qwz != "" && Regex.IsMatch(qwz, "^\\d+(\\.\\d+)?$"))
-                    result = int.Parse(qwz);
+                    result = float.Parse(qwz);
                 else
                     result = (float)e.Measurement();
             }
@@ -648,7 +648,7 @@ namespace EvvaNor
                     }
                 }
                 //去重
-                list.DefaultView.Sort = "型号";
+                list.DefaultView.Sort = "型号, 类型";
                 // ToTable copies the rows in sorted order. The merging below edits only this copy,
                 // not list.
                 DataTable newTable = list.DefaultView.ToTable();
@@ -1136,7 +1136,7 @@ namespace EvvaNor
                 if (str.Contains("/"))
                     num = Publics.Acad.RoundToMultiple((double)float.Parse(str), 1);
                 else
-                    num = int.Parse(str);
+                    num = Publics.Acad.RoundToMultiple(double.Parse(str), 1);
             }
             return num;
         }

@@ -58,11 +58,12 @@ namespace Tests.EvvaNor
         [Fact]
         public void CountsLabelledItemsAndMergesTheSameText()
         {
-            foreach (var (text, x) in new[] { ("GG80-12", 0.0), ("GG80-12", 500.0), ("GG100", 1000.0), ("TB1", 1500.0) })
+            // Equal labels are merged even with another label of their model between them.
+            foreach (var (text, x) in new[] { ("GG80-12", 0.0), ("GG80-10", 250.0), ("GG80-12", 500.0), ("GG100", 1000.0), ("TB1", 1500.0) })
                 ToCAD.Document.AddText(text, new[] { x, 0 }, 100);
             Input.Add(Input.All, "GG");
             DataTable t = acad.QuantityStatistics();
-            Assert.Equal(new[] { "GG100|GG100|0|1", "GG80-12|GG80|12|2" },
+            Assert.Equal(new[] { "GG100|GG100|0|1", "GG80-10|GG80|10|1", "GG80-12|GG80|12|2" },
                 t.Rows.Cast<DataRow>().Select(r => r["类型"] + "|" + r["型号"] + "|" + r["数量"] + "|" + r["去重后数量"]));
         }
 
