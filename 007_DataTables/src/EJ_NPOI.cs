@@ -594,7 +594,7 @@ namespace DataTables
                 {
                     // Sheets without a header cell containing "uid:" are skipped, because the uid
                     // and the related keys come from that cell.
-                    if (headerRow.GetCell(j).StringCellValue.Contains("uid:"))
+                    if (("" + headerRow.GetCell(j)).Contains("uid:"))
                     {
                         strMessage = headerRow.GetCell(j).StringCellValue;
                         break;
@@ -616,7 +616,7 @@ namespace DataTables
                 {
                     for (int i1 = 0; i1 < max; i1++)
                     {
-                        if (headerRow.GetCell(i1).StringCellValue.Contains(head[j]))
+                        if (("" + headerRow.GetCell(i1)).Contains(head[j]))
                         {
                             columnIndex[j] = i1; //第j个表头对应的列数
                             break;

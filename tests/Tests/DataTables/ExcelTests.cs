@@ -100,7 +100,8 @@ namespace Tests.DataTables
             ISheet sheet = book.CreateSheet("Sheet1");
             string[] heads = { "Hpic", "ID&uid:42&bianhao:7", "DSCP", "DSUOM", "Quantity", "Pupr", "quanW", "Prmny", "Laupr", "LaumnyA", "LaumnyB" };
             IRow head = sheet.CreateRow(2);
-            for (int i = 0; i < heads.Length; i++) head.CreateCell(i).SetCellValue(heads[i]);
+            // The first header cell is left undefined, as a sheet without a picture column has it.
+            for (int i = 1; i < heads.Length; i++) head.CreateCell(i).SetCellValue(heads[i]);
             IRow label = sheet.CreateRow(3);
             label.CreateCell(0).SetCellValue("一、基础");
             IRow bar = sheet.CreateRow(4);
