@@ -670,8 +670,9 @@ namespace DataTables
                     ascRecord1++;
                 }
             }
+            // A piece longer than the stock cannot be cut from it, so it stays out of the plan.
             var motherRoot2 = (from d2 in _01_list
-                               where (d2.Num > 0)
+                               where (d2.Num > 0 && d2.Name < value)
                                orderby d2.Name descending
                                select d2).ToList();
             foreach (model _04_model in motherRoot2)
