@@ -1332,11 +1332,12 @@ namespace Snow
             // Background display and snap threads read EntityS, so they are stopped before the
             // list changes.
             SetShowEntityS_Thread_Stop();
-            // A null filter empties the document without undo records and without touching the
-            // selection or grips.
+            // A null filter empties the document and the shown list without undo records and
+            // without touching the selection or grips.
             if (F == null)
             {
                 EntityS.Clear();
+                ShowEntityS.Clear();
                 Created(null);
                 Commit();
                 return;
@@ -2487,6 +2488,10 @@ namespace Snow
             ClearSeleEntityS();
             SeleEntitySFast = null;
             SetState();
+            // The undo history refers to the entities of the drawing being replaced.
+            L_RevokeS.Clear();
+            R_RevokeS.Clear();
+            CurrentRevoke = null;
             // EntityS is cleared in place and refilled, so a list handed in through LoadEntityS or
             // SetEntityS is emptied too.
             EntityS.Clear();        //清空已存在的图元集

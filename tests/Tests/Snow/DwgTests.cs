@@ -145,7 +145,13 @@ EOF
             string saved = Temp("saved.dxf");
             using (var c = new Canvas())
             {
+                // A deletion made before the opening is not undone into the opened drawing.
+                c.AddEntity(new AcLine2D(new Point2d(0, 0), new Point2d(50, 0)));
+                c.Draw();
+                c.Pick(25, 0);
+                c.Key(Keys.Delete);
                 Assert.True(c.OpenDwg(Temp("plan.dxf", Plan)));
+                c.PushRecord();
                 AssertPlan(c);
                 c.SaveDWG(saved);
             }
