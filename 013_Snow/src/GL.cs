@@ -168,6 +168,9 @@ namespace Snow
 
 		[DllImport("Glu32.dll")]
 		public static extern IntPtr gluNewQuadric();
+
+		[DllImport("Glu32.dll")]
+		public static extern void gluDeleteQuadric(IntPtr state);
 		
 		/// <summary>
 		/// There is one overload for each delegate type because GLU calls each callback with the

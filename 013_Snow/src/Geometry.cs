@@ -75,7 +75,7 @@ namespace Snow
             if (!is3D) GL.glColor4ub(LastColor_R, LastColor_G, LastColor_B, LastColor_A);
             else
             {
-                float[] rgb = new[] { LastColor_R, LastColor_G, LastColor_B, 1f };
+                float[] rgb = new[] { LastColor_R / 255f, LastColor_G / 255f, LastColor_B / 255f, 1f };
                 GL.glMaterialfv(GL.GL_FRONT, GL.GL_EMISSION, rgb);
             }
         }
@@ -93,7 +93,7 @@ namespace Snow
             if (!is3D) GL.glColor4ub(r, g, b, a);
             else
             {
-                float[] rgb = new[] { r, g, b, 1f };
+                float[] rgb = new[] { r / 255f, g / 255f, b / 255f, 1f };
                 GL.glMaterialfv(GL.GL_FRONT, GL.GL_EMISSION, rgb);
             }
         }
@@ -111,7 +111,7 @@ namespace Snow
             if (!is3D) GL.glColor3ub(r, g, b);
             else
             {
-                float[] rgb = new []{ r, g, b ,1f};
+                float[] rgb = new []{ r / 255f, g / 255f, b / 255f ,1f};
                 GL.glMaterialfv(GL.GL_FRONT,GL.GL_EMISSION,rgb);
             }
         }
@@ -1282,7 +1282,9 @@ namespace Snow
                 GL.glPushMatrix();
                 GL.glTranslated(sp.X, sp.Y, sp.Z);
                 GL.glRotated(-ag, vd.X, vd.Y, vd.Z);
-                GL.gluCylinder(GL.gluNewQuadric(), sr, er, h, div, 1);
+                IntPtr quadric = GL.gluNewQuadric();
+                GL.gluCylinder(quadric, sr, er, h, div, 1);
+                GL.gluDeleteQuadric(quadric);
                 GL.glPopMatrix();
             }
         }
@@ -1605,11 +1607,11 @@ namespace Snow
 
         public void SetMaterial(System.Drawing.Color c)
         {
-            // In 3D the colour goes to the front emission material, with alpha scaled to 0 to 1.
+            // In 3D the colour goes to the front emission material, with each channel scaled to 0 to 1.
             if (!is3D) SetColor(c);
             else
             {
-                var rgb = new float[]{c.R,c.G,c.B,c.A / 255.0f };
+                var rgb = new float[]{c.R / 255.0f,c.G / 255.0f,c.B / 255.0f,c.A / 255.0f };
                 GL.glMaterialfv(GL.GL_FRONT, GL.GL_EMISSION, rgb);
             }
         }

@@ -11,6 +11,8 @@ namespace Tests.Snow
     {
         [DllImport("libGL.so.1")]
         static extern byte glIsEnabled(uint cap);
+        [DllImport("libGL.so.1")]
+        static extern void glGetMaterialfv(uint face, uint pname, float[] values);
 
         class View : SnowDraw3D
         {
@@ -43,8 +45,13 @@ namespace Tests.Snow
                 Geometry.SetBlendColor(g, Color.FromArgb(128, Color.Red));
                 Geometry.EndBlendColor(g);
                 bool depth = glIsEnabled(GL.GL_DEPTH_TEST) != 0;
+                // A colour's channels reach the emission material on OpenGL's 0 to 1 scale.
+                g.SetColor(Color.FromArgb(204, 102, 51));
+                float[] emission = new float[4];
+                glGetMaterialfv(GL.GL_FRONT, GL.GL_EMISSION, emission);
                 v.mContext.End3D();
                 Assert.True(depth);
+                Assert.Equal(new[] { 0.8f, 0.4f, 0.2f, 1f }, emission);
             }
         }
     }
