@@ -35,8 +35,8 @@ namespace Grand
 
         /// <summary>
         /// Writes one scalar or list element preceded by a space. Strings are quoted, and each
-        /// embedded quote gets a backslash that ReadString turns back into a quote: a"b is written
-        /// as "a\"b". Other type codes write only the space.
+        /// embedded quote or backslash gets a backslash that ReadString removes: a"b\ is written
+        /// as "a\"b\\". Other type codes write only the space.
         /// </summary>
         private void InString(int t, StringBuilder bf, object v)
         {
@@ -54,7 +54,7 @@ namespace Grand
                 {
                     for (int i = 0; i < str.Length; i++)
                     {
-                        if (str[i] == '\"') bf.Append('\\');
+                        if (str[i] == '\"' || str[i] == '\\') bf.Append('\\');
                         bf.Append(str[i]);
                     }
                 }
@@ -476,9 +476,9 @@ namespace Grand
         }
 
         /// <summary>
-        /// Skips the opening quote and stops at the first quote not preceded by a backslash. An
-        /// escaped quote overwrites the backslash already appended, so "a\"b" yields a"b. A missing
-        /// closing quote throws.
+        /// Skips the opening quote and stops at the first quote that no backslash escapes. A
+        /// backslash before a quote or a backslash is dropped, so "a\"b\\" yields a"b\; any other
+        /// backslash is kept, as in "C:\a". A missing closing quote throws.
         /// </summary>
         private static object ReadString(LBuilder n)
         {
@@ -486,15 +486,9 @@ namespace Grand
             n.ReadChar();
             while (n.GetChar() > '\0')
             {
-                if (n.GetChar() == '\"')
-                {
-                    if (n.GetChar(-1) != '\\') break;
-                    bf[bf.Length - 1] = n.ReadChar();
-                }
-                else
-                {
-                    bf.Append(n.ReadChar());
-                }
+                if (n.GetChar() == '\"') break;
+                if (n.GetChar() == '\\' && (n.GetChar(1) == '\"' || n.GetChar(1) == '\\')) n.ReadChar();
+                bf.Append(n.ReadChar());
             }
             if (n.GetChar() != '"') throw new ArithmeticException("字符串没有引号:" + n.Ptr);
             n.ReadChar();
@@ -504,8 +498,7 @@ namespace Grand
 
     /// <summary>
     /// Cursor over the text; reading or peeking past the end returns '\0' instead of throwing.
-    /// GetChar(-1) is used only after a character has been consumed, so the index stays
-    /// non-negative.
+    /// GetChar(i) peeks i characters ahead; a negative i must not reach before the start.
     /// </summary>
     internal class LBuilder
     {

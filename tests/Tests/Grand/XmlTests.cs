@@ -61,6 +61,7 @@ namespace Tests.Grand
             var p = new PropertyValue(path);
             p.SetValue("层高", 3000);
             p.SetValue("name", "B 区");
+            p.SetValue("folder", "D:\\料表\\\"新\"\\");
             p.SetValue("ratio", 0.25);
             p.SetValue("on", true);
             p.SetValue("list", new List<int> { 1, 2 });
@@ -71,6 +72,7 @@ namespace Tests.Grand
             Assert.Equal(3, q.Version);
             Assert.Equal(3000, q.GetValue<int>("层高"));
             Assert.Equal("B 区", q.GetValue<string>("name"));
+            Assert.Equal("D:\\料表\\\"新\"\\", q.GetValue<string>("folder"));
             Assert.Equal(0.25, q.GetValue<double>("ratio"));
             Assert.True(q.GetValue<bool>("on"));
             Assert.Equal(new[] { 1, 2 }, q.GetValue<int[]>("list"));
