@@ -125,6 +125,9 @@ Partial Public Class CadTooL
 
                 Dim Eobj As DBObject = AcTrans.GetObject(SelObj.ObjectId, OpenMode.ForRead)
                 MsgBox(Eobj.GetType.Name)
+                If Eobj.ExtensionDictionary.IsNull Then
+                    Continue For
+                End If
 
                 ' This lists two levels of the extension dictionary, showing each inner entry's
                 ' key and object type.
@@ -684,9 +687,9 @@ Partial Public Class CadTooL
                             LocH = 2
                             LocV = 1
                     End Select
-                    ' For left-column attachments the first baseline is placed one text height
+                    ' For top-row attachments the first baseline is placed one text height
                     ' below Location.
-                    If LocH = 0 Then
+                    If LocV = 0 Then
                         AY -= TextH
                     End If
                     Dim TX As Double = 0
@@ -704,6 +707,7 @@ Partial Public Class CadTooL
                         ALists(i) = (New Regex("[A-Za-z0-9]\.")).Replace(ALists(i), "").Trim
                         If ALists(i) <> "" Then
                             Dim DBtext As New DBText
+                            DBtext.SetDatabaseDefaults()
                             DBtext.Position = New Point3d(AX, AY, 0)
                             DBtext.Height = TextH
                             DBtext.TextString = ALists(i)
@@ -719,7 +723,6 @@ Partial Public Class CadTooL
                                 DBtext.VerticalMode = LocV
                                 DBtext.AlignmentPoint = DBtext.Position
                             End If
-                            DBtext.SetDatabaseDefaults()
                             BlockTableRecord.AppendEntity(DBtext)
                             AcTrans.AddNewlyCreatedDBObject(DBtext, True)
                         End If

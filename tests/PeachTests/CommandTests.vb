@@ -47,8 +47,10 @@ Public Class CommandTests
         Dim inner As New DBDictionary
         CType(l.ExtensionDictionary.GetObject(OpenMode.ForWrite), DBDictionary).SetAt("ACAD_XREC", inner)
         inner.SetAt("R1", New Xrecord)
+        ' A line without an extension dictionary shows its type alone.
+        Cad.Add(New Line(P(0, 100), P(10, 100)))
         Cad.Run("ESele")
-        Assert.Equal(2, Cad.Windows.Count)
+        Assert.Equal(3, Cad.Windows.Count)
     End Sub
 
     <Fact>
@@ -179,11 +181,18 @@ Public Class CommandTests
     <Fact>
     Public Sub ECTEXT_turns_each_note_line_into_a_text_without_its_number()
         Cad.Start(Input.All)
-        Cad.Add(New MText With {.Contents = "1.第一行\P2.第二行", .Location = P(0, 3000), .TextHeight = 250})
+        Cad.Add(New MText With {.Contents = "1.第一行\P2.第二行", .Location = P(0, 3000), .TextHeight = 250, .Layer = "说明", .ColorIndex = 3})
+        ' The first baseline sits a text height below a top attachment, and on a middle one.
+        Cad.Add(New MText With {.Contents = "顶", .Location = P(0, 6000), .TextHeight = 250, .Attachment = AttachmentPoint.TopCenter})
+        Cad.Add(New MText With {.Contents = "中", .Location = P(0, 9000), .TextHeight = 250, .Attachment = AttachmentPoint.MiddleLeft})
         Cad.Run("ECTEXT")
         Assert.Empty(Cad.All(Of MText))
-        Assert.Equal({"第一行", "第二行"}, Cad.All(Of DBText).Select(Function(t) t.TextString))
-        Assert.Equal(2750.0, Cad.All(Of DBText).First.Position.Y)
+        Dim texts = Cad.All(Of DBText)
+        Assert.Equal({"第一行", "第二行", "顶", "中"}, texts.Select(Function(t) t.TextString))
+        Assert.Equal(2750.0, texts(0).Position.Y)
+        Assert.Equal({"说明", "说明"}, texts.Take(2).Select(Function(t) t.Layer))
+        Assert.Equal(3, texts(0).ColorIndex)
+        Assert.Equal({5750.0, 9000.0}, texts.Skip(2).Select(Function(t) t.AlignmentPoint.Y))
     End Sub
 
     <Fact>
