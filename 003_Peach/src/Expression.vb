@@ -38,7 +38,7 @@ Public Class Expression
         If Text.RegularExpressions.Regex.IsMatch(txt, pattern) Then
             Dim Mh As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(txt, pattern)
             txt = New Text.RegularExpressions.Regex(pattern, Text.RegularExpressions.RegexOptions.IgnoreCase).Replace(txt, "", 1)
-            Dim S As String = Mh.Value.Replace("变", "")
+            Dim S As String = Mh.Groups("name").Value
             S = S.Replace(";", "")
             Return S.ToUpper
         End If

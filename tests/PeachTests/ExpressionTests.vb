@@ -10,11 +10,14 @@ Public Class ExpressionTests
     End Sub
 
     <Fact>
-    Public Sub GetChang2_reads_each_code_and_GetValue_the_value_SetValue_wrote()
+    Public Sub GetChang_and_GetChang2_read_each_code_and_GetValue_the_value_SetValue_wrote()
         Dim cd1, cd2 As Integer, cd3 As Integer = 9, m As String = Nothing
         Dim t = "变 1 2 A;"
         Assert.Equal(2, Expression.GetChang2(t, cd1, cd2, cd3, m))
         Assert.Equal({1, 2, 0}, {cd1, cd2, cd3})
+        t = "KL1 变 b ;"
+        Assert.Equal("B", Expression.GetChang(t))
+        Assert.Equal("KL1", t)
         Dim d = ""
         Expression.SetValue(d, "偏距：", "150")
         Assert.Equal("150", Expression.GetValue(d, "偏距："))
