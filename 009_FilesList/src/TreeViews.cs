@@ -304,7 +304,16 @@ namespace FilesList
                 if (!e.Node.Name.Contains(".emb"))
                 {
                     if (!Directory.Exists(newpath))
+                    {
                         Directory.Move(gjbPath + nodePath, newpath);
+                        // The node's key, and the open sheet when it lies inside, follow the folder.
+                        e.Node.Name = nodeParentPath + e.Label;
+                        if (m_setup.Open_path.StartsWith(nodePath + "\\"))
+                        {
+                            m_setup.Open_path = nodeParentPath + e.Label + m_setup.Open_path.Substring(nodePath.Length);
+                            label_lbmc.Text = m_setup.Open_path.Replace("\\", "》");
+                        }
+                    }
                     else
                     {
                         MessageBox.Show("名称不能相同！ ", "命名出错", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
@@ -366,8 +375,12 @@ namespace FilesList
                 else if (e.ClickedItem.Text == "刷新")
                 {
                     // The current order is saved before the rebuild, so the rebuild keeps it,
-                    // including nodes added since the last save.
+                    // including nodes added since the last save. The open sheet is reloaded, so
+                    // its edits are offered for saving first.
                     ToDatatable();
+                    if (TableSetup.bool_save && MessageBox.Show(label_lbmc.Text + " 已修改是否保存？  ", "保存提示",
+                            MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk) == DialogResult.Yes)
+                        dgv1.SaveTable(dgv1, m_setup.Open_path, "");
                     RefreshTreeView();
                 }
                 else if (e.ClickedItem.Text.Contains("新增"))
@@ -553,7 +566,8 @@ namespace FilesList
             Directory.CreateDirectory(path);
             TreeNode Node = new TreeNode();
             Node.Text = itemText + i;
-            Node.Name = path;
+            // Keys are relative to the data folder, as the tree built from the folders gives them.
+            Node.Name = itemText == "新增栋号" ? Node.Text : SelectedNode.Name + "\\" + Node.Text;
             Node.ImageIndex = imagIndex;
             Node.SelectedImageIndex = imagIndex + 1;
             if (itemText == "新增栋号")
@@ -794,7 +808,7 @@ namespace FilesList
             //复制到树view
             TreeNode Ntv = new TreeNode();
             Ntv.Text = name;
-            Ntv.Name = path2;
+            Ntv.Name = path2.Replace(gjbPath, "");
             int imag = SelectedNode.Level;
             if (cop[3] != "") imag = 3; //文件
             Ntv.ImageIndex = imag * 2;

@@ -118,6 +118,19 @@ namespace Tests.EvvaNor
             form.Grid.Rows.Add("梁", 2, "1", "1", "");
             Menu("1号楼\\新增区段1", "删除");
             Assert.Equal(new object[] { open, "梁" }, new[] { form.Tree.label_lbmc.Text, form.Grid[0, 0].Value });
+
+            // Renaming the section that holds the open sheet takes the open sheet along.
+            Menu("1号楼\\一区", "重命名");
+            Window.EndEdit(form.Tree, "二区");
+            Assert.Equal(new[] { "1号楼》二区》新增数据表1", "1号楼\\二区\\新增数据表1" }, new[] { form.Tree.label_lbmc.Text, form.Tree.m_setup.Open_path });
+
+            // Statistics head a new or a pasted building with its own name.
+            Menu("1号楼", "新增栋号");
+            foreach (string building in new[] { "新增栋号1", "1号楼-复件" })
+            {
+                Menu(building, "统计");
+                Assert.Equal(building, Application.OpenForms.OfType<NumForm>().Last().Records.Rows[0]["bw"]);
+            }
         }
 
         [Fact]
@@ -142,6 +155,12 @@ namespace Tests.EvvaNor
             foreach (string c in new[] { "DH", "FD", "GJ" }) order.Columns.Add(c);
             form.Tree.NodeToTable(form.Tree.Nodes, order);
             Assert.Contains(order.Rows.Cast<DataRow>(), r => r[1].Equals("新增区段1") && r[2] is DBNull);
+
+            // Refreshing offers the open sheet's edits for saving before it reloads the sheet.
+            form.Grid[1, 0].Value = "7";
+            Menu("1号楼", "刷新");
+            Assert.Contains("保存提示", replies.Captions);
+            Assert.Equal("7", form.Grid[1, 0].Value + "");
         }
 
         [Fact]
