@@ -87,7 +87,9 @@ namespace DataTables
             // Order of passes: pieces equal to the longer stock, pieces only the longer stock can
             // hold, pieces equal to the shorter stock, exact pairs, per-length choice of stock,
             // and then leftover pieces.
-            _01_list = _排序(_01_list);
+            // A piece longer than the longer stock cannot be cut from either, so it stays out of
+            // the plan.
+            _01_list = _排序(_01_list.Where(d2 => d2.Name <= 比较长).ToList());
             var motherRoot1 = (from d2 in _01_list
                                where (d2.Name == 比较长 && d2.Num > 0)
                                orderby d2.Name descending
@@ -281,8 +283,8 @@ namespace DataTables
             }
 
             // Sorts by status as a string, so empty status comes first. CopyToDataTable throws
-            // InvalidOperationException when there are no rows.
-            return output.Select("", "状态 ASC").CopyToDataTable();
+            // InvalidOperationException when there are no rows, so an empty plan is returned as it is.
+            return output.Rows.Count == 0 ? output : output.Select("", "状态 ASC").CopyToDataTable();
         }
         /// <summary>
         /// Places the pieces that full bars leave over, as one bar holding dd = Num % a of them.
@@ -593,7 +595,8 @@ namespace DataTables
                 _01_list.Add(_04_model);
             }
 
-            _01_list = _排序(_01_list);
+            // A piece longer than the stock cannot be cut from it, so it stays out of the plan.
+            _01_list = _排序(_01_list.Where(d2 => d2.Name <= value).ToList());
             var motherRoot1 = (from d2 in _01_list
                                where (d2.Name == value && d2.Num>0)
                                orderby d2.Name descending
@@ -670,9 +673,8 @@ namespace DataTables
                     ascRecord1++;
                 }
             }
-            // A piece longer than the stock cannot be cut from it, so it stays out of the plan.
             var motherRoot2 = (from d2 in _01_list
-                               where (d2.Num > 0 && d2.Name < value)
+                               where (d2.Num > 0)
                                orderby d2.Name descending
                                select d2).ToList();
             foreach (model _04_model in motherRoot2)

@@ -163,15 +163,18 @@ namespace Tests.DataTables
                 Assert.Equal(new Dictionary<string, int> { { "C12:3500", 8 }, { "C12:5800", 6 }, { "C16:2900", 8 }, { "C8:1600", 20 } }, cut);
                 Assert.Equal(stock.Split('/'), plan.Rows.Cast<DataRow>().Select(r => r["定尺"] + "").Distinct().OrderBy(int.Parse));
             }
-            // From one 3000 stock only the bars that fit are cut, and no error is shown.
-            form.Stock.Text = "3000";
-            using (ModalReplies replies = new ModalReplies())
+            // From stock shorter than some bars only the bars that fit are cut, and no error is shown.
+            foreach (string stock in new[] { "3000", "2000/3000" })
             {
-                Click("下料优化");
-                Assert.Empty(replies.Captions);
+                form.Stock.Text = stock;
+                using (ModalReplies replies = new ModalReplies())
+                {
+                    Click("下料优化");
+                    Assert.Empty(replies.Captions);
+                }
+                DataTable plan = (DataTable)Application.OpenForms.Cast<Form>().Last().Controls.OfType<DataGridView>().Single().DataSource;
+                Assert.Equal(new[] { "C16", "C8" }, plan.Rows.Cast<DataRow>().Select(r => r["级别直径"] + "").Distinct().OrderBy(s => s));
             }
-            DataTable shortPlan = (DataTable)Application.OpenForms.Cast<Form>().Last().Controls.OfType<DataGridView>().Single().DataSource;
-            Assert.Equal(new[] { "C16", "C8" }, shortPlan.Rows.Cast<DataRow>().Select(r => r["级别直径"] + "").Distinct().OrderBy(s => s));
         }
 
         [Fact]
