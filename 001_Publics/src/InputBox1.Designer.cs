@@ -123,6 +123,13 @@ namespace Publics
 			Close();
 		}
 
+		// Only OK keeps the text; the title bar's close box empties it, as Cancel and Escape do.
+		protected override void OnFormClosing(FormClosingEventArgs e)
+		{
+			if (DialogResult != DialogResult.OK) Input1.Text = string.Empty;
+			base.OnFormClosing(e);
+		}
+
 		// To show this input box with Ok and Cancel buttons.
 		public static string ShowInputBox(int Left, int Top, string Title, string Prompt, string DefaultResponse)
 		{
@@ -142,8 +149,7 @@ namespace Publics
             ofrm.StartPosition = FormStartPosition.Manual;
             ofrm.Left = Left;
             ofrm.Top = Top;
-            // Only OK returns the text; Cancel, Escape and the close box return nothing.
-            if (ofrm.ShowDialog() != DialogResult.OK) ofrm.Input1.Text = string.Empty;
+            ofrm.ShowDialog();
             return Conversions.ToString(ofrm.Input1.Text);
 		}
 
@@ -163,8 +169,7 @@ namespace Publics
             {
                 ofrm.Input1.Text = DefaultResponse;
             }
-            // Only OK returns the text; Cancel, Escape and the close box return nothing.
-            if (ofrm.ShowDialog() != DialogResult.OK) ofrm.Input1.Text = string.Empty;
+            ofrm.ShowDialog();
             return Conversions.ToString(ofrm.Input1.Text);
 		}
 
