@@ -96,11 +96,10 @@ Public Class Expression
             cd4 = Val(Mh.Groups("cd4").Value)
             cd5 = Val(Mh.Groups("cd5").Value)
             m = Mh.Groups("name").Value.ToUpper
-            ' Everything up to and including the marker is dropped, not only the marker, so any
-            ' text in front of it is lost.
-            txt = txt.Substring(Mh.Index + Mh.Length).TrimStart
+            ' Only the marker is dropped, and only when a count is returned.
+            If cd1 > 0 Then txt = txt.Remove(Mh.Index, Mh.Length).TrimStart
             ' Counts the leading positive codes; cd4 and cd5 do not affect it. If cd1 is not
-            ' positive the result is 0, the same as no match, but txt has already been cut.
+            ' positive the result is 0, the same as no match, and txt is left as it was.
             If cd1 > 0 And cd2 > 0 And cd3 > 0 Then Return 3
             If cd1 > 0 And cd2 > 0 Then Return 2
             If cd1 > 0 Then Return 1

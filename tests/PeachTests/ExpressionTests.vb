@@ -18,6 +18,14 @@ Public Class ExpressionTests
         t = "KL1 变 b ;"
         Assert.Equal("B", Expression.GetChang(t))
         Assert.Equal("KL1", t)
+        Dim cd4, cd5 As Integer
+        t = "KL1 变 1 2 . 4 5 a; x"
+        Assert.Equal(2, Expression.GetChang3(t, cd1, cd2, cd3, cd4, cd5, m))
+        Assert.Equal({1, 2, 0, 4, 5}, {cd1, cd2, cd3, cd4, cd5})
+        Assert.Equal(("KL1 x", "A"), (t, m))
+        t = "KL1 变 . 2 3 4 5 A;"
+        Assert.Equal(0, Expression.GetChang3(t, cd1, cd2, cd3, cd4, cd5, m))
+        Assert.Equal("KL1 变 . 2 3 4 5 A;", t)
         Dim d = ""
         Expression.SetValue(d, "偏距：", "150")
         Assert.Equal("150", Expression.GetValue(d, "偏距："))
