@@ -310,7 +310,7 @@ namespace FilesList
                         e.Node.Name = nodeParentPath + e.Label;
                         if (m_setup.Open_path.StartsWith(nodePath + "\\"))
                         {
-                            m_setup.Open_path = nodeParentPath + e.Label + m_setup.Open_path.Substring(nodePath.Length);
+                            m_setup.Open_path = e.Node.Name + m_setup.Open_path.Substring(nodePath.Length);
                             label_lbmc.Text = m_setup.Open_path.Replace("\\", "》");
                         }
                     }

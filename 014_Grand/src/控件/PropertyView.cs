@@ -65,10 +65,9 @@ namespace Grand.控件
                             // TypeCode values below Boolean are Empty, Object and DBNull.
                             if (Type.GetTypeCode(p.PropertyType) < TypeCode.Boolean)
                             { AttrNode list = new AttrNode(obj, p, p_type.DisplayName); r.Add(list); }
-                            else if (p.GetValue(obj, null) is System.Collections.IEnumerable)
+                            else if (p.GetValue(obj, null) is System.Collections.IEnumerable enu)
                             {
                                 NodeList list = new NodeList();
-                                System.Collections.IEnumerable enu = (System.Collections.IEnumerable)p.GetValue(obj, null);
                                 // Recurses into each element of the property's value, adding one
                                 // child list per element.
                                 foreach (object o in enu) list.Add(Create(o));
